@@ -1,0 +1,182 @@
+using System;
+using System.Runtime.CompilerServices;
+using System.Runtime.ExceptionServices;
+using System.Runtime.InteropServices;
+
+namespace ObmeRel
+{
+    public partial class ArcFitter : IDisposable
+    {
+        public enum ResultFlags : uint
+        {
+            OK = 0x0,
+            FITARC_ERROR_MASK = 0xFFFF,
+            FITARC_WARNING_MASK = 0xFFFF0000,
+            FITARC_UNREASONABLE_COORD = 0x1,
+            FITARC_TOO_FEW_POINTS_FOR_FIT = 0x2,
+            FITARC_GRAPHICS_ALLOC_FAILED = 0x4,
+            FITARC_INVALID_ACQUISITION = 0x8,
+            FITARC_INVALID_CAM_IMAGE = 0x10,
+            FITARC_MAP_IMAGE_FAILED = 0x20,
+            FITARC_ALLOC_FAILED = 0x40,
+            FITARC_INCONSISTANT_ARGS = 0x80,
+            FITARC_NO_LICENSE = 0x100,
+            FITARC_CLIPPED = 0x10000,
+            FITARC_OVERFLOW = 0x20000,
+        }
+
+        public enum FindWhat
+        {
+            FITARC_FIND_CENTER,
+            FITARC_FIND_RADIUS,
+            FITARC_FIND_BOTH
+        }
+
+        public enum UseWhichEdges
+        {
+            FITARC_MIDDLE_EDGES,
+            FITARC_INNER_EDGES,
+            FITARC_OUTER_EDGES,
+            FITARC_MAX_GRADIENTS
+        }
+
+        public enum DesiredAlg
+        {
+            EDGE_BINARY = 1,
+            EDGE_GRAYTHRESH = 2,
+            EDGE_SUBPIX = 3,
+            EDGE_HIGH_PRECISION_SUBPIX = 4
+        }
+
+        public enum DrawEdgePoints
+        {
+            DRAW_NO_EDGE_POINTS,
+            DRAW_USED_EDGE_POINTS,
+            DRAW_ALL_EDGE_POINTS
+        }
+
+        private unsafe VsStArcFitter* ptFitArc;
+
+        public double[] dNominalCenter;
+
+        public double dNominalRadius;
+
+        public double dSearchRadiusRange;
+
+        public double dSearchMinAngle;
+
+        public double dSearchMaxAngle;
+
+        public FindWhat sFindWhat;
+
+        public UseWhichEdges sUseWhichEdges;
+
+        public DesiredAlg lDesiredAlg;
+
+        public DrawEdgePoints eDrawEdgePoints;
+
+        public short sGradDiffWidth;
+
+        public short sBitPlane;
+
+        public short sThresh;
+
+        public short yBrightCircle;
+
+        public short sMaxEdgePoints;
+
+        public DisplayMode eDisplayMode;
+
+        public short yDrawOnly;
+
+        public int yDrawFittedArc;
+
+        public short sMaxIterations;
+
+        public double dSigmaFilter;
+
+        public double dMinFilterDist;
+
+        public ResultFlags iResultFlags;
+
+        public double dFoundRadius;
+
+        public double[] dFoundCenter;
+
+        public short sNumEdgesFound;
+
+        public short sNumEdgesUsed;
+
+        public double dRMS;
+
+        public unsafe int FitArc()
+        {
+            this.CopyInputs();
+            int result = Module1.vsFitArc(this.ptFitArc);
+            int res = (result == 0) ? 1 : 0;
+            this.CopyOutputs(res);
+            return result;
+        }
+
+        public unsafe void ErrorPrint()
+        {
+            Module1.vsErrorPrint((void*)this.ptFitArc);
+            Module1.fflush(Module1.__acrt_iob_func(2u));
+            GC.KeepAlive(this);
+        }
+
+        public unsafe string ErrorString()
+        {
+            string result = Marshal.PtrToStringAnsi(new IntPtr((void*)Module1.vsErrorString((void*)this.ptFitArc)));
+            GC.KeepAlive(this);
+            return result;
+        }
+
+        private unsafe void unsafe_Dispose()
+        {
+            Module1.vsDispose(this.ptFitArc);
+            Module1.free(this.ptFitArc);
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void unsafe_fin()
+        {
+            Module1.free(this.ptFitArc);
+            GC.KeepAlive(this);
+        }
+
+        public unsafe ArcFitter(long oCamImage)
+        {
+            void* ptr = Module1.malloc(736uL);
+            this.ptFitArc = (VsStArcFitter*)((void*)ptr);
+            this.dNominalCenter = new double[2];
+            this.dFoundCenter = new double[2];
+            int num = Module1.vsCreateArcFitter(oCamImage, (VsStArcFitter*)((void*)ptr));
+            this.InitInputs();
+            if (num != 0)
+            {
+                this.iResultFlags = (ResultFlags)uint.MaxValue;
+            }
+        }
+
+        [HandleProcessCorruptedStateExceptions]
+        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
+        {
+            if (disposing)
+            {
+                this.unsafe_Dispose();
+            }
+            else
+            {
+                this.unsafe_fin();
+            }
+        }
+
+        public void Dispose()
+        {
+            this.Dispose(true);
+            GC.SuppressFinalize(this);
+            GC.KeepAlive(this);
+        }
+    }
+}

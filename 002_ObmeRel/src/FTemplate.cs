@@ -1,0 +1,277 @@
+using System;
+using System.Runtime.ExceptionServices;
+using System.Runtime.InteropServices;
+
+namespace ObmeRel
+{
+	public partial class FTemplate : IDisposable
+	{
+		private unsafe void* _oCamImage;
+
+		private int iResultPointsAllocated;
+
+		public unsafe VsStFTemplate* ptFTemplate_priv;
+
+		public vbVsToolRect tToolRect;
+
+		public int iDepth;
+
+		public PyramidType iPyramidType;
+
+		public double dMinAngle;
+
+		public double dMaxAngle;
+
+		public double[] dMinScale;
+
+		public double[] dMaxScale;
+
+		public int yUniformScaling;
+
+		public int iSpeed;
+
+		public TemplateType iTemplateType;
+
+		public int yMultiLayerBuildup;
+
+		public double dLoResMinScore;
+
+		public double dHiResMinScore;
+
+		public int iAccuracy;
+
+		public int iIgnoreValuesAbove;
+
+		public int iIgnoreValuesBelow;
+
+		public CorrelationType iCorrelationType;
+
+		public double dGainFactor;
+
+		public int iOffsetValue;
+
+		public int yAllowNegatives;
+
+		public int yAllowPyramidTypeChange;
+
+		public int yAllowCorrelationTypeChange;
+
+		public int iMinimumPyramidDepth;
+
+		public int iMaxResultPoints;
+
+		public int yComputeTrueNgcScore;
+
+		public vbVsToolRect tPixelRect;
+
+		public byte[,] pbTemplate;
+
+		public byte[,] pbMask;
+
+		public int iNumResultPoints;
+
+		public ResultFlags iResultFlags;
+
+		public VsFPoint[] ptFPoint;
+
+		public int[] iNPoints;
+
+		public double[,] dPixelToMM;
+
+		public double dTargetAngle;
+
+		public int yCalibrated;
+
+		public int yOriginLL;
+
+		public int[,] iUsedPoints;
+
+		public unsafe FTemplate(long oCamImage, string pcFileName)
+		{
+			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
+			_oCamImage = (void*)oCamImage;
+			ptFTemplate_priv = (VsStFTemplate*)(void*)Module1.malloc(952uL);
+			dMinScale = new double[2];
+			dMaxScale = new double[2];
+			iNPoints = new int[3];
+			dPixelToMM = new double[3, 3];
+			tToolRect.dCenter = new double[2];
+			tPixelRect.dCenter = new double[2];
+			int loadResult = Module1.vsLoadFTemplate(_oCamImage, ptFTemplate_priv, (sbyte*)(void*)intPtr);
+			InitInputs_priv();
+			int yOk;
+			if (loadResult == 0)
+			{
+				yOk = 1;
+			}
+			else
+			{
+				yOk = 0;
+			}
+			CopyOutputs_priv(yOk);
+			Marshal.FreeHGlobal(intPtr);
+			GC.KeepAlive(this);
+		}
+
+		public unsafe int SaveFTemplate(string pcFileName)
+		{
+			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
+			CopyInputs_priv();
+			int result = Module1.vsSaveFTemplate(ptFTemplate_priv, (sbyte*)(void*)intPtr);
+			Marshal.FreeHGlobal(intPtr);
+			GC.KeepAlive(this);
+			return result;
+		}
+
+		public unsafe int LoadFTemplate(string pcFileName)
+		{
+			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
+			int result = Module1.vsLoadFTemplate(_oCamImage, ptFTemplate_priv, (sbyte*)(void*)intPtr);
+			InitInputs_priv();
+			int yOk;
+			if (result == 0)
+			{
+				yOk = 1;
+			}
+			else
+			{
+				yOk = 0;
+			}
+			CopyOutputs_priv(yOk);
+			Marshal.FreeHGlobal(intPtr);
+			GC.KeepAlive(this);
+			return result;
+		}
+
+		public unsafe int ShowFTemplate()
+		{
+			return ShowFTemplate(_oCamImage);
+		}
+
+		public unsafe void ErrorPrint()
+		{
+			Module1.vsErrorPrint(ptFTemplate_priv);
+			Module1.fflush(Module1.__acrt_iob_func(2u));
+			GC.KeepAlive(this);
+		}
+
+		public unsafe string ErrorString()
+		{
+			string result = Marshal.PtrToStringAnsi((IntPtr)Module1.vsErrorString(ptFTemplate_priv));
+			GC.KeepAlive(this);
+			return result;
+		}
+
+		public void AllocResultPoints()
+		{
+			int grown = 0;
+			int maxPoints = iMaxResultPoints;
+			if (iResultPointsAllocated < maxPoints)
+			{
+				iResultPointsAllocated = maxPoints;
+				grown = 1;
+			}
+			int numPoints = iNumResultPoints;
+			if (iResultPointsAllocated >= numPoints)
+			{
+				if (grown == 0)
+				{
+					return;
+				}
+			}
+			else
+			{
+				iResultPointsAllocated = numPoints;
+			}
+			int count = iResultPointsAllocated;
+			ptFPoint = new VsFPoint[count];
+			int index = 0;
+			if (0 >= count)
+			{
+				return;
+			}
+			do
+			{
+				ptFPoint[index].dLoc = new double[2];
+				ptFPoint[index].dScale = new double[2];
+			}
+			while (++index < iResultPointsAllocated);
+		}
+
+		private unsafe void DisposeNative()
+		{
+			Module1.vsDispose(ptFTemplate_priv);
+			Module1.free(ptFTemplate_priv);
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void FreeNative()
+		{
+			Module1.free(ptFTemplate_priv);
+			GC.KeepAlive(this);
+		}
+
+		[HandleProcessCorruptedStateExceptions]
+		protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
+		{
+			if (disposing)
+			{
+				DisposeNative();
+				return;
+			}
+			FreeNative();
+		}
+
+		public void Dispose()
+		{
+			Dispose(true);
+			GC.SuppressFinalize(this);
+			GC.KeepAlive(this);
+		}
+
+		public enum CorrelationType
+		{
+			GAIN_ONLY = 0,
+			GAIN_OFFSET = 1
+		}
+
+		public enum PyramidType
+		{
+			FINDER_PYRAMID_AVERAGE = 0,
+			FINDER_PYRAMID_MIN = 1,
+			FINDER_PYRAMID_MAX = 2
+		}
+
+		public enum ResultFlags
+		{
+			FTEMPLATE_ALLOC_FAILED = 1,
+			FTEMPLATE_DELETE_FAILED = 2,
+			FTEMPLATE_FINDER_FAILED = 4,
+			FTEMPLATE_INVALID_ACQUISITION = 8,
+			FTEMPLATE_INVALID_ANGLES = 16,
+			FTEMPLATE_INVALID_CAM_IMAGE = 32,
+			FTEMPLATE_INVALID_DEPTH = 64,
+			FTEMPLATE_INVALID_SCALE_FACTORS = 128,
+			FTEMPLATE_INVALID_TEMPLATE = 256,
+			FTEMPLATE_IO_FAILED = 512,
+			FTEMPLATE_NO_LICENSE = 1024,
+			FTEMPLATE_NOT_TRAINED = 65536,
+			FTEMPLATE_OFF_AXIS_ANGLE = 2048,
+			FTEMPLATE_OPEN_FAILED = 4096,
+			FTEMPLATE_TOOL_CLIPPED_BY_IMAGE = 131072,
+			FTEMPLATE_TOOL_OUTSIDE_IMAGE = 8192,
+			FTEMPLATE_TOO_SMALL = 16384,
+			FTEMPLATE_UNIFORM_TEMPLATE = 32768,
+			FTEMPLATE_MATCHES_RESTRICTED = 262144,
+			FTEMPLATE_NOT_CALIBRATED = 524288,
+			CAMERA_NOT_CALIBRATED = 1048576,
+			OK = 0
+		}
+
+		public enum TemplateType
+		{
+			FINDER_GRAY_SCALE_BASED = 0,
+			FINDER_EDGE_BASED = 1
+		}
+	}
+}

@@ -1,0 +1,114 @@
+using System;
+using System.Runtime.CompilerServices;
+using System.Runtime.ExceptionServices;
+using System.Runtime.InteropServices;
+
+namespace ObmeRel
+{
+    public partial class Projection : IDisposable
+    {
+        public enum ResultFlags
+        {
+            OK = 0,
+            PROJ_INVALID_CAM_IMAGE = 0x1,
+            PROJ_INVALID_STRUCT = 0x2,
+            PROJ_INVALID_SHIFT = 0x4,
+            PROJ_RECT_OUT_BOUND = 0x8,
+            PROJ_INVALID_ACQUISITION = 0x10,
+            PROJ_ALLOC_FAILED = 0x20,
+            PROJ_NO_LICENSE = 0x40,
+            PROJ_RECT_CLIPPED = 0x10000,
+            PROJ_BIG_CHANGE = 0x20000,
+            PROJ_SMALL_CHANGE = 0x40000
+        }
+
+        private unsafe VsStProjection* ptProjection;
+
+        private unsafe void* _oCamImage;
+
+        public vbVsToolRect tToolRect;
+
+        public int iShift;
+
+        public DisplayMode eDisplayMode;
+
+        public int yDrawData;
+
+        public int yDrawRectangle;
+
+        public int yPositiveImage;
+
+        public int iNumXData;
+
+        public int iNumYData;
+
+        public ushort[] pwXProjData;
+        public ushort[] pwYProjData;
+
+        public short wXLevel;
+
+        public short wYLevel;
+
+        public double dXProjMean;
+
+        public double dYProjMean;
+
+        public ResultFlags iResultFlags;
+
+        public unsafe int DoIt()
+        {
+            this.CopyInputs();
+            int result = Module1.vsProjection(this.ptProjection);
+            int res = (result == 0) ? 1 : 0;
+            this.CopyOutputs(res);
+            return result;
+        }
+
+        public unsafe void ErrorPrint()
+        {
+            Module1.vsErrorPrint((void*)this.ptProjection);
+            Module1.fflush(Module1.__acrt_iob_func(2u));
+            GC.KeepAlive(this);
+        }
+
+        public unsafe string ErrorString()
+        {
+            string result = Marshal.PtrToStringAnsi(new IntPtr((void*)Module1.vsErrorString((void*)this.ptProjection)));
+            GC.KeepAlive(this);
+            return result;
+        }
+
+        private unsafe void unsafe_Dispose()
+        {
+            Module1.vsDispose((void*)this.ptProjection);
+            Module1.free((void*)this.ptProjection);
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void unsafe_fin()
+        {
+            Module1.free((void*)this.ptProjection);
+            GC.KeepAlive(this);
+        }
+
+        [HandleProcessCorruptedStateExceptions]
+        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
+        {
+            if (disposing)
+            {
+                this.unsafe_Dispose();
+            }
+            else
+            {
+                this.unsafe_fin();
+            }
+        }
+
+        public void Dispose()
+        {
+            this.Dispose(true);
+            GC.SuppressFinalize(this);
+            GC.KeepAlive(this);
+        }
+    }
+}

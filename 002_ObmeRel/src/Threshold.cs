@@ -1,0 +1,104 @@
+using System;
+using System.Runtime.CompilerServices;
+using System.Runtime.ExceptionServices;
+using System.Runtime.InteropServices;
+
+namespace ObmeRel
+{
+    public class Threshold : IDisposable
+    {
+        public enum ResultFlags
+        {
+            OK = 0,
+            THRESHOLD_INVALID_CAM_IMAGE = 0x1,
+            THRESHOLD_INVALID_STRUCT = 0x2,
+            THRESHOLD_INVALID_BITPLANE = 0x4,
+            THRESHOLD_INVALID_MSB = 0x8,
+            THRESHOLD_INVALID_PROTECT = 0x10,
+            THRESHOLD_RECT_OUT_BOUND = 0x20,
+            THRESHOLD_INVALID_ACQUISITION = 0x40,
+            THRESHOLD_ALLOC_FAILED = 0x80,
+            THRESHOLD_NO_LICENSE = 0x100,
+            THRESHOLD_RECT_CLIPPED = 0x10000,
+            THRESHOLD_BIG_CHANGE = 0x20000,
+            THRESHOLD_SMALL_CHANGE = 0x40000
+        }
+
+        private unsafe VsStThreshold* ptThreshold;
+
+        private unsafe void* _oInCamImage;
+
+        private unsafe void* _oOutCamImage;
+
+        public int iMaxInMSB;
+
+        public int iMaxOutBitPlane;
+
+        public vbVsToolRect tToolRect;
+
+        public double[] dOutCenter;
+
+        public int iInMSB;
+
+        public int yProtectBits;
+
+        public int iOutBitPlane;
+
+        public int lBlackToWhite;
+
+        public int lWhiteToBlack;
+
+        public DisplayMode eInDisplayMode;
+
+        public DisplayMode eOutDisplayMode;
+
+        public ResultFlags iResultFlags;
+
+        public unsafe void ErrorPrint()
+        {
+            Module1.vsErrorPrint((void*)this.ptThreshold);
+            Module1.fflush(Module1.__acrt_iob_func(2u));
+            GC.KeepAlive(this);
+        }
+
+        public unsafe string ErrorString()
+        {
+            string result = Marshal.PtrToStringAnsi(new IntPtr((void*)Module1.vsErrorString((void*)this.ptThreshold)));
+            GC.KeepAlive(this);
+            return result;
+        }
+
+        private unsafe void unsafe_Dispose()
+        {
+            Module1.vsDispose((void*)this.ptThreshold);
+            Module1.free((void*)this.ptThreshold);
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void unsafe_fin()
+        {
+            Module1.free((void*)this.ptThreshold);
+            GC.KeepAlive(this);
+        }
+
+        [HandleProcessCorruptedStateExceptions]
+        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
+        {
+            if (disposing)
+            {
+                this.unsafe_Dispose();
+            }
+            else
+            {
+                this.unsafe_fin();
+            }
+        }
+
+        public void Dispose()
+        {
+            this.Dispose(true);
+            GC.SuppressFinalize(this);
+            GC.KeepAlive(this);
+        }
+    }
+}

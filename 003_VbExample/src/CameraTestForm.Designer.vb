@@ -1,0 +1,4 @@
+Partial Class CameraTestForm
+    Inherits System.Windows.Forms.Form
+
+End Class
