@@ -29,7 +29,8 @@ namespace ObmeRel
         {
             FITARC_FIND_CENTER,
             FITARC_FIND_RADIUS,
-            FITARC_FIND_BOTH
+            FITARC_FIND_BOTH,
+            smallest = 3
         }
 
         public enum UseWhichEdges
@@ -37,7 +38,8 @@ namespace ObmeRel
             FITARC_MIDDLE_EDGES,
             FITARC_INNER_EDGES,
             FITARC_OUTER_EDGES,
-            FITARC_MAX_GRADIENTS
+            FITARC_MAX_GRADIENTS,
+            bright = 4
         }
 
         public enum DesiredAlg
@@ -116,6 +118,77 @@ namespace ObmeRel
             int res = (result == 0) ? 1 : 0;
             this.CopyOutputs(res);
             return result;
+        }
+
+        private unsafe void InitInputs()
+        {
+            VsStArcFitter* pt = this.ptFitArc;
+            this.dNominalCenter[0] = pt->dNominalCenter[0];
+            this.dNominalCenter[1] = pt->dNominalCenter[1];
+            this.dNominalRadius = pt->dNominalRadius;
+            this.dSearchRadiusRange = pt->dSearchRadiusRange;
+            this.dSearchMinAngle = pt->dSearchMinAngle;
+            this.dSearchMaxAngle = pt->dSearchMaxAngle;
+            this.sFindWhat = (FindWhat)pt->sFindWhat;
+            this.sUseWhichEdges = (UseWhichEdges)pt->sUseWhichEdges;
+            this.lDesiredAlg = (DesiredAlg)pt->lDesiredAlg;
+            this.eDrawEdgePoints = (DrawEdgePoints)pt->eDrawEdgePoints;
+            this.sGradDiffWidth = (short)pt->sGradDiffWidth;
+            this.sBitPlane = (short)pt->sBitPlane;
+            this.sThresh = (short)pt->sThresh;
+            this.yBrightCircle = (short)pt->yBrightCircle;
+            this.sMaxEdgePoints = (short)pt->sMaxEdgePoints;
+            this.eDisplayMode = (DisplayMode)pt->eDisplayMode;
+            this.yDrawOnly = (short)pt->yDrawOnly;
+            this.yDrawFittedArc = pt->yDrawFittedArc;
+            this.sMaxIterations = (short)pt->sMaxIterations;
+            this.dSigmaFilter = pt->dSigmaFilter;
+            this.dMinFilterDist = pt->dMinFilterDist;
+            this.iResultFlags = (ResultFlags)pt->iResultFlags;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyInputs()
+        {
+            VsStArcFitter* pt = this.ptFitArc;
+            pt->dNominalCenter[0] = this.dNominalCenter[0];
+            pt->dNominalCenter[1] = this.dNominalCenter[1];
+            pt->dNominalRadius = this.dNominalRadius;
+            pt->dSearchRadiusRange = this.dSearchRadiusRange;
+            pt->dSearchMinAngle = this.dSearchMinAngle;
+            pt->dSearchMaxAngle = this.dSearchMaxAngle;
+            pt->sFindWhat = (int)this.sFindWhat;
+            pt->sUseWhichEdges = (int)this.sUseWhichEdges;
+            pt->lDesiredAlg = (int)this.lDesiredAlg;
+            pt->eDrawEdgePoints = (int)this.eDrawEdgePoints;
+            pt->sGradDiffWidth = this.sGradDiffWidth;
+            pt->sBitPlane = this.sBitPlane;
+            pt->sThresh = this.sThresh;
+            pt->yBrightCircle = this.yBrightCircle;
+            pt->sMaxEdgePoints = this.sMaxEdgePoints;
+            pt->eDisplayMode = (int)this.eDisplayMode;
+            pt->yDrawOnly = this.yDrawOnly;
+            pt->yDrawFittedArc = this.yDrawFittedArc;
+            pt->sMaxIterations = this.sMaxIterations;
+            pt->dSigmaFilter = this.dSigmaFilter;
+            pt->dMinFilterDist = this.dMinFilterDist;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyOutputs(int yOk)
+        {
+            VsStArcFitter* pt = this.ptFitArc;
+            this.iResultFlags = (ResultFlags)pt->iResultFlags;
+            if (yOk != 0)
+            {
+                this.dFoundRadius = pt->dFoundRadius;
+                this.dFoundCenter[0] = pt->dFoundCenter[0];
+                this.dFoundCenter[1] = pt->dFoundCenter[1];
+                this.sNumEdgesFound = (short)pt->sNumEdgesFound;
+                this.sNumEdgesUsed = (short)pt->sNumEdgesUsed;
+                this.dRMS = pt->dRMS;
+            }
+            GC.KeepAlive(this);
         }
 
         public unsafe void ErrorPrint()

@@ -38,6 +38,75 @@ namespace ObmeRel
 
 		public Arithmetic.ResultFlags iResultFlags;
 
+		public unsafe Arithmetic(long oInCamImageA, long oInCamImageB, vbVsToolRect tToolRectA, Arithmetic.Operation eOperation, long oOutCamImage)
+		{
+			void* ptr = Module1.malloc(360uL);
+			this.ptArithmetic = (VsStArithmetic*)ptr;
+			this._oInCamImageA = (void*)oInCamImageA;
+			this._oInCamImageB = (void*)oInCamImageB;
+			this._oOutCamImage = (void*)oOutCamImage;
+			this.tToolRectA.dCenter = new double[2];
+			this.dCenterB = new double[2];
+			this.dOutCenter = new double[2];
+			VsStToolRect rect = VsStToolRect.From(tToolRectA);
+			int num = Module1.vsCreateArithmetic(oInCamImageA, oInCamImageB, &rect, (int)eOperation, oOutCamImage, (VsStArithmetic*)ptr);
+			this.InitInputs();
+			if (num != 0)
+			{
+				this.iResultFlags = (Arithmetic.ResultFlags)(-1);
+			}
+		}
+
+		public unsafe int DoIt()
+		{
+			this.CopyInputs();
+			int result = Module1.vsArithmetic(this.ptArithmetic);
+			this.CopyOutputs((result == 0) ? 1 : 0);
+			return result;
+		}
+
+		private unsafe void InitInputs()
+		{
+			this.ptArithmetic->tToolRectA.CopyTo(ref this.tToolRectA);
+			this.dCenterB[0] = this.ptArithmetic->dCenterB[0];
+			this.dCenterB[1] = this.ptArithmetic->dCenterB[1];
+			this.dOutCenter[0] = this.ptArithmetic->dOutCenter[0];
+			this.dOutCenter[1] = this.ptArithmetic->dOutCenter[1];
+			this.iInMSB_A = this.ptArithmetic->iInMSB_A;
+			this.iInMSB_B = this.ptArithmetic->iInMSB_B;
+			this.iOutMSB = this.ptArithmetic->iOutMSB;
+			this.iOutShift = this.ptArithmetic->iOutShift;
+			this.eOperation = (Arithmetic.Operation)this.ptArithmetic->eOperation;
+			this.iLUTNum = this.ptArithmetic->iLUTNum;
+			this.eInDisplayMode = (DisplayMode)this.ptArithmetic->eInDisplayMode;
+			this.eOutDisplayMode = (DisplayMode)this.ptArithmetic->eOutDisplayMode;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyInputs()
+		{
+			this.ptArithmetic->tToolRectA = VsStToolRect.From(this.tToolRectA);
+			this.ptArithmetic->dCenterB[0] = this.dCenterB[0];
+			this.ptArithmetic->dCenterB[1] = this.dCenterB[1];
+			this.ptArithmetic->dOutCenter[0] = this.dOutCenter[0];
+			this.ptArithmetic->dOutCenter[1] = this.dOutCenter[1];
+			this.ptArithmetic->iInMSB_A = this.iInMSB_A;
+			this.ptArithmetic->iInMSB_B = this.iInMSB_B;
+			this.ptArithmetic->iOutMSB = this.iOutMSB;
+			this.ptArithmetic->iOutShift = this.iOutShift;
+			this.ptArithmetic->eOperation = (int)this.eOperation;
+			this.ptArithmetic->iLUTNum = this.iLUTNum;
+			this.ptArithmetic->eInDisplayMode = (int)this.eInDisplayMode;
+			this.ptArithmetic->eOutDisplayMode = (int)this.eOutDisplayMode;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyOutputs(int yOk)
+		{
+			this.iResultFlags = (Arithmetic.ResultFlags)this.ptArithmetic->iResultFlags;
+			GC.KeepAlive(this);
+		}
+
 		public unsafe void ErrorPrint()
 		{
 			Module1.vsErrorPrint(this.ptArithmetic);
@@ -95,7 +164,8 @@ namespace ObmeRel
 			ARITH_AND,
 			ARITH_XOR,
 			ARITH_MULTIPLY,
-			ARITH_SUBTRACT_CLIP
+			ARITH_SUBTRACT_CLIP,
+			Difference = 11
 		}
 
 		public enum ResultFlags

@@ -22,6 +22,41 @@ namespace ObmeRel
 
 		public ResultFlags iResultFlags;
 
+		// Training happens at construction: iResultFlags then tells how it went (e.g. CTEMPLATE_UNIFORM_TEMPLATE).
+		public unsafe CTemplate2D(long oCamImage, vbVsToolRect tToolRect, int iDepth, int iFlags)
+		{
+			IntPtr intPtr = (IntPtr)Module1.malloc(208uL);
+			pt2DTemplate = (VsStCTemplate*)(void*)intPtr;
+			_oCamImage = (void*)oCamImage;
+			this.tToolRect.dCenter = new double[2];
+			tPixelRect.dCenter = new double[2];
+			dUserCenter = new double[2];
+			VsStToolRect rect = VsStToolRect.From(tToolRect);
+			Module1.vsCreate2DTemplate(oCamImage, &rect, iDepth, iFlags, pt2DTemplate);
+			InitInputs();
+		}
+
+		private unsafe void InitInputs()
+		{
+			pt2DTemplate->tToolRect.CopyTo(ref tToolRect);
+			iDepth = pt2DTemplate->iDepth;
+			pt2DTemplate->tPixelRect.CopyTo(ref tPixelRect);
+			dUserCenter[0] = pt2DTemplate->dUserCenter[0];
+			dUserCenter[1] = pt2DTemplate->dUserCenter[1];
+			iBuiltDepth = pt2DTemplate->iBuiltDepth;
+			iResultFlags = (ResultFlags)pt2DTemplate->iResultFlags;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyInputs()
+		{
+			pt2DTemplate->tToolRect = VsStToolRect.From(tToolRect);
+			pt2DTemplate->iDepth = iDepth;
+			pt2DTemplate->dUserCenter[0] = dUserCenter[0];
+			pt2DTemplate->dUserCenter[1] = dUserCenter[1];
+			GC.KeepAlive(this);
+		}
+
 		public unsafe int SaveTemplate(string pcFileName)
 		{
 			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);

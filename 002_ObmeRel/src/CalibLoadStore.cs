@@ -15,6 +15,26 @@ namespace ObmeRel
 
         public CalibLoadStoreResults iResultFlags;
 
+        public unsafe int SaveCalib(long oCamImage, string pcFileName)
+        {
+            IntPtr fileName = Marshal.StringToHGlobalAnsi(pcFileName);
+            uint flags;
+            int result = Module1.vsSaveCalib(oCamImage, (sbyte*)fileName, &flags);
+            Marshal.FreeHGlobal(fileName);
+            this.iResultFlags = (CalibLoadStoreResults)flags;
+            return result;
+        }
+
+        public unsafe int LoadCalib(long oCamImage, string pcFileName)
+        {
+            IntPtr fileName = Marshal.StringToHGlobalAnsi(pcFileName);
+            uint flags;
+            int result = Module1.vsLoadCalib(oCamImage, (sbyte*)fileName, &flags);
+            Marshal.FreeHGlobal(fileName);
+            this.iResultFlags = (CalibLoadStoreResults)flags;
+            return result;
+        }
+
         public unsafe void ErrorPrint()
         {
             Module1.vsErrorCPrint(572666966u, (int)this.iResultFlags);

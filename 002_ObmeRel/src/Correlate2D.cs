@@ -40,6 +40,84 @@ namespace ObmeRel
 
 		public ResultFlags iResultFlags;
 
+		public unsafe Correlate2D(long oCamImage, vbVsToolRect tToolRect, CTemplate2D[] templates)
+		{
+			IntPtr intPtr = (IntPtr)Module1.malloc(216uL);
+			ptCorrelate = (VsStCorrelate*)(void*)intPtr;
+			_oCamImage = (void*)oCamImage;
+			pt2DTemplate = (templates != null && templates.Length > 0 && templates[0] != null) ? templates[0].pt2DTemplate : null;
+			this.tToolRect.dCenter = new double[2];
+			VsStToolRect rect = VsStToolRect.From(tToolRect);
+			int result = Module1.vsCreateCorrelate(oCamImage, &rect, pt2DTemplate, ptCorrelate);
+			InitInputs();
+			if (result != 0)
+			{
+				iResultFlags = (ResultFlags)(-1);
+			}
+		}
+
+		public unsafe int DoIt()
+		{
+			CopyInputs();
+			int result = Module1.vsCorrelate(ptCorrelate);
+			CopyOutputs((result == 0) ? 1 : 0);
+			return result;
+		}
+
+		private unsafe void InitInputs()
+		{
+			ptCorrelate->tToolRect.CopyTo(ref tToolRect);
+			iDepth = ptCorrelate->iDepth;
+			iMaxResultPoints = ptCorrelate->iMaxResultPoints;
+			dLoResMinScore = ptCorrelate->dLoResMinScore;
+			dHiResMinScore = ptCorrelate->dHiResMinScore;
+			ySortResultPoints = ptCorrelate->ySortResultPoints;
+			dTimeout = ptCorrelate->dTimeout;
+			eDisplayMode = ptCorrelate->eDisplayMode;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyInputs()
+		{
+			ptCorrelate->tToolRect = VsStToolRect.From(tToolRect);
+			ptCorrelate->iDepth = iDepth;
+			ptCorrelate->iMaxResultPoints = iMaxResultPoints;
+			ptCorrelate->dLoResMinScore = dLoResMinScore;
+			ptCorrelate->dHiResMinScore = dHiResMinScore;
+			ptCorrelate->ySortResultPoints = ySortResultPoints;
+			ptCorrelate->dTimeout = dTimeout;
+			ptCorrelate->eDisplayMode = eDisplayMode;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyOutputs(int yOk)
+		{
+			iResultFlags = (ResultFlags)ptCorrelate->iResultFlags;
+			if (yOk != 0)
+			{
+				iNumResultPoints = ptCorrelate->iNumResultPoints;
+				dRecogTime = ptCorrelate->dRecogTime;
+				iMaximumScores = ptCorrelate->iMaximumScores;
+				iBuiltDepth = ptCorrelate->iBuiltDepth;
+				ptCPoint = new StCPoint[Math.Max(1, ptCorrelate->iMaxResultPoints)];
+				for (int i = 0; i < ptCPoint.Length; i++)
+				{
+					ptCPoint[i].dLoc = new double[2];
+					if (i >= iNumResultPoints)
+					{
+						continue;
+					}
+					VsStCPoint* p = ptCorrelate->ptCPoint + i;
+					ptCPoint[i].dLoc[0] = p->dLoc[0];
+					ptCPoint[i].dLoc[1] = p->dLoc[1];
+					ptCPoint[i].dScore = p->dScore;
+					ptCPoint[i].dImageGain = p->dImageGain;
+					ptCPoint[i].dImageOffset = p->dImageOffset;
+				}
+			}
+			GC.KeepAlive(this);
+		}
+
 		public unsafe void ErrorPrint()
 		{
 			Module1.vsErrorPrint(ptCorrelate);

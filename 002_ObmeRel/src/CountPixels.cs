@@ -40,6 +40,61 @@ namespace ObmeRel
 
 		public ResultFlags iResultFlags;
 
+		public unsafe CountPixels(long oCamImage, Mode eMode, int iBitPlane, vbVsToolRect tToolRect, int yCountWhitePixels)
+		{
+			IntPtr intPtr = (IntPtr)Module1.malloc(216uL);
+			ptPixCntr = (VsStPixelCounter*)(void*)intPtr;
+			_oCamImage = (void*)oCamImage;
+			dCentroid = new double[2];
+			this.tToolRect.dCenter = new double[2];
+			VsStToolRect rect = VsStToolRect.From(tToolRect);
+			int result = Module1.vsCreatePixelCounter(oCamImage, (int)eMode, iBitPlane, &rect, yCountWhitePixels, ptPixCntr);
+			InitInputs();
+			if (result != 0)
+			{
+				iResultFlags = (ResultFlags)(-1);
+			}
+		}
+
+		private unsafe void InitInputs()
+		{
+			eMode = (Mode)ptPixCntr->eMode;
+			yCountWhitePixels = ptPixCntr->yCountWhitePixels;
+			iBitPlane = ptPixCntr->iBitPlane;
+			ptPixCntr->tToolRect.CopyTo(ref tToolRect);
+			eDisplayMode = (DisplayMode)ptPixCntr->eDisplayMode;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyInputs()
+		{
+			ptPixCntr->eMode = (int)eMode;
+			ptPixCntr->yCountWhitePixels = yCountWhitePixels;
+			ptPixCntr->iBitPlane = iBitPlane;
+			ptPixCntr->tToolRect = VsStToolRect.From(tToolRect);
+			ptPixCntr->eDisplayMode = (int)eDisplayMode;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyOutputs(int yOk)
+		{
+			iResultFlags = (ResultFlags)ptPixCntr->iResultFlags;
+			if (yOk != 0)
+			{
+				iPixelCount = ptPixCntr->iPixelCount;
+				dArea = ptPixCntr->dArea;
+				dPixelSum = ptPixCntr->dPixelSum;
+				dPixelSumSqr = ptPixCntr->dPixelSumSqr;
+				iMinPixelVal = ptPixCntr->iMinPixelVal;
+				iMaxPixelVal = ptPixCntr->iMaxPixelVal;
+				dMean = ptPixCntr->dMean;
+				dStdDev = ptPixCntr->dStdDev;
+				dCentroid[0] = ptPixCntr->dCentroid[0];
+				dCentroid[1] = ptPixCntr->dCentroid[1];
+			}
+			GC.KeepAlive(this);
+		}
+
 		public unsafe int DoIt()
 		{
 			CopyInputs();

@@ -63,6 +63,52 @@ namespace ObmeRel
 			}
 		}
 
+		private unsafe void InitInputs()
+		{
+			eMode = (Mode)ptPixCntRot->eMode;
+			yCircular = ptPixCntRot->yCircular;
+			iEdgeThreshold = ptPixCntRot->iEdgeThreshold;
+			yCountWhitePixels = ptPixCntRot->yCountWhitePixels;
+			yComputeMinPixelExactly = ptPixCntRot->yComputeMinPixelExactly;
+			ptPixCntRot->tToolRect.CopyTo(ref tToolRect);
+			eDisplayMode = (DisplayMode)ptPixCntRot->eDisplayMode;
+			iShowStage = (ShowOptions)ptPixCntRot->iShowStage;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyInputs()
+		{
+			ptPixCntRot->eMode = (int)eMode;
+			ptPixCntRot->yCircular = yCircular;
+			ptPixCntRot->iEdgeThreshold = iEdgeThreshold;
+			ptPixCntRot->yCountWhitePixels = yCountWhitePixels;
+			ptPixCntRot->yComputeMinPixelExactly = yComputeMinPixelExactly;
+			ptPixCntRot->tToolRect = VsStToolRect.From(tToolRect);
+			ptPixCntRot->eDisplayMode = (int)eDisplayMode;
+			ptPixCntRot->iShowStage = (int)iShowStage;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyOutputs(int yOk)
+		{
+			iResultFlags = (ResultFlags)ptPixCntRot->iResultFlags;
+			if (yOk != 0)
+			{
+				iMaskPixelCount = ptPixCntRot->iMaskPixelCount;
+				iBinaryCount = ptPixCntRot->iBinaryCount;
+				dCentroid[0] = ptPixCntRot->dCentroid[0];
+				dCentroid[1] = ptPixCntRot->dCentroid[1];
+				iEdgeCount = ptPixCntRot->iEdgeCount;
+				dPixelSum = ptPixCntRot->dPixelSum;
+				dPixelSumSqr = ptPixCntRot->dPixelSumSqr;
+				iMinPixelVal = ptPixCntRot->iMinPixelVal;
+				iMaxPixelVal = ptPixCntRot->iMaxPixelVal;
+				dMean = ptPixCntRot->dMean;
+				dStdDev = ptPixCntRot->dStdDev;
+			}
+			GC.KeepAlive(this);
+		}
+
 		public unsafe int DoIt()
 		{
 			CopyInputs();
@@ -158,7 +204,13 @@ namespace ObmeRel
 			PIXCNT_ROT_DISPLAY_TRANSFORMED = 2,
 			PIXCNT_ROT_DISPLAY_EDGE_IMAGE = 3,
 			PIXCNT_ROT_DISPLAY_THRESHOLDED = 4,
-			PIXCNT_ROT_DISPLAY_ANDED_IMAGE = 5
+			PIXCNT_ROT_DISPLAY_ANDED_IMAGE = 5,
+			SHOW_PIXEL_BOUNDARIES = 6,
+			SHOW_PIXEL_COUNTS = 7,
+			SHOW_ANGLES_AND_NUMBER = 8,
+			SHOW_DIVISION_LINES = 9,
+			SHOW_CIRCULAR_PIXELS = 10,
+			SHOW_SAMPLING_POINTS = 11
 		}
 	}
 }

@@ -19,6 +19,68 @@ namespace ObmeRel
         public int yWorldSpace;
         public ResultFlags iResultFlags;
 
+        public unsafe Transform(long oInCamImage, int yBilinear, vbVsToolRect tToolRect, long oOutCamImage)
+        {
+            void* ptr = Module1.malloc(256uL);
+            this.ptTransform = (VsStTransform*)ptr;
+            this._oInCamImage = (void*)oInCamImage;
+            this._oOutCamImage = (void*)oOutCamImage;
+            this.tToolRect.dCenter = new double[2];
+            this.tOutClipToolRect.dCenter = new double[2];
+            this.dTrans = new double[3, 3];
+            VsStToolRect rect = VsStToolRect.From(tToolRect);
+            int num = Module1.vsCreateTransform(oInCamImage, yBilinear, &rect, oOutCamImage, (VsStTransform*)ptr);
+            this.InitInputs();
+            if (num != 0)
+            {
+                this.iResultFlags = (ResultFlags)(-1);
+            }
+        }
+
+        public unsafe int DoIt()
+        {
+            this.CopyInputs();
+            int result = Module1.vsTransform(this.ptTransform);
+            this.CopyOutputs((result == 0) ? 1 : 0);
+            return result;
+        }
+
+        private unsafe void InitInputs()
+        {
+            this.eInDisplayMode = (DisplayMode)this.ptTransform->eInDisplayMode;
+            this.eOutDisplayMode = (DisplayMode)this.ptTransform->eOutDisplayMode;
+            this.ptTransform->tToolRect.CopyTo(ref this.tToolRect);
+            this.ptTransform->tOutClipToolRect.CopyTo(ref this.tOutClipToolRect);
+            for (int i = 0; i < 9; i++)
+            {
+                this.dTrans[i / 3, i % 3] = this.ptTransform->dTrans[i];
+            }
+            this.yBilinear = this.ptTransform->yBilinear;
+            this.yWorldSpace = this.ptTransform->yWorldSpace;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyInputs()
+        {
+            this.ptTransform->eInDisplayMode = (int)this.eInDisplayMode;
+            this.ptTransform->eOutDisplayMode = (int)this.eOutDisplayMode;
+            this.ptTransform->tToolRect = VsStToolRect.From(this.tToolRect);
+            this.ptTransform->tOutClipToolRect = VsStToolRect.From(this.tOutClipToolRect);
+            for (int i = 0; i < 9; i++)
+            {
+                this.ptTransform->dTrans[i] = this.dTrans[i / 3, i % 3];
+            }
+            this.ptTransform->yBilinear = this.yBilinear;
+            this.ptTransform->yWorldSpace = this.yWorldSpace;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyOutputs(int yOk)
+        {
+            this.iResultFlags = (ResultFlags)this.ptTransform->iResultFlags;
+            GC.KeepAlive(this);
+        }
+
         public enum ResultFlags
         {
             TRANSFORM_INVALID_CAM_IMAGE = 1,
@@ -473,135 +535,319 @@ public struct VsPeakResolutions
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 736), NativeCppClass]
-internal struct VsStArcFitter
+internal unsafe struct VsStArcFitter
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public fixed double dNominalCenter[2];
+    public double dNominalRadius, dSearchRadiusRange, dSearchMinAngle, dSearchMaxAngle;
+    public int sFindWhat, sUseWhichEdges, lDesiredAlg, eDrawEdgePoints;
+    public int sGradDiffWidth, sBitPlane, sThresh, yBrightCircle;
+    public int sMaxEdgePoints, eDisplayMode, yDrawOnly, yDrawFittedArc;
+    public int sMaxIterations, iPad0;
+    public double dSigmaFilter, dMinFilterDist;
+    public double dFoundRadius;
+    public fixed double dFoundCenter[2];
+    public int sNumEdgesFound, sNumEdgesUsed;
+    public double dRMS;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 360), NativeCppClass]
-internal struct VsStArithmetic
+internal unsafe struct VsStArithmetic
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oInCamImageA, oInCamImageB, oOutCamImage;
+    public VsStToolRect tToolRectA;
+    public fixed double dCenterB[2];
+    public fixed double dOutCenter[2];
+    public int iInMSB_A, iInMSB_B, iOutMSB, iOutShift, eOperation, iLUTNum, eInDisplayMode, eOutDisplayMode;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 368), NativeCppClass]
-internal struct VsStAutoGainOffset
+internal unsafe struct VsStAutoGainOffset
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public VsStToolRect tToolRect;
+    public int iMaxInMSB, lAllowedLowSaturate, lAllowedHighSaturate;
+    public byte bAvoidLow, bAvoidHigh, bPad0, bPad1;
+    public int yApply, iPad0;
+    public double dGain, dOffset;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 4360), NativeCppClass]
-internal struct VsStBMorph
+internal unsafe struct VsStBMorph
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oInCamImage, oOutCamImage;
+    public VsStToolRect tToolRect;
+    public fixed double dOutCenter[2];
+    public int iInBitPlane, eOperation, iMapIndex, iOutBitPlane, yProtectBits, eInDisplayMode, eOutDisplayMode, iPad0;
+    public fixed byte ucMaps[8 * 512];
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 144), NativeCppClass]
-internal struct VsStBoxcar
+internal unsafe struct VsStBoxcar
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oInCamImage, oOutCamImage;
+    public VsStToolRect tToolRect;
+    public fixed double dOutCenter[2];
+    public int iKernelRadius, eInDisplayMode, eOutDisplayMode, iPad0;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 208), NativeCppClass]
-public struct VsStCTemplate
+public unsafe struct VsStCTemplate
 {
-    private long alignmentMember;
+    internal int iStructType;
+    internal uint iResultFlags;
+    internal long oCamImage;
+    internal VsStToolRect tToolRect;
+    internal VsStToolRect tPixelRect;
+    internal int iDepth, iBuiltDepth, y1D, iWidth, iHeight, iTemplateSizeInPixels;
+    internal byte* pbPixels;
+    internal fixed double dUserCenter[2];
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 448), NativeCppClass]
-internal struct VsStCamImageInfo
+internal unsafe struct VsStCamImageInfo
 {
-    private long alignmentMember;
+    public short sPhysCamNum, sPad;
+    public int yColorImage;
+    public double dTimeout;
+    public int yAsyncTriggered, iPad0;
+    public double dExposureTime, dGain, dOffset, dGainRed, dGainGreen, dGainBlue;
+    public int yBinX, yBinY;
+    public long obBuf, owBuf;
+    public int iBufWidth, iBufSpan, iBufHeight, yOriginLL;
+    public double dXPixelSize, dYPixelSize;
+    public fixed double dPixelToMM[9];
+    public fixed double dMMToPixel[9];
+    public double dRmsInMM, dRmsInPixels, dMaxErrorMM, dMaxErrorPixels, dTargetAngle;
+    public double dCoordXformOffsetX, dCoordXformOffsetY, dCoordXformAngle;
+    public VsStToolRect tDisplayRect;
+    public int yDisplayPixelUnits, yDisplayImageFitsWindow, yEnableCaptureAOI;
+    public VsStRect tCaptureAOI;
+    public int iHWTriggerEdgePolarity;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 1312), NativeCppClass]
-internal struct VsStClearGrip
+internal unsafe struct VsStClearGrip
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public byte* pbMask;
+    public int iMaskWidth, iMaskHeight;
+    public double dLowCenterY, dUpCenterY;
+    public double dAngle, dCenterX, dCenterY;
+    public int iEdgeThreshold, eDisplayMode, yShowBox, iFootPrintShow, iShowStage, iArea, iEdgeCount, iPad0;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 240), NativeCppClass]
-internal struct VsStConnectivityEnviron
+internal unsafe struct VsStConnectivityEnviron
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public int yFirstMoments, ySecondMoments, ySenseLineCount, yGrayscaleInput, yThreshold, yGPRLInput;
+    public short sBackground, sBitPlane, sEncoderPerLine, sPad0;
+    public int lWhiteToBlack, lBlackToWhite;
+    public VsStToolRect tToolRect;
+    public int lMinArea, lMaxArea, lMinHoleArea, eDisplayMode;
+    public int yDrawBoundingBox, yDrawCentroid, yDrawBestEllipse, yDrawBoundary, yDrawRadii;
+    public int yBlobDiscarded, iNumTopLevelBlobs, iNumTotalBlobs;
+    public int iMaxBlobs, iMaxActiveBlobs, iMaxRunLengths, iCurrentBlob;
+    public void* ptBlobs;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 1016), NativeCppClass]
-internal struct VsStConvolve
+internal unsafe struct VsStConvolve
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oInCamImage, oOutCamImage;
+    public VsStToolRect tToolRect;
+    public fixed double dOutCenter[2];
+    public int yPreDefinedKernel, vbFilterType, iKernelRadius, iKernelIndex;
+    public int iInMSB, yAbsoluteValue, iOutMSB, iOutShift;
+    public int eInDisplayMode, eOutDisplayMode;
+    public fixed int iKernelWidth[8];
+    public fixed int iKernelHeight[8];
+    public fixed long psKernel[8];
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 216), NativeCppClass]
-internal struct VsStCorrelate
+internal unsafe struct VsStCorrelate
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public VsStCTemplate* ptTemplate;
+    public VsStToolRect tToolRect;
+    public int iDepth, iMaxResultPoints, ySortResultPoints, eDisplayMode;
+    public int iNumResultPoints, iMaximumScores, iBuiltDepth, y1D;
+    public double dLoResMinScore, dHiResMinScore, dTimeout, dRecogTime;
+    public VsStCPoint* ptCPoint;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 92), NativeCppClass]
-internal struct VsStDSProperties
+internal unsafe struct VsStDSProperties
 {
-    private int alignmentMember;
+    public fixed sbyte PropertyName[64];
+    public int ySupported, lDefault, lCurrentValue, lMin, lMax, lDelta;
+    public int iReserved;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 188), NativeCppClass]
-internal struct VsStDSResolutions
+internal unsafe struct VsStDSResolutions
 {
-    private int alignmentMember;
+    public int iResolution, yUsable, iMinSizeX, iMinSizeY, iMaxSizeX, iMaxSizeY;
+    public int iGranularityX, iGranularityY, iMinFrameRate, iMaxFrameRate, iBitCount;
+    public fixed sbyte SubType[144];
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 304), NativeCppClass]
-internal struct VsStDisplayInfo
+internal unsafe struct VsStDisplayInfo
 {
-    private long alignmentMember;
+    public int yDeferred, eDisplayMode, yInvertDisplay, iPad0;
+    public double dDisplayGain, dDisplayOffset;
+    public int iBitPlane, iLowThreshold, iHighThreshold, iPad1;
+    public fixed byte ucCustomLUT[256];
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 296), NativeCppClass]
-internal struct VsStEdgeFilter
+internal unsafe struct VsStEdgeFilter
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oInCamImage, oOutCamImage;
+    public VsStToolRect tToolRect;
+    public fixed double dOutCenter[2];
+    public int eMethod, iInShift, iInMSB, yThreshold, iThreshold, iOutShift;
+    public int iOutBitPlane, yProtectBits, eInDisplayMode, eOutDisplayMode;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 336), NativeCppClass]
-internal struct VsStEdgeLocator
+internal unsafe struct VsStEdgeLocator
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public fixed double dStart[2];
+    public double dLength, dAngle;
+    public int sThresh, eDisplayMode, yPerspectiveAngle, iMaxEdges;
+    public int sFilterWidth, iNumEdges;
+    public double* pdEdgeCoords;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 466336), NativeCppClass]
-internal struct VsStEnvironInfo
+internal unsafe struct VsStEnvironInfo
 {
-    private long alignmentMember;
+    public int eAcquireHardware, eVDMDisplay;
+    public fixed int iDefaultImageSize[2];
+    public long oIM;
+    public int lMaxDynamicStackUsed, iNumImagesToToss;
+    public VsStIPortDevice iPortDevice0, iPortDevice1;
+    public int iNumDSCamsDetected, iPad0;
+    public fixed byte DirectShowCameras[8 * 4656];
+    public int iNumGenieCamsDetected, iPad1;
+    public fixed byte GenieCameras[8 * 56];
+    public int iNumUEyeCamsDetected, iNumPeakCamsDetected;
+    public int yDetachAttachGenieIfAcquireFailure, iReAttachGenieCount, iMaxLiveFrameRate;
+    public int iAcquiresQueued, iAcquiresDone, yDrawGraphics, yDisplayColorImages, eDisplayType;
+    public int iXWindowAlign, iYWindowAlign, iHOutputTiles, iVOutputTiles, yDynamic;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 952), NativeCppClass]
-public struct VsStFTemplate
+public unsafe struct VsStFTemplate
 {
-    private long alignmentMember;
+    internal int iStructType;
+    internal uint iResultFlags;
+    internal long oCamImage;
+    internal VsStToolRect tToolRect;
+    internal int iDepth, iPyramidType;
+    internal double dMinAngle, dMaxAngle;
+    internal fixed double dMinScale[2];
+    internal fixed double dMaxScale[2];
+    internal int yUniformScaling, iSpeed, iTemplateType, yMultiLayerBuildup;
+    internal double dLoResMinScore, dHiResMinScore;
+    internal int iAccuracy, iIgnoreValuesAbove, iIgnoreValuesBelow, iCorrelationType;
+    internal double dGainFactor;
+    internal int iOffsetValue, yAllowNegatives, yAllowPyramidTypeChange, yAllowCorrelationTypeChange;
+    internal int iMinimumPyramidDepth, iMaxResultPoints, yComputeTrueNgcScore, iPad0;
+    internal VsStToolRect tPixelRect;
+    internal int iWidth, iHeight;
+    internal byte* pbTemplate;
+    internal byte* pbMask;
+    internal int iNumResultPoints, iPad1;
+    internal VsStFPoint* ptFPoint;
+    internal fixed int iNPoints[3];
+    internal int iPad2;
+    internal int* piUsedPoints;
+    internal fixed double dPixelToMM[9];
+    internal double dTargetAngle;
+    internal int yCalibrated, yOriginLL;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 920), NativeCppClass]
-internal struct VsStFinder
+internal unsafe struct VsStFinder
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public VsStToolRect tToolRect;
+    public int yFirstTime, eDisplayMode, yDisplayCross, yDisplayTemplatePts;
+    public double dTimeout;
+    public int iPercentClipped, iMatchesToFind;
+    public double dRecogTime;
+    public int yRetrain, iNumTemplates, yAbort, yObsessing;
+    public fixed long ptTemplates[16];
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 240), NativeCppClass]
-internal struct VsStGMorph
+internal unsafe struct VsStGMorph
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oInCamImage, oOutCamImage;
+    public VsStToolRect tToolRect;
+    public fixed double dOutCenter[2];
+    public int iInMSB, eOperation, eInDisplayMode, eOutDisplayMode;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 256), NativeCppClass]
-internal struct VsStHistogram
+internal unsafe struct VsStHistogram
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public VsStToolRect tToolRect;
+    public int iInMSB, iNumBins;
+    public int* plData;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 544), NativeCppClass]
-internal struct VsStLineFitter
+internal unsafe struct VsStLineFitter
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public VsStToolRect tToolRect;
+    public int sUseWhichEdges, sMaxEdgePoints, lDesiredAlg, sGradDiffWidth;
+    public int sBitPlane, sThresh, eDisplayMode, yDrawOnly;
+    public int yDrawFittedLineOnly, sMaxIterations, sBiasFilter, eDrawEdgePoints;
+    public double dSigmaFilter, dMinFilterDist;
+    public int iMinPercentEdges, iPad0;
+    public double dAllowedAngularRange;
+    public fixed double dFoundCenter[2];
+    public double dFoundAngle, dRMS;
+    public int sNumEdgesFound, sNumEdgesUsed;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 92), NativeCppClass]
@@ -617,51 +863,115 @@ internal struct VsStPeakResolutions
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 2824), NativeCppClass]
-internal struct VsStPixCntRot
+internal unsafe struct VsStPixCntRot
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public int eMode, yCircular, iEdgeThreshold, yCountWhitePixels, yComputeMinPixelExactly, eDisplayMode;
+    public VsStToolRect tToolRect;
+    public int iShowStage, iMaskPixelCount, iBinaryCount, iEdgeCount, iMinPixelVal, iMaxPixelVal;
+    public fixed double dCentroid[2];
+    public double dPixelSum, dPixelSumSqr, dMean, dStdDev;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 216), NativeCppClass]
-internal struct VsStPixelCounter
+internal unsafe struct VsStPixelCounter
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public int eMode, yCountWhitePixels, iBitPlane, eDisplayMode;
+    public VsStToolRect tToolRect;
+    public int iPixelCount, iMinPixelVal, iMaxPixelVal, iPad0;
+    public double dArea, dPixelSum, dPixelSumSqr, dMean, dStdDev;
+    public fixed double dCentroid[2];
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 232), NativeCppClass]
-internal struct VsStProjection
+internal unsafe struct VsStProjection
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oCamImage;
+    public VsStToolRect tToolRect;
+    public int iShift, eDisplayMode, yDrawData, yDrawRectangle;
+    public int yPositiveImage, iNumXData, iNumYData;
+    public short wXLevel, wYLevel;
+    public ushort* pwXProjData;
+    public ushort* pwYProjData;
+    public double dXProjMean, dYProjMean;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 16), NativeCppClass]
-internal struct VsStRect
+internal unsafe struct VsStRect
 {
-    private int alignmentMember;
+    public int lXMin, lYMin, lXMax, lYMax;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 10912), NativeCppClass]
-internal struct VsStSelfInspectRegion
+internal unsafe struct VsStSelfInspectRegion
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oInCamImage, oOutCamImage;
+    public int yEdgeProcessing, iEdgeThreshold, iBlackToWhite, iWhiteToBlack, iNumErosions, iShowStage;
+    public int iNumElements, iDefectPixels;
+    public fixed byte tElements[64 * 48];
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 224), NativeCppClass]
-internal struct VsStThreshold
+internal unsafe struct VsStThreshold
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oInCamImage, oOutCamImage;
+    public int iMaxInMSB, iMaxOutBitPlane;
+    public VsStToolRect tToolRect;
+    public fixed double dOutCenter[2];
+    public int iInMSB, yProtectBits, iOutBitPlane, lBlackToWhite, lWhiteToBlack, eInDisplayMode, eOutDisplayMode, iPad0;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 40), NativeCppClass]
-internal struct VsStToolRect
+internal unsafe struct VsStToolRect
 {
-    private double alignmentMember;
+    public fixed double dCenter[2];
+    public double dAngle;
+    public double dWidth;
+    public double dHeight;
+
+    internal static VsStToolRect From(ObmeRel.vbVsToolRect r)
+    {
+        VsStToolRect t = default(VsStToolRect);
+        t.dCenter[0] = r.dCenter[0];
+        t.dCenter[1] = r.dCenter[1];
+        t.dAngle = r.dAngle;
+        t.dWidth = r.dWidth;
+        t.dHeight = r.dHeight;
+        return t;
+    }
+
+    internal void CopyTo(ref ObmeRel.vbVsToolRect r)
+    {
+        r.dCenter[0] = this.dCenter[0];
+        r.dCenter[1] = this.dCenter[1];
+        r.dAngle = this.dAngle;
+        r.dWidth = this.dWidth;
+        r.dHeight = this.dHeight;
+    }
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 256), NativeCppClass]
-internal struct VsStTransform
+internal unsafe struct VsStTransform
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oInCamImage, oOutCamImage;
+    public int eInDisplayMode, eOutDisplayMode;
+    public VsStToolRect tToolRect;
+    public VsStToolRect tOutClipToolRect;
+    public fixed double dTrans[9];
+    public int yBilinear, yWorldSpace;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 92), NativeCppClass]
@@ -677,9 +987,23 @@ internal struct VsStUEyeResolutions
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 288), NativeCppClass]
-internal struct VsStructCamImage
+internal unsafe struct VsStructCamImage
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public void* ptEnv;
+    public VsStructCamImage* ptParent;
+    public byte* pbBuf;
+    public byte* pbOverlay;
+    public VsStructCamImage* ptRed, ptGreen, ptBlue;
+    public VsStructCamImage* ptColorImage;
+    public int iWidth, iHeight, iSpan, yColorImage;
+    public int iBufType, iPixelSize, iChanges, yLive;
+    public int iAcqNum, iLastAcqNum;
+    public void* ptState;
+    public fixed double dPixelToMM[9];
+    public fixed double dMMToPixel[9];
+    public fixed double dCoordXform[3];
 }
 
 public struct VsUEyeAOI
@@ -763,9 +1087,17 @@ internal struct _RTL_CRITICAL_SECTION
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 184), NativeCppClass]
-internal struct _VsStCopy
+internal unsafe struct _VsStCopy
 {
-    private long alignmentMember;
+    public int iStructType;
+    public uint iResultFlags;
+    public long oInCamImage, oOutCamImage;
+    public int yWorldSpace, iPad0;
+    public VsStToolRect tToolRect;
+    public fixed double dOutCenter[2];
+    public int iInMSB, iOutMSB, iBitDepth, yProtection;
+    public double dXZoom, dYZoom;
+    public int yPyramid, yMirrorH, yMirrorV, eInDisplayMode, eOutDisplayMode, iPad1;
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 40), NativeCppClass]
@@ -778,4 +1110,55 @@ internal struct _VsStructFileIOControl
 internal struct __s_GUID
 {
     private int alignmentMember;
+}
+
+[StructLayout(LayoutKind.Sequential)]
+internal unsafe struct VsStIPortDevice
+{
+    public int iIPort2Connected, iIPort6Connected;
+    public fixed sbyte MACname[32];
+    public fixed sbyte IPname[32];
+}
+
+[StructLayout(LayoutKind.Sequential)]
+internal unsafe struct VsStDSCamera
+{
+    public fixed sbyte DeviceName[128];
+    public int iNumResolutions, iVirtualCamNum;
+    public fixed byte tResolutions[16 * 188];
+    public int iSelectedResolution, iNumProperties;
+    public fixed byte tProperties[16 * 92];
+    public int iWidth, iHeight, iFrameRate, yStreaming, yColorCamera, yReverseOrder, yEnabled, iPad;
+}
+
+[StructLayout(LayoutKind.Sequential)]
+internal unsafe struct VsStGenieCamera
+{
+    public fixed sbyte MACname[32];
+    public int iVirtualCamNum, iWidth, iHeight, yColorCamera, yEnabled, iPad;
+}
+
+[StructLayout(LayoutKind.Sequential)]
+internal unsafe struct VsStCPoint
+{
+    public fixed double dLoc[2];
+    public double dScore, dImageGain, dImageOffset;
+}
+
+[StructLayout(LayoutKind.Sequential)]
+internal unsafe struct VsStFPoint
+{
+    public fixed double dLoc[2];
+    public double dOrientation;
+    public fixed double dScale[2];
+    public double dScore, dNgcScore, dImageGain, dImageOffset;
+}
+
+[StructLayout(LayoutKind.Sequential)]
+internal unsafe struct VsStInspectElement
+{
+    public int iKind, iPad0;
+    public fixed double dCenter[2];
+    public double dAngleOrRadius;
+    public double dMinAngle, dMaxAngle;
 }

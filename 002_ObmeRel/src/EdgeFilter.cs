@@ -16,6 +16,8 @@ namespace ObmeRel
 
 		public double[] dOutCenter;
 
+		public Method eMethod;
+
 		public int iInShift;
 
 		public int iInMSB;
@@ -35,6 +37,73 @@ namespace ObmeRel
 		public DisplayMode eOutDisplayMode;
 
 		public ResultFlags iResultFlags;
+
+		public unsafe EdgeFilter(long oInCamImage, int iInMSB, vbVsToolRect tToolRect, Method eMethod, int yThreshold, long oOutCamImage, int iOutBitPlane, int yProtectBits)
+		{
+			IntPtr intPtr = (IntPtr)Module1.malloc(296uL);
+			ptEdgeFilter = (VsStEdgeFilter*)(void*)intPtr;
+			_oInCamImage = (void*)oInCamImage;
+			_oOutCamImage = (void*)oOutCamImage;
+			this.tToolRect.dCenter = new double[2];
+			dOutCenter = new double[2];
+			VsStToolRect rect = VsStToolRect.From(tToolRect);
+			int result = Module1.vsCreateEdgeFilter(oInCamImage, iInMSB, &rect, (int)eMethod, yThreshold, oOutCamImage, iOutBitPlane, yProtectBits, ptEdgeFilter);
+			InitInputs();
+			if (result != 0)
+			{
+				iResultFlags = (ResultFlags)(-1);
+			}
+		}
+
+		public unsafe int DoIt()
+		{
+			CopyInputs();
+			int result = Module1.vsEdgeFilter(ptEdgeFilter);
+			CopyOutputs((result == 0) ? 1 : 0);
+			return result;
+		}
+
+		private unsafe void InitInputs()
+		{
+			ptEdgeFilter->tToolRect.CopyTo(ref tToolRect);
+			dOutCenter[0] = ptEdgeFilter->dOutCenter[0];
+			dOutCenter[1] = ptEdgeFilter->dOutCenter[1];
+			eMethod = (Method)ptEdgeFilter->eMethod;
+			iInShift = ptEdgeFilter->iInShift;
+			iInMSB = ptEdgeFilter->iInMSB;
+			yThreshold = ptEdgeFilter->yThreshold;
+			iThreshold = ptEdgeFilter->iThreshold;
+			iOutShift = ptEdgeFilter->iOutShift;
+			iOutBitPlane = ptEdgeFilter->iOutBitPlane;
+			yProtectBits = ptEdgeFilter->yProtectBits;
+			eInDisplayMode = (DisplayMode)ptEdgeFilter->eInDisplayMode;
+			eOutDisplayMode = (DisplayMode)ptEdgeFilter->eOutDisplayMode;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyInputs()
+		{
+			ptEdgeFilter->tToolRect = VsStToolRect.From(tToolRect);
+			ptEdgeFilter->dOutCenter[0] = dOutCenter[0];
+			ptEdgeFilter->dOutCenter[1] = dOutCenter[1];
+			ptEdgeFilter->eMethod = (int)eMethod;
+			ptEdgeFilter->iInShift = iInShift;
+			ptEdgeFilter->iInMSB = iInMSB;
+			ptEdgeFilter->yThreshold = yThreshold;
+			ptEdgeFilter->iThreshold = iThreshold;
+			ptEdgeFilter->iOutShift = iOutShift;
+			ptEdgeFilter->iOutBitPlane = iOutBitPlane;
+			ptEdgeFilter->yProtectBits = yProtectBits;
+			ptEdgeFilter->eInDisplayMode = (int)eInDisplayMode;
+			ptEdgeFilter->eOutDisplayMode = (int)eOutDisplayMode;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyOutputs(int yOk)
+		{
+			iResultFlags = (ResultFlags)ptEdgeFilter->iResultFlags;
+			GC.KeepAlive(this);
+		}
 
 		public unsafe void ErrorPrint()
 		{

@@ -1,6 +1,7 @@
 using System;
 using System.Runtime.ExceptionServices;
 using System.Runtime.InteropServices;
+using System.Threading;
 
 namespace ObmeRel
 {
@@ -46,6 +47,123 @@ namespace ObmeRel
 			ptFinder = (VsStFinder*)(void*)Module1.malloc(920uL);
 			tToolRect.dCenter = new double[2];
 			Plan(oCamImage, vbToolRect, iNumTemplates, ref ptFTemplates, 20.0);
+		}
+
+		private unsafe int Plan(long oCamImage, vbVsToolRect vbToolRect, int iNumTemplates, ref FTemplate[] ptFTemplates, double dTimeOut)
+		{
+			_oCamImage = (void*)oCamImage;
+			VsStToolRect rect = VsStToolRect.From(vbToolRect);
+			VsStFTemplate*[] templates = TemplatePointers(iNumTemplates, ptFTemplates);
+			int result;
+			fixed (VsStFTemplate** pptTemplates = templates)
+			{
+				result = Module1.vsPlanFinder(oCamImage, &rect, iNumTemplates, pptTemplates, dTimeOut, ptFinder);
+			}
+			iPlanned = (result == 0) ? 1 : 0;
+			InitInputs();
+			CopyOutputs(iPlanned);
+			GC.KeepAlive(this);
+			return result;
+		}
+
+		public unsafe int Find(int iNumTemplates, FTemplate[] ptFTemplates)
+		{
+			CopyInputs();
+			VsStFTemplate*[] templates = TemplatePointers(iNumTemplates, ptFTemplates);
+			int result;
+			fixed (VsStFTemplate** pptTemplates = templates)
+			{
+				result = Module1.vsFind(ptFinder, iNumTemplates, pptTemplates);
+			}
+			int yOk;
+			if (result >= 0)
+			{
+				yOk = 1;
+			}
+			else
+			{
+				yOk = 0;
+			}
+			CopyOutputs(yOk);
+			for (int i = 0; i < iNumTemplates && ptFTemplates != null && i < ptFTemplates.Length; i++)
+			{
+				if (ptFTemplates[i] != null)
+				{
+					ptFTemplates[i].CopyOutputs_priv(yOk);
+				}
+			}
+			GC.KeepAlive(this);
+			GC.KeepAlive(ptFTemplates);
+			return result;
+		}
+
+		public unsafe bool Obsessing()
+		{
+			bool result = Volatile.Read(ref ptFinder->yObsessing) != 0;
+			GC.KeepAlive(this);
+			return result;
+		}
+
+		public unsafe void Abort()
+		{
+			Volatile.Write(ref ptFinder->yAbort, (Volatile.Read(ref ptFinder->yObsessing) != 0) ? 1 : 0);
+			GC.KeepAlive(this);
+		}
+
+		private unsafe VsStFTemplate*[] TemplatePointers(int iNumTemplates, FTemplate[] ptFTemplates)
+		{
+			VsStFTemplate*[] templates = new VsStFTemplate*[Math.Max(iNumTemplates, 1)];
+			for (int i = 0; i < iNumTemplates && ptFTemplates != null && i < ptFTemplates.Length; i++)
+			{
+				if (ptFTemplates[i] != null)
+				{
+					ptFTemplates[i].CopyInputs_priv();
+					templates[i] = ptFTemplates[i].ptFTemplate_priv;
+				}
+			}
+			return templates;
+		}
+
+		private unsafe void InitInputs()
+		{
+			VsStFinder* pt = ptFinder;
+			pt->tToolRect.CopyTo(ref tToolRect);
+			yFirstTime = pt->yFirstTime;
+			eDisplayMode = (DisplayMode)pt->eDisplayMode;
+			yDisplayCross = pt->yDisplayCross;
+			yDisplayTemplatePts = pt->yDisplayTemplatePts;
+			dTimeout = pt->dTimeout;
+			iMatchesToFind = pt->iMatchesToFind;
+			yRetrain = pt->yRetrain;
+			iResultFlags = (ResultFlags)pt->iResultFlags;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyInputs()
+		{
+			VsStFinder* pt = ptFinder;
+			pt->tToolRect = VsStToolRect.From(tToolRect);
+			pt->yFirstTime = yFirstTime;
+			pt->eDisplayMode = (int)eDisplayMode;
+			pt->yDisplayCross = yDisplayCross;
+			pt->yDisplayTemplatePts = yDisplayTemplatePts;
+			pt->dTimeout = dTimeout;
+			pt->iMatchesToFind = iMatchesToFind;
+			pt->yRetrain = yRetrain;
+			GC.KeepAlive(this);
+		}
+
+		private unsafe void CopyOutputs(int yOk)
+		{
+			VsStFinder* pt = ptFinder;
+			iResultFlags = (ResultFlags)pt->iResultFlags;
+			iPercentClipped = pt->iPercentClipped;
+			if (yOk != 0)
+			{
+				yFirstTime = pt->yFirstTime;
+				dRecogTime = pt->dRecogTime;
+			}
+			GC.KeepAlive(this);
 		}
 
 		public unsafe void ErrorPrint()

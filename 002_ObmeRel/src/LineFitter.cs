@@ -39,7 +39,8 @@ namespace ObmeRel
             FITLINE_NEAREST_NOMINAL,
             FITLINE_NEAREST_LIGHT,
             FITLINE_MAX_GRADIENTS,
-            FITLINE_MAX_CONCENTRATION
+            FITLINE_MAX_CONCENTRATION,
+            BlackToWhite = 5
         }
 
         public enum BiasFilter
@@ -53,7 +54,8 @@ namespace ObmeRel
         {
             DRAW_NO_EDGE_POINTS,
             DRAW_USED_EDGE_POINTS,
-            DRAW_ALL_EDGE_POINTS
+            DRAW_ALL_EDGE_POINTS,
+            Diamonds = 3
         }
 
         private unsafe VsStLineFitter* ptFitLine;
@@ -111,6 +113,69 @@ namespace ObmeRel
             int res = (result == 0) ? 1 : 0;
             this.CopyOutputs(res);
             return result;
+        }
+
+        private unsafe void InitInputs()
+        {
+            VsStLineFitter* pt = this.ptFitLine;
+            pt->tToolRect.CopyTo(ref this.tToolRect);
+            this.sUseWhichEdges = (UseWhichEdges)pt->sUseWhichEdges;
+            this.sMaxEdgePoints = (short)pt->sMaxEdgePoints;
+            this.lDesiredAlg = pt->lDesiredAlg;
+            this.sGradDiffWidth = (short)pt->sGradDiffWidth;
+            this.sBitPlane = (short)pt->sBitPlane;
+            this.sThresh = (short)pt->sThresh;
+            this.eDisplayMode = (DisplayMode)pt->eDisplayMode;
+            this.yDrawOnly = pt->yDrawOnly;
+            this.yDrawFittedLineOnly = pt->yDrawFittedLineOnly;
+            this.sMaxIterations = (short)pt->sMaxIterations;
+            this.sBiasFilter = (BiasFilter)pt->sBiasFilter;
+            this.eDrawEdgePoints = (DrawEdgePoints)pt->eDrawEdgePoints;
+            this.dSigmaFilter = pt->dSigmaFilter;
+            this.dMinFilterDist = pt->dMinFilterDist;
+            this.iMinPercentEdges = pt->iMinPercentEdges;
+            this.dAllowedAngularRange = pt->dAllowedAngularRange;
+            this.iResultFlags = (ResultFlags)pt->iResultFlags;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyInputs()
+        {
+            VsStLineFitter* pt = this.ptFitLine;
+            pt->tToolRect = VsStToolRect.From(this.tToolRect);
+            pt->sUseWhichEdges = (int)this.sUseWhichEdges;
+            pt->sMaxEdgePoints = this.sMaxEdgePoints;
+            pt->lDesiredAlg = this.lDesiredAlg;
+            pt->sGradDiffWidth = this.sGradDiffWidth;
+            pt->sBitPlane = this.sBitPlane;
+            pt->sThresh = this.sThresh;
+            pt->eDisplayMode = (int)this.eDisplayMode;
+            pt->yDrawOnly = this.yDrawOnly;
+            pt->yDrawFittedLineOnly = this.yDrawFittedLineOnly;
+            pt->sMaxIterations = this.sMaxIterations;
+            pt->sBiasFilter = (int)this.sBiasFilter;
+            pt->eDrawEdgePoints = (int)this.eDrawEdgePoints;
+            pt->dSigmaFilter = this.dSigmaFilter;
+            pt->dMinFilterDist = this.dMinFilterDist;
+            pt->iMinPercentEdges = this.iMinPercentEdges;
+            pt->dAllowedAngularRange = this.dAllowedAngularRange;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyOutputs(int yOk)
+        {
+            VsStLineFitter* pt = this.ptFitLine;
+            this.iResultFlags = (ResultFlags)pt->iResultFlags;
+            if (yOk != 0)
+            {
+                this.dFoundCenter[0] = pt->dFoundCenter[0];
+                this.dFoundCenter[1] = pt->dFoundCenter[1];
+                this.dFoundAngle = pt->dFoundAngle;
+                this.dRMS = pt->dRMS;
+                this.sNumEdgesFound = (short)pt->sNumEdgesFound;
+                this.sNumEdgesUsed = (short)pt->sNumEdgesUsed;
+            }
+            GC.KeepAlive(this);
         }
 
         public unsafe void ErrorPrint()

@@ -18,6 +18,12 @@ public class AutoGainOffset : IDisposable
   private unsafe extern static void free            ( void* memblock );     // CRT Call to free
   [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
   private unsafe extern static void vsDispose         ( VsStAutoGainOffset* ptStruct ); // Native Call to vsDispose       on VsStAutoGainOffset struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsCreateAutoGainOffset ( long oCamImage, VsStToolRect* ptToolRect, int iMaxInMSB, int lAllowedLowSaturate, int lAllowedHighSaturate, int yApply, VsStAutoGainOffset* ptStruct ); // Native Call to vsCreateAutoGainOffset
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsAutoGainOffset  ( VsStAutoGainOffset* ptStruct ); // Native Call to vsAutoGainOffset on VsStAutoGainOffset struct
+  [ DllImport ( "ucrtbase.dll"   , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static void* malloc          ( ulong size );          // CRT Call to malloc
 
   unsafe VsStAutoGainOffset* ptAutoGainOffset;
   unsafe void* _oCamImage;
@@ -46,6 +52,62 @@ public class AutoGainOffset : IDisposable
     OK                                    = 0
   };
   public ResultFlags iResultFlags;
+
+  public unsafe AutoGainOffset ( long oCamImage, vbVsToolRect tToolRect, int iMaxInMSB, int lAllowedLowSaturate, int lAllowedHighSaturate, int yApply )
+  {
+    ptAutoGainOffset = (VsStAutoGainOffset*) malloc ( 368 );
+    _oCamImage = (void*) oCamImage;
+    this.tToolRect.dCenter = new double[2];
+    VsStToolRect rect = VsStToolRect.From ( tToolRect );
+    int rc = vsCreateAutoGainOffset ( oCamImage, &rect, iMaxInMSB, lAllowedLowSaturate, lAllowedHighSaturate, yApply, ptAutoGainOffset );
+    InitInputs();
+    if ( rc != 0 )
+      iResultFlags = (ResultFlags)(-1);
+  }
+
+  public unsafe int DoIt()
+  {
+    CopyInputs();
+    int rc = vsAutoGainOffset ( ptAutoGainOffset );
+    int zero = ( rc == 0 ) ?  1  :  0 ;
+    CopyOutputs ( zero );
+    return rc;
+  }
+
+  unsafe void InitInputs()
+  {
+    ptAutoGainOffset->tToolRect.CopyTo ( ref tToolRect );
+    iMaxInMSB            = ptAutoGainOffset->iMaxInMSB;
+    lAllowedLowSaturate  = ptAutoGainOffset->lAllowedLowSaturate;
+    lAllowedHighSaturate = ptAutoGainOffset->lAllowedHighSaturate;
+    bAvoidLow            = ptAutoGainOffset->bAvoidLow;
+    bAvoidHigh           = ptAutoGainOffset->bAvoidHigh;
+    yApply               = ptAutoGainOffset->yApply;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyInputs()
+  {
+    ptAutoGainOffset->tToolRect            = VsStToolRect.From ( tToolRect );
+    ptAutoGainOffset->iMaxInMSB            = iMaxInMSB;
+    ptAutoGainOffset->lAllowedLowSaturate  = lAllowedLowSaturate;
+    ptAutoGainOffset->lAllowedHighSaturate = lAllowedHighSaturate;
+    ptAutoGainOffset->bAvoidLow            = bAvoidLow;
+    ptAutoGainOffset->bAvoidHigh           = bAvoidHigh;
+    ptAutoGainOffset->yApply               = yApply;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyOutputs ( int yOk )
+  {
+    iResultFlags = (ResultFlags) ptAutoGainOffset->iResultFlags;
+    if ( yOk != 0 )
+    {
+      dGain   = ptAutoGainOffset->dGain;
+      dOffset = ptAutoGainOffset->dOffset;
+    }
+    GC.KeepAlive(this);
+  }
 
   public unsafe void ErrorPrint() {
     vsErrorPrint ( ptAutoGainOffset ); // Printing Error Message into stderr
@@ -92,6 +154,14 @@ public class BMorph : IDisposable
   private unsafe extern static void free            ( void* memblock );     // CRT Call to free
   [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
   private unsafe extern static void vsDispose         ( VsStBMorph* ptStruct ); // Native Call to vsDispose       on VsStBMorph struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsCreateBMorph    ( long oInCamImage, int iInBitPlane, VsStToolRect* ptToolRect, int eOperation, long oOutCamImage, int iOutBitPlane, int yProtectBits, VsStBMorph* ptStruct ); // Native Call to vsCreateBMorph
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsBMorph          ( VsStBMorph* ptStruct ); // Native Call to vsBMorph        on VsStBMorph struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsDefineBMorph    ( VsStBMorph* ptStruct, int iMapIndex, byte* pbMap ); // Native Call to vsDefineBMorph on VsStBMorph struct
+  [ DllImport ( "ucrtbase.dll"   , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static void* malloc          ( ulong size );          // CRT Call to malloc
 
   unsafe VsStBMorph* ptBMorph;
   unsafe void* _oInCamImage;
@@ -105,7 +175,8 @@ public class BMorph : IDisposable
     BMORPH_ERODE  = 0,
     BMORPH_DILATE = 1,
     BMORPH_BOUNDARY = 2,
-    BMORPH_USER     = 3
+    BMORPH_USER     = 3,
+    Close           = 4   // dilate, then erode
   };
   public Operation eOperation;
   public int iMapIndex;
@@ -132,6 +203,76 @@ public class BMorph : IDisposable
     OK                        = 0
   };
   public ResultFlags iResultFlags;
+
+  public unsafe BMorph ( long oInCamImage, int iInBitPlane, vbVsToolRect tToolRect, Operation eOperation, long oOutCamImage, int iOutBitPlane, int yProtectBits )
+  {
+    ptBMorph = (VsStBMorph*) malloc ( 4360 );
+    _oInCamImage = (void*) oInCamImage;
+    _oOutCamImage = (void*) oOutCamImage;
+    this.tToolRect.dCenter = new double[2];
+    VsStToolRect rect = VsStToolRect.From ( tToolRect );
+    int rc = vsCreateBMorph ( oInCamImage, iInBitPlane, &rect, (int) eOperation, oOutCamImage, iOutBitPlane, yProtectBits, ptBMorph );
+    InitInputs();
+    if ( rc != 0 )
+      iResultFlags = (ResultFlags)(-1);
+  }
+
+  public unsafe int DoIt()
+  {
+    CopyInputs();
+    int rc = vsBMorph ( ptBMorph );
+    int zero = ( rc == 0 ) ?  1  :  0 ;
+    CopyOutputs ( zero );
+    return rc;
+  }
+
+  public unsafe int DefineBMorph ( int iMapIndex, byte[] map )
+  {
+    int rc;
+    fixed ( byte* pMap = map )
+      rc = vsDefineBMorph ( ptBMorph, iMapIndex, ( map != null && map.Length >= 512 ) ? pMap : null );
+    if ( rc == 0 )
+      this.iMapIndex = iMapIndex;
+    iResultFlags = (ResultFlags) ptBMorph->iResultFlags;
+    GC.KeepAlive(this);
+    return rc;
+  }
+
+  unsafe void InitInputs()
+  {
+    ptBMorph->tToolRect.CopyTo ( ref tToolRect );
+    dOutCenter[0]   = ptBMorph->dOutCenter[0];
+    dOutCenter[1]   = ptBMorph->dOutCenter[1];
+    iInBitPlane     = ptBMorph->iInBitPlane;
+    eOperation      = (Operation) ptBMorph->eOperation;
+    iMapIndex       = ptBMorph->iMapIndex;
+    iOutBitPlane    = ptBMorph->iOutBitPlane;
+    yProtectBits    = ptBMorph->yProtectBits;
+    eInDisplayMode  = (DisplayMode) ptBMorph->eInDisplayMode;
+    eOutDisplayMode = (DisplayMode) ptBMorph->eOutDisplayMode;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyInputs()
+  {
+    ptBMorph->tToolRect       = VsStToolRect.From ( tToolRect );
+    ptBMorph->dOutCenter[0]   = dOutCenter[0];
+    ptBMorph->dOutCenter[1]   = dOutCenter[1];
+    ptBMorph->iInBitPlane     = iInBitPlane;
+    ptBMorph->eOperation      = (int) eOperation;
+    ptBMorph->iMapIndex       = iMapIndex;
+    ptBMorph->iOutBitPlane    = iOutBitPlane;
+    ptBMorph->yProtectBits    = yProtectBits;
+    ptBMorph->eInDisplayMode  = (int) eInDisplayMode;
+    ptBMorph->eOutDisplayMode = (int) eOutDisplayMode;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyOutputs ( int yOk )
+  {
+    iResultFlags = (ResultFlags) ptBMorph->iResultFlags;
+    GC.KeepAlive(this);
+  }
 
   public unsafe void ErrorPrint() {
     vsErrorPrint ( ptBMorph ); // Printing Error Message into stderr
@@ -178,6 +319,12 @@ public class Boxcar : IDisposable
   private unsafe extern static void free            ( void* memblock );     // CRT Call to free
   [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
   private unsafe extern static void vsDispose         ( VsStBoxcar* ptStruct ); // Native Call to vsDispose       on VsStBoxcar struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsCreateBoxcar    ( long oInCamImage, VsStToolRect* ptToolRect, long oOutCamImage, VsStBoxcar* ptStruct ); // Native Call to vsCreateBoxcar
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsBoxcar          ( VsStBoxcar* ptStruct ); // Native Call to vsBoxcar        on VsStBoxcar struct
+  [ DllImport ( "ucrtbase.dll"   , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static void* malloc          ( ulong size );          // CRT Call to malloc
 
   unsafe VsStBoxcar* ptBoxcar;
   unsafe void* _oInCamImage;
@@ -201,6 +348,56 @@ public class Boxcar : IDisposable
     OK                        = 0
   };
   public ResultFlags iResultFlags;
+
+  public unsafe Boxcar ( long oInCamImage, vbVsToolRect tToolRect, long oOutCamImage )
+  {
+    ptBoxcar = (VsStBoxcar*) malloc ( 144 );
+    _oInCamImage = (void*) oInCamImage;
+    _oOutCamImage = (void*) oOutCamImage;
+    this.tToolRect.dCenter = new double[2];
+    VsStToolRect rect = VsStToolRect.From ( tToolRect );
+    int rc = vsCreateBoxcar ( oInCamImage, &rect, oOutCamImage, ptBoxcar );
+    InitInputs();
+    if ( rc != 0 )
+      iResultFlags = (ResultFlags)(-1);
+  }
+
+  public unsafe int DoIt()
+  {
+    CopyInputs();
+    int rc = vsBoxcar ( ptBoxcar );
+    int zero = ( rc == 0 ) ?  1  :  0 ;
+    CopyOutputs ( zero );
+    return rc;
+  }
+
+  unsafe void InitInputs()
+  {
+    ptBoxcar->tToolRect.CopyTo ( ref tToolRect );
+    dOutCenter[0]   = ptBoxcar->dOutCenter[0];
+    dOutCenter[1]   = ptBoxcar->dOutCenter[1];
+    iKernelRadius   = ptBoxcar->iKernelRadius;
+    eInDisplayMode  = (DisplayMode) ptBoxcar->eInDisplayMode;
+    eOutDisplayMode = (DisplayMode) ptBoxcar->eOutDisplayMode;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyInputs()
+  {
+    ptBoxcar->tToolRect       = VsStToolRect.From ( tToolRect );
+    ptBoxcar->dOutCenter[0]   = dOutCenter[0];
+    ptBoxcar->dOutCenter[1]   = dOutCenter[1];
+    ptBoxcar->iKernelRadius   = iKernelRadius;
+    ptBoxcar->eInDisplayMode  = (int) eInDisplayMode;
+    ptBoxcar->eOutDisplayMode = (int) eOutDisplayMode;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyOutputs ( int yOk )
+  {
+    iResultFlags = (ResultFlags) ptBoxcar->iResultFlags;
+    GC.KeepAlive(this);
+  }
 
   public unsafe void ErrorPrint() {
     vsErrorPrint ( ptBoxcar ); // Printing Error Message into stderr
@@ -249,6 +446,10 @@ public partial class ClearGrip : IDisposable
   private unsafe extern static void vsDispose         ( VsStClearGrip* ptStruct ); // Native Call to vsDispose       on VsStClearGrip struct
   [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
   private unsafe extern static int  vsClearGrip       ( VsStClearGrip* ptStruct );  // Native Call to vsClearGrip     on VsStClearGrip struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsCreateClearGrip ( long oCamImage, byte* pbMask, int iMaskLen, double dLowCenterY, double dUpCenterY, VsStClearGrip* ptStruct ); // Native Call to vsCreateClearGrip
+  [ DllImport ( "ucrtbase.dll"   , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static void* malloc          ( ulong size );          // CRT Call to malloc
 
   unsafe VsStClearGrip* ptClearGrip;
   unsafe void* _oCamImage;
@@ -285,6 +486,55 @@ public partial class ClearGrip : IDisposable
     OK                        = 0
   };
   public ResultFlags iResultFlags;
+  public unsafe ClearGrip ( long oCamImage, byte[] mask, double dLowCenterY, double dUpCenterY )
+  {
+    ptClearGrip = (VsStClearGrip*) malloc ( 1312 );
+    _oCamImage = (void*) oCamImage;
+    int rc;
+    fixed ( byte* pMask = mask )
+      rc = vsCreateClearGrip ( oCamImage, pMask, mask == null ? 0 : mask.Length, dLowCenterY, dUpCenterY, ptClearGrip );
+    InitInputs();
+    if ( rc != 0 )
+      iResultFlags = (ResultFlags)(-1);
+  }
+
+  unsafe void InitInputs()
+  {
+    dAngle         = ptClearGrip->dAngle;
+    dCenterX       = ptClearGrip->dCenterX;
+    dCenterY       = ptClearGrip->dCenterY;
+    iEdgeThreshold = ptClearGrip->iEdgeThreshold;
+    eDisplayMode   = (DisplayMode) ptClearGrip->eDisplayMode;
+    yShowBox       = ptClearGrip->yShowBox;
+    iFootPrintShow = ptClearGrip->iFootPrintShow;
+    iShowStage     = (ShowOptions) ptClearGrip->iShowStage;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyInputs()
+  {
+    ptClearGrip->dAngle         = dAngle;
+    ptClearGrip->dCenterX       = dCenterX;
+    ptClearGrip->dCenterY       = dCenterY;
+    ptClearGrip->iEdgeThreshold = iEdgeThreshold;
+    ptClearGrip->eDisplayMode   = (int) eDisplayMode;
+    ptClearGrip->yShowBox       = yShowBox;
+    ptClearGrip->iFootPrintShow = iFootPrintShow;
+    ptClearGrip->iShowStage     = (int) iShowStage;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyOutputs ( int yOk )
+  {
+    iResultFlags = (ResultFlags) ptClearGrip->iResultFlags;
+    if ( yOk != 0 )
+    {
+      iArea      = ptClearGrip->iArea;
+      iEdgeCount = ptClearGrip->iEdgeCount;
+    }
+    GC.KeepAlive(this);
+  }
+
   public unsafe int DoIt()
   {
     CopyInputs();
@@ -347,6 +597,16 @@ public class Connectivity : IDisposable
   private unsafe extern static void free            ( void* memblock );     // CRT Call to free
   [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
   private unsafe extern static void vsDispose         ( VsStConnectivityEnviron* ptStruct ); // Native Call to vsDispose       on VsStConnectivityEnviron struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsCreateConnectivity ( long oCamImage, VsStToolRect* ptToolRect, int lMinArea, int iMaxBlobs, int iMaxActiveBlobs, int iMaxRunLengths, VsStConnectivityEnviron* ptStruct ); // Native Call to vsCreateConnectivity
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsConnectivity    ( VsStConnectivityEnviron* ptStruct ); // Native Call to vsConnectivity  on VsStConnectivityEnviron struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsGetConnectivityBlobImageBorder ( VsStConnectivityEnviron* ptEnv, int eSide, byte* pbData, int iDataLen, int* piRange ); // Native Call to vsGetConnectivityBlobImageBorder on VsStConnectivityEnviron struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsGetConnectivityBorderChain ( VsStConnectivityEnviron* ptEnv, int* piChain, int iChainLen, double* pdStart ); // Native Call to vsGetConnectivityBorderChain on VsStConnectivityEnviron struct
+  [ DllImport ( "ucrtbase.dll"   , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static void* malloc          ( ulong size );          // CRT Call to malloc
 
   unsafe VsStConnectivityEnviron* ptConnEnv;
   unsafe void* _oCamImage;
@@ -461,6 +721,111 @@ public class Connectivity : IDisposable
     CONN_CHILD_BLOB = -3,
     CONN_PARENT_BLOB  = -4
   };
+  public unsafe Connectivity ( long oCamImage, vbVsToolRect tToolRect, int lMinArea, int iMaxBlobs, int iMaxActiveBlobs, int iMaxRunLengths )
+  {
+    ptConnEnv = (VsStConnectivityEnviron*) malloc ( 240 );
+    _oCamImage = (void*) oCamImage;
+    this.tToolRect.dCenter = new double[2];
+    VsStToolRect rect = VsStToolRect.From ( tToolRect );
+    int rc = vsCreateConnectivity ( oCamImage, &rect, lMinArea, iMaxBlobs, iMaxActiveBlobs, iMaxRunLengths, ptConnEnv );
+    InitInputs();
+    if ( rc != 0 )
+      iResultFlags = (ResultFlags)(-1);
+  }
+
+  public unsafe int DoIt()
+  {
+    CopyInputs();
+    int rc = vsConnectivity ( ptConnEnv );
+    int zero = ( rc == 0 ) ?  1  :  0 ;
+    CopyOutputs ( zero );
+    return rc;
+  }
+
+  public unsafe int GetConnectivityBlobImageBorder(WhichSide eSide, byte[] data, int[] range)
+  {
+    int zyx;
+    fixed ( byte* pData = data )
+    fixed ( int* pRange = range )
+      zyx = vsGetConnectivityBlobImageBorder ( ptConnEnv , (int) eSide, pData, data == null ? 0 : data.Length, ( range != null && range.Length >= 2 ) ? pRange : null );
+    GC.KeepAlive(this);
+    return zyx;
+  }
+
+  public unsafe int GetConnectivityBorderChain(ChainDirections[] chain, double[] start)
+  {
+    int zyx;
+    fixed ( ChainDirections* pChain = chain )
+    fixed ( double* pStart = start )
+      zyx = vsGetConnectivityBorderChain ( ptConnEnv , (int*) pChain, chain == null ? 0 : chain.Length, ( start != null && start.Length >= 2 ) ? pStart : null );
+    GC.KeepAlive(this);
+    return zyx;
+  }
+
+  unsafe void InitInputs()
+  {
+    yFirstMoments    = ptConnEnv->yFirstMoments;
+    ySecondMoments   = ptConnEnv->ySecondMoments;
+    ySenseLineCount  = ptConnEnv->ySenseLineCount;
+    yGrayscaleInput  = ptConnEnv->yGrayscaleInput;
+    yThreshold       = ptConnEnv->yThreshold;
+    yGPRLInput       = ptConnEnv->yGPRLInput;
+    sBackground      = ptConnEnv->sBackground;
+    sBitPlane        = ptConnEnv->sBitPlane;
+    sEncoderPerLine  = ptConnEnv->sEncoderPerLine;
+    lWhiteToBlack    = ptConnEnv->lWhiteToBlack;
+    lBlackToWhite    = ptConnEnv->lBlackToWhite;
+    ptConnEnv->tToolRect.CopyTo ( ref tToolRect );
+    lMinArea         = ptConnEnv->lMinArea;
+    lMaxArea         = ptConnEnv->lMaxArea;
+    lMinHoleArea     = ptConnEnv->lMinHoleArea;
+    eDisplayMode     = (DisplayMode) ptConnEnv->eDisplayMode;
+    yDrawBoundingBox = ptConnEnv->yDrawBoundingBox;
+    yDrawCentroid    = ptConnEnv->yDrawCentroid;
+    yDrawBestEllipse = ptConnEnv->yDrawBestEllipse;
+    yDrawBoundary    = ptConnEnv->yDrawBoundary;
+    yDrawRadii       = ptConnEnv->yDrawRadii;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyInputs()
+  {
+    ptConnEnv->yFirstMoments    = yFirstMoments;
+    ptConnEnv->ySecondMoments   = ySecondMoments;
+    ptConnEnv->ySenseLineCount  = ySenseLineCount;
+    ptConnEnv->yGrayscaleInput  = yGrayscaleInput;
+    ptConnEnv->yThreshold       = yThreshold;
+    ptConnEnv->yGPRLInput       = yGPRLInput;
+    ptConnEnv->sBackground      = sBackground;
+    ptConnEnv->sBitPlane        = sBitPlane;
+    ptConnEnv->sEncoderPerLine  = sEncoderPerLine;
+    ptConnEnv->lWhiteToBlack    = lWhiteToBlack;
+    ptConnEnv->lBlackToWhite    = lBlackToWhite;
+    ptConnEnv->tToolRect        = VsStToolRect.From ( tToolRect );
+    ptConnEnv->lMinArea         = lMinArea;
+    ptConnEnv->lMaxArea         = lMaxArea;
+    ptConnEnv->lMinHoleArea     = lMinHoleArea;
+    ptConnEnv->eDisplayMode     = (int) eDisplayMode;
+    ptConnEnv->yDrawBoundingBox = yDrawBoundingBox;
+    ptConnEnv->yDrawCentroid    = yDrawCentroid;
+    ptConnEnv->yDrawBestEllipse = yDrawBestEllipse;
+    ptConnEnv->yDrawBoundary    = yDrawBoundary;
+    ptConnEnv->yDrawRadii       = yDrawRadii;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyOutputs ( int yOk )
+  {
+    iResultFlags = (ResultFlags) ptConnEnv->iResultFlags;
+    if ( yOk != 0 )
+    {
+      yBlobDiscarded    = ptConnEnv->yBlobDiscarded;
+      iNumTopLevelBlobs = ptConnEnv->iNumTopLevelBlobs;
+      iNumTotalBlobs    = ptConnEnv->iNumTotalBlobs;
+    }
+    GC.KeepAlive(this);
+  }
+
   public unsafe int FindConnectivityBlob(Relation eRelation)
   {
     int zyx = vsFindConnectivityBlob ( ptConnEnv , (int) eRelation);
@@ -534,6 +899,14 @@ public class Convolve : IDisposable
   private unsafe extern static void free            ( void* memblock );     // CRT Call to free
   [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
   private unsafe extern static void vsDispose         ( VsStConvolve* ptStruct ); // Native Call to vsDispose       on VsStConvolve struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsCreateConvolve  ( long oInCamImage, int iInMSB, VsStToolRect* ptToolRect, long oOutCamImage, VsStConvolve* ptStruct ); // Native Call to vsCreateConvolve
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsConvolve        ( VsStConvolve* ptStruct ); // Native Call to vsConvolve      on VsStConvolve struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsDefineConvolveKernel ( VsStConvolve* ptStruct, int iKernelIndex, int iWidth, int iHeight, short* psKernel ); // Native Call to vsDefineConvolveKernel on VsStConvolve struct
+  [ DllImport ( "ucrtbase.dll"   , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static void* malloc          ( ulong size );          // CRT Call to malloc
 
   unsafe VsStConvolve* ptConvolve;
   unsafe void* _oInCamImage;
@@ -589,6 +962,80 @@ public class Convolve : IDisposable
   };
   public ResultFlags iResultFlags;
 
+  public unsafe Convolve ( long oInCamImage, int iInMSB, vbVsToolRect tToolRect, long oOutCamImage )
+  {
+    ptConvolve = (VsStConvolve*) malloc ( 1016 );
+    _oInCamImage = (void*) oInCamImage;
+    _oOutCamImage = (void*) oOutCamImage;
+    this.tToolRect.dCenter = new double[2];
+    VsStToolRect rect = VsStToolRect.From ( tToolRect );
+    int rc = vsCreateConvolve ( oInCamImage, iInMSB, &rect, oOutCamImage, ptConvolve );
+    InitInputs();
+    if ( rc != 0 )
+      iResultFlags = (ResultFlags)(-1);
+  }
+
+  public unsafe int DoIt()
+  {
+    CopyInputs();
+    int rc = vsConvolve ( ptConvolve );
+    int zero = ( rc == 0 ) ?  1  :  0 ;
+    CopyOutputs ( zero );
+    return rc;
+  }
+
+  public unsafe int DefineConvolveKernel ( int iKernelIndex, int iWidth, int iHeight, short[] kernel )
+  {
+    int rc;
+    fixed ( short* pKernel = kernel )
+      rc = vsDefineConvolveKernel ( ptConvolve, iKernelIndex, iWidth, iHeight, ( kernel != null && kernel.Length >= iWidth * iHeight ) ? pKernel : null );
+    iResultFlags = (ResultFlags) ptConvolve->iResultFlags;
+    GC.KeepAlive(this);
+    return rc;
+  }
+
+  unsafe void InitInputs()
+  {
+    ptConvolve->tToolRect.CopyTo ( ref tToolRect );
+    dOutCenter[0]     = ptConvolve->dOutCenter[0];
+    dOutCenter[1]     = ptConvolve->dOutCenter[1];
+    yPreDefinedKernel = ptConvolve->yPreDefinedKernel;
+    vbFilterType      = (FilterType) ptConvolve->vbFilterType;
+    iKernelRadius     = ptConvolve->iKernelRadius;
+    iKernelIndex      = ptConvolve->iKernelIndex;
+    iInMSB            = ptConvolve->iInMSB;
+    yAbsoluteValue    = ptConvolve->yAbsoluteValue;
+    iOutMSB           = ptConvolve->iOutMSB;
+    iOutShift         = ptConvolve->iOutShift;
+    eInDisplayMode    = (DisplayMode) ptConvolve->eInDisplayMode;
+    eOutDisplayMode   = (DisplayMode) ptConvolve->eOutDisplayMode;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyInputs()
+  {
+    ptConvolve->tToolRect         = VsStToolRect.From ( tToolRect );
+    ptConvolve->dOutCenter[0]     = dOutCenter[0];
+    ptConvolve->dOutCenter[1]     = dOutCenter[1];
+    ptConvolve->yPreDefinedKernel = yPreDefinedKernel;
+    ptConvolve->vbFilterType      = (int) vbFilterType;
+    ptConvolve->iKernelRadius     = iKernelRadius;
+    ptConvolve->iKernelIndex      = iKernelIndex;
+    ptConvolve->iInMSB            = iInMSB;
+    ptConvolve->yAbsoluteValue    = yAbsoluteValue;
+    ptConvolve->iOutMSB           = iOutMSB;
+    ptConvolve->iOutShift         = iOutShift;
+    ptConvolve->eInDisplayMode    = (int) eInDisplayMode;
+    ptConvolve->eOutDisplayMode   = (int) eOutDisplayMode;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyOutputs ( int yOk )
+  {
+    iResultFlags = (ResultFlags) ptConvolve->iResultFlags;
+    GC.KeepAlive(this);
+  }
+
   public unsafe void ErrorPrint() {
     vsErrorPrint ( ptConvolve ); // Printing Error Message into stderr
     fflush ( __acrt_iob_func (2));
@@ -634,6 +1081,12 @@ public class Copy : IDisposable
   private unsafe extern static void free            ( void* memblock );     // CRT Call to free
   [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
   private unsafe extern static void vsDispose         ( _VsStCopy* ptStruct ); // Native Call to vsDispose       on _VsStCopy struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsCreateCopy      ( long oInCamImage, int yWorldSpace, VsStToolRect* ptToolRect, int yProtection, long oOutCamImage, _VsStCopy* ptStruct ); // Native Call to vsCreateCopy
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsCopy            ( _VsStCopy* ptStruct ); // Native Call to vsCopy          on _VsStCopy struct
+  [ DllImport ( "ucrtbase.dll"   , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static void* malloc          ( ulong size );          // CRT Call to malloc
 
   unsafe _VsStCopy* ptCopy;
   unsafe void* _oInCamImage;
@@ -674,6 +1127,74 @@ public class Copy : IDisposable
     OK                        = 0
   };
   public ResultFlags iResultFlags;
+
+  public unsafe Copy ( long oInCamImage, int yWorldSpace, vbVsToolRect tToolRect, int yProtection, long oOutCamImage )
+  {
+    ptCopy = (_VsStCopy*) malloc ( 184 );
+    _oInCamImage = (void*) oInCamImage;
+    _oOutCamImage = (void*) oOutCamImage;
+    this.tToolRect.dCenter = new double[2];
+    VsStToolRect rect = VsStToolRect.From ( tToolRect );
+    int rc = vsCreateCopy ( oInCamImage, yWorldSpace, &rect, yProtection, oOutCamImage, ptCopy );
+    InitInputs();
+    if ( rc != 0 )
+      iResultFlags = (ResultFlags)(-1);
+  }
+
+  public unsafe int DoIt()
+  {
+    CopyInputs();
+    int rc = vsCopy ( ptCopy );
+    int zero = ( rc == 0 ) ?  1  :  0 ;
+    CopyOutputs ( zero );
+    return rc;
+  }
+
+  unsafe void InitInputs()
+  {
+    yWorldSpace     = ptCopy->yWorldSpace;
+    ptCopy->tToolRect.CopyTo ( ref tToolRect );
+    dOutCenter[0]   = ptCopy->dOutCenter[0];
+    dOutCenter[1]   = ptCopy->dOutCenter[1];
+    iInMSB          = ptCopy->iInMSB;
+    iOutMSB         = ptCopy->iOutMSB;
+    iBitDepth       = ptCopy->iBitDepth;
+    yProtection     = ptCopy->yProtection;
+    dXZoom          = ptCopy->dXZoom;
+    dYZoom          = ptCopy->dYZoom;
+    yPyramid        = ptCopy->yPyramid;
+    yMirrorH        = ptCopy->yMirrorH;
+    yMirrorV        = ptCopy->yMirrorV;
+    eInDisplayMode  = (DisplayMode) ptCopy->eInDisplayMode;
+    eOutDisplayMode = (DisplayMode) ptCopy->eOutDisplayMode;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyInputs()
+  {
+    ptCopy->yWorldSpace     = yWorldSpace;
+    ptCopy->tToolRect       = VsStToolRect.From ( tToolRect );
+    ptCopy->dOutCenter[0]   = dOutCenter[0];
+    ptCopy->dOutCenter[1]   = dOutCenter[1];
+    ptCopy->iInMSB          = iInMSB;
+    ptCopy->iOutMSB         = iOutMSB;
+    ptCopy->iBitDepth       = iBitDepth;
+    ptCopy->yProtection     = yProtection;
+    ptCopy->dXZoom          = dXZoom;
+    ptCopy->dYZoom          = dYZoom;
+    ptCopy->yPyramid        = yPyramid;
+    ptCopy->yMirrorH        = yMirrorH;
+    ptCopy->yMirrorV        = yMirrorV;
+    ptCopy->eInDisplayMode  = (int) eInDisplayMode;
+    ptCopy->eOutDisplayMode = (int) eOutDisplayMode;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyOutputs ( int yOk )
+  {
+    iResultFlags = (ResultFlags) ptCopy->iResultFlags;
+    GC.KeepAlive(this);
+  }
 
   public unsafe void ErrorPrint() {
     vsErrorPrint ( ptCopy ); // Printing Error Message into stderr
@@ -724,6 +1245,10 @@ public partial class CTemplate1D : IDisposable
   private unsafe extern static int  vsSaveTemplate    ( VsStCTemplate* ptStruct, sbyte* pcFileName ); // Native Call to vsSaveTemplate  on VsStCTemplate struct
   [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
   private unsafe extern static int  vsLoadTemplate    ( long lHandle, sbyte* pcFileName, int iArg2, int iArg3, int iArg4, int yReUseTemplate, VsStCTemplate* ptStruct ); // Native Call to vsLoadTemplate  on VsStCTemplate struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsCreate1DTemplate ( long oCamImage, VsStToolRect* ptToolRect, int iDepth, int iFlags, VsStCTemplate* ptStruct ); // Native Call to vsCreate1DTemplate
+  [ DllImport ( "ucrtbase.dll"   , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static void* malloc          ( ulong size );          // CRT Call to malloc
 
   unsafe void* _oCamImage;
   public unsafe VsStCTemplate* pt1DTemplate;
@@ -757,6 +1282,33 @@ public partial class CTemplate1D : IDisposable
     OK                                    = 0
   };
   public ResultFlags iResultFlags;
+  // Training happens at construction: iResultFlags then tells how it went (e.g. CTEMPLATE1D_UNIFORM_TEMPLATE).
+  public unsafe CTemplate1D ( long oCamImage, vbVsToolRect tToolRect, int iDepth, int iFlags )
+  {
+    pt1DTemplate = (VsStCTemplate*) malloc ( 208 );
+    _oCamImage = (void*) oCamImage;
+    this.tToolRect.dCenter = new double[2];
+    VsStToolRect rect = VsStToolRect.From ( tToolRect );
+    vsCreate1DTemplate ( oCamImage, &rect, iDepth, iFlags, pt1DTemplate );
+    InitInputs();
+  }
+
+  unsafe void InitInputs()
+  {
+    pt1DTemplate->tToolRect.CopyTo ( ref tToolRect );
+    iDepth                   = pt1DTemplate->iDepth;
+    iTemplateSizeInPixels[0] = pt1DTemplate->iTemplateSizeInPixels;
+    iResultFlags             = (ResultFlags) pt1DTemplate->iResultFlags;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyInputs()
+  {
+    pt1DTemplate->tToolRect = VsStToolRect.From ( tToolRect );
+    pt1DTemplate->iDepth    = iDepth;
+    GC.KeepAlive(this);
+  }
+
   public unsafe int SaveTemplate(string pcFileName)
   {
     sbyte* pcpFileName = (sbyte*) Marshal.StringToHGlobalAnsi(pcFileName);
@@ -828,6 +1380,12 @@ public class Correlate1D : IDisposable
   private unsafe extern static void free            ( void* memblock );     // CRT Call to free
   [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
   private unsafe extern static void vsDispose         ( VsStCorrelate* ptStruct ); // Native Call to vsDispose       on VsStCorrelate struct
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsCreateCorrelate ( long oCamImage, VsStToolRect* ptToolRect, VsStCTemplate* ptTemplate, VsStCorrelate* ptStruct ); // Native Call to vsCreateCorrelate
+  [ DllImport ( "vsClassLib.dll" , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static int  vsCorrelate       ( VsStCorrelate* ptStruct ); // Native Call to vsCorrelate     on VsStCorrelate struct
+  [ DllImport ( "ucrtbase.dll"   , CallingConvention=CallingConvention.Cdecl, ExactSpelling=true ) ]
+  private unsafe extern static void* malloc          ( ulong size );          // CRT Call to malloc
 
   unsafe void* _oCamImage;
   unsafe VsStCorrelate* ptCorrelate;
@@ -892,6 +1450,80 @@ public class Correlate1D : IDisposable
     OK                                    = 0
   };
   public ResultFlags iResultFlags;
+
+  public unsafe Correlate1D ( long oCamImage, vbVsToolRect tToolRect, CTemplate1D[] templates )
+  {
+    ptCorrelate = (VsStCorrelate*) malloc ( 216 );
+    _oCamImage = (void*) oCamImage;
+    pt1DTemplate = ( templates != null && templates.Length > 0 && templates[0] != null ) ? templates[0].pt1DTemplate : null;
+    this.tToolRect.dCenter = new double[2];
+    VsStToolRect rect = VsStToolRect.From ( tToolRect );
+    int rc = vsCreateCorrelate ( oCamImage, &rect, pt1DTemplate, ptCorrelate );
+    InitInputs();
+    if ( rc != 0 )
+      iResultFlags = (ResultFlags)(-1);
+  }
+
+  public unsafe int DoIt()
+  {
+    CopyInputs();
+    int rc = vsCorrelate ( ptCorrelate );
+    int zero = ( rc == 0 ) ?  1  :  0 ;
+    CopyOutputs ( zero );
+    return rc;
+  }
+
+  unsafe void InitInputs()
+  {
+    ptCorrelate->tToolRect.CopyTo ( ref tToolRect );
+    iDepth            = ptCorrelate->iDepth;
+    iMaxResultPoints  = ptCorrelate->iMaxResultPoints;
+    dLoResMinScore    = ptCorrelate->dLoResMinScore;
+    dHiResMinScore    = ptCorrelate->dHiResMinScore;
+    ySortResultPoints = ptCorrelate->ySortResultPoints;
+    dTimeout          = ptCorrelate->dTimeout;
+    eDisplayMode      = ptCorrelate->eDisplayMode;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyInputs()
+  {
+    ptCorrelate->tToolRect         = VsStToolRect.From ( tToolRect );
+    ptCorrelate->iDepth            = iDepth;
+    ptCorrelate->iMaxResultPoints  = iMaxResultPoints;
+    ptCorrelate->dLoResMinScore    = dLoResMinScore;
+    ptCorrelate->dHiResMinScore    = dHiResMinScore;
+    ptCorrelate->ySortResultPoints = ySortResultPoints;
+    ptCorrelate->dTimeout          = dTimeout;
+    ptCorrelate->eDisplayMode      = eDisplayMode;
+    GC.KeepAlive(this);
+  }
+
+  unsafe void CopyOutputs ( int yOk )
+  {
+    iResultFlags = (ResultFlags) ptCorrelate->iResultFlags;
+    if ( yOk != 0 )
+    {
+      iNumResultPoints = ptCorrelate->iNumResultPoints;
+      dRecogTime       = ptCorrelate->dRecogTime;
+      iMaximumScores   = ptCorrelate->iMaximumScores;
+      iBuiltDepth      = ptCorrelate->iBuiltDepth;
+      ptCPoint = new StCPoint [ Math.Max ( 1, ptCorrelate->iMaxResultPoints ) ];
+      for ( int i = 0; i < ptCPoint.Length; i++ )
+      {
+        ptCPoint[i].dLoc = new double[2];
+        if ( i >= iNumResultPoints )
+          continue;
+        VsStCPoint* p = ptCorrelate->ptCPoint + i;
+        ptCPoint[i].dLoc[0]      = p->dLoc[0];
+        ptCPoint[i].dLoc[1]      = p->dLoc[1];
+        ptCPoint[i].dScore       = p->dScore;
+        ptCPoint[i].dImageGain   = p->dImageGain;
+        ptCPoint[i].dImageOffset = p->dImageOffset;
+      }
+    }
+    GC.KeepAlive(this);
+  }
 
   public unsafe void ErrorPrint() {
     vsErrorPrint ( ptCorrelate ); // Printing Error Message into stderr

@@ -55,6 +55,68 @@ namespace ObmeRel
 
         public ResultFlags iResultFlags;
 
+        public unsafe Projection(long oCamImage, vbVsToolRect tToolRect, int iShift)
+        {
+            void* ptr = Module1.malloc(232uL);
+            this.ptProjection = (VsStProjection*)ptr;
+            this._oCamImage = (void*)oCamImage;
+            this.tToolRect.dCenter = new double[2];
+            VsStToolRect rect = VsStToolRect.From(tToolRect);
+            int num = Module1.vsCreateProjection(oCamImage, &rect, iShift, (VsStProjection*)ptr);
+            this.InitInputs();
+            if (num != 0)
+            {
+                this.iResultFlags = (ResultFlags)(-1);
+            }
+        }
+
+        private unsafe void InitInputs()
+        {
+            this.ptProjection->tToolRect.CopyTo(ref this.tToolRect);
+            this.iShift = this.ptProjection->iShift;
+            this.eDisplayMode = (DisplayMode)this.ptProjection->eDisplayMode;
+            this.yDrawData = this.ptProjection->yDrawData;
+            this.yDrawRectangle = this.ptProjection->yDrawRectangle;
+            this.yPositiveImage = this.ptProjection->yPositiveImage;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyInputs()
+        {
+            this.ptProjection->tToolRect = VsStToolRect.From(this.tToolRect);
+            this.ptProjection->iShift = this.iShift;
+            this.ptProjection->eDisplayMode = (int)this.eDisplayMode;
+            this.ptProjection->yDrawData = this.yDrawData;
+            this.ptProjection->yDrawRectangle = this.yDrawRectangle;
+            this.ptProjection->yPositiveImage = this.yPositiveImage;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyOutputs(int yOk)
+        {
+            this.iResultFlags = (ResultFlags)this.ptProjection->iResultFlags;
+            if (yOk != 0)
+            {
+                this.iNumXData = this.ptProjection->iNumXData;
+                this.iNumYData = this.ptProjection->iNumYData;
+                this.pwXProjData = new ushort[this.iNumXData];
+                this.pwYProjData = new ushort[this.iNumYData];
+                for (int i = 0; i < this.iNumXData; i++)
+                {
+                    this.pwXProjData[i] = this.ptProjection->pwXProjData[i];
+                }
+                for (int i = 0; i < this.iNumYData; i++)
+                {
+                    this.pwYProjData[i] = this.ptProjection->pwYProjData[i];
+                }
+                this.wXLevel = this.ptProjection->wXLevel;
+                this.wYLevel = this.ptProjection->wYLevel;
+                this.dXProjMean = this.ptProjection->dXProjMean;
+                this.dYProjMean = this.ptProjection->dYProjMean;
+            }
+            GC.KeepAlive(this);
+        }
+
         public unsafe int DoIt()
         {
             this.CopyInputs();

@@ -31,6 +31,11 @@ namespace ObmeRel
             INSPECT_REGION_ALLOC_FAILED = 0x100
         }
 
+        public enum Property
+        {
+            enabled = -1
+        }
+
         private unsafe VsStSelfInspectRegion* ptSelfInspect;
 
         private unsafe void* _oInCamImage;
@@ -50,6 +55,70 @@ namespace ObmeRel
         public ShowOptions iShowStage;
 
         public ResultFlags iResultFlags;
+
+        public unsafe int AddLineToSelfInspect(double[] center, double angle)
+        {
+            int result;
+            fixed (double* pdCenter = center)
+            {
+                result = Module1.vsAddLineToSelfInspect(this.ptSelfInspect, pdCenter, angle);
+            }
+            this.iResultFlags = (ResultFlags)this.ptSelfInspect->iResultFlags;
+            GC.KeepAlive(this);
+            return result;
+        }
+
+        public unsafe int AddArcToSelfInspect(double[] center, double radius, double minAngle, double maxAngle)
+        {
+            int result;
+            fixed (double* pdCenter = center)
+            {
+                result = Module1.vsAddArcToSelfInspect(this.ptSelfInspect, pdCenter, radius, minAngle, maxAngle);
+            }
+            this.iResultFlags = (ResultFlags)this.ptSelfInspect->iResultFlags;
+            GC.KeepAlive(this);
+            return result;
+        }
+
+        public unsafe int DoIt()
+        {
+            this.CopyInputs();
+            int result = Module1.vsSelfInspectRegion(this.ptSelfInspect);
+            int res = (result == 0) ? 1 : 0;
+            this.CopyOutputs(res);
+            return result;
+        }
+
+        private unsafe void InitInputs()
+        {
+            VsStSelfInspectRegion* pt = this.ptSelfInspect;
+            this.yEdgeProcessing = pt->yEdgeProcessing;
+            this.iEdgeThreshold = pt->iEdgeThreshold;
+            this.iBlackToWhite = pt->iBlackToWhite;
+            this.iWhiteToBlack = pt->iWhiteToBlack;
+            this.iNumErosions = pt->iNumErosions;
+            this.iShowStage = (ShowOptions)pt->iShowStage;
+            this.iResultFlags = (ResultFlags)pt->iResultFlags;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyInputs()
+        {
+            VsStSelfInspectRegion* pt = this.ptSelfInspect;
+            pt->yEdgeProcessing = this.yEdgeProcessing;
+            pt->iEdgeThreshold = this.iEdgeThreshold;
+            pt->iBlackToWhite = this.iBlackToWhite;
+            pt->iWhiteToBlack = this.iWhiteToBlack;
+            pt->iNumErosions = this.iNumErosions;
+            pt->iShowStage = (int)this.iShowStage;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyOutputs(int yOk)
+        {
+            this.iResultFlags = (ResultFlags)this.ptSelfInspect->iResultFlags;
+            GC.KeepAlive(this);
+        }
 
         public unsafe int ResetSelfInspectSequence()
         {

@@ -33,6 +33,38 @@ namespace ObmeRel
 
         public ResultFlags iResultFlags;
 
+        public TargetCalibrate(long oCamImage)
+        {
+            this._oCamImage = oCamImage;
+            this.tToolRect.dCenter = new double[2];
+            this.iThreshold = 128;
+            this.yDarkSquares = -1;
+            this.iMinBlobArea = 20;
+            this.dSquareSize = 1.0;
+            this.dSquareSpacing = 2.0;
+            this.dFilterDistFraction = 0.5;
+        }
+
+        public unsafe int SquaresCalibrate()
+        {
+            VsStToolRect rect = VsStToolRect.From(this.tToolRect);
+            double rms = 0.0;
+            double maxError = 0.0;
+            int found;
+            int used;
+            uint flags;
+            int result = Module1.vsSquaresCalibrate(this._oCamImage, &rect, this.iThreshold, this.yDarkSquares, this.iMinBlobArea, this.dSquareSize, this.dSquareSpacing, this.dFilterDistFraction, this.yDrawGraphics, &rms, &maxError, &found, &used, &flags);
+            this.iResultFlags = (ResultFlags)flags;
+            this.NumCornersFound = found;
+            this.NumCornersUsed = used;
+            if (result == 0)
+            {
+                this.RMS = rms;
+                this.MaxError = maxError;
+            }
+            return result;
+        }
+
         public unsafe void ErrorPrint()
         {
             Module1.vsErrorCPrint(572876681u, (int)this.iResultFlags);

@@ -54,6 +54,70 @@ namespace ObmeRel
 
         public ResultFlags iResultFlags;
 
+        public unsafe Threshold(long oInCamImage, int iInMSB, int lBlackToWhite, int lWhiteToBlack, vbVsToolRect tToolRect, long oOutCamImage, int iOutBitPlane, int yProtectBits)
+        {
+            void* ptr = Module1.malloc(224uL);
+            this.ptThreshold = (VsStThreshold*)ptr;
+            this._oInCamImage = (void*)oInCamImage;
+            this._oOutCamImage = (void*)oOutCamImage;
+            this.tToolRect.dCenter = new double[2];
+            this.dOutCenter = new double[2];
+            VsStToolRect rect = VsStToolRect.From(tToolRect);
+            int num = Module1.vsCreateThreshold(oInCamImage, iInMSB, lBlackToWhite, lWhiteToBlack, &rect, oOutCamImage, iOutBitPlane, yProtectBits, (VsStThreshold*)ptr);
+            this.InitInputs();
+            if (num != 0)
+            {
+                this.iResultFlags = (ResultFlags)(-1);
+            }
+        }
+
+        public unsafe int DoIt()
+        {
+            this.CopyInputs();
+            int result = Module1.vsThreshold(this.ptThreshold);
+            int res = (result == 0) ? 1 : 0;
+            this.CopyOutputs(res);
+            return result;
+        }
+
+        private unsafe void InitInputs()
+        {
+            this.iMaxInMSB = this.ptThreshold->iMaxInMSB;
+            this.iMaxOutBitPlane = this.ptThreshold->iMaxOutBitPlane;
+            this.ptThreshold->tToolRect.CopyTo(ref this.tToolRect);
+            this.dOutCenter[0] = this.ptThreshold->dOutCenter[0];
+            this.dOutCenter[1] = this.ptThreshold->dOutCenter[1];
+            this.iInMSB = this.ptThreshold->iInMSB;
+            this.yProtectBits = this.ptThreshold->yProtectBits;
+            this.iOutBitPlane = this.ptThreshold->iOutBitPlane;
+            this.lBlackToWhite = this.ptThreshold->lBlackToWhite;
+            this.lWhiteToBlack = this.ptThreshold->lWhiteToBlack;
+            this.eInDisplayMode = (DisplayMode)this.ptThreshold->eInDisplayMode;
+            this.eOutDisplayMode = (DisplayMode)this.ptThreshold->eOutDisplayMode;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyInputs()
+        {
+            this.ptThreshold->tToolRect = VsStToolRect.From(this.tToolRect);
+            this.ptThreshold->dOutCenter[0] = this.dOutCenter[0];
+            this.ptThreshold->dOutCenter[1] = this.dOutCenter[1];
+            this.ptThreshold->iInMSB = this.iInMSB;
+            this.ptThreshold->yProtectBits = this.yProtectBits;
+            this.ptThreshold->iOutBitPlane = this.iOutBitPlane;
+            this.ptThreshold->lBlackToWhite = this.lBlackToWhite;
+            this.ptThreshold->lWhiteToBlack = this.lWhiteToBlack;
+            this.ptThreshold->eInDisplayMode = (int)this.eInDisplayMode;
+            this.ptThreshold->eOutDisplayMode = (int)this.eOutDisplayMode;
+            GC.KeepAlive(this);
+        }
+
+        private unsafe void CopyOutputs(int yOk)
+        {
+            this.iResultFlags = (ResultFlags)this.ptThreshold->iResultFlags;
+            GC.KeepAlive(this);
+        }
+
         public unsafe void ErrorPrint()
         {
             Module1.vsErrorPrint((void*)this.ptThreshold);

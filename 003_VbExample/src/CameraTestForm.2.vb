@@ -22,7 +22,7 @@ Partial Public Class CameraTestForm
 
         ' This one value picks both the environment constructor argument and the branch that sets
         ' the camera count, so the two Select Case blocks must list the same cases.
-        AcqHardware = ObmeRel.VisionEnviron.AcquireHardware.DirectShow ' Determines the camera to use - other Choices: Genie, ImagingSource or Vision Components
+        AcqHardware = ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_DIRECT_SHOW ' Determines the camera to use - other Choices: Genie, ImagingSource or Vision Components
 
         ' The red, green and blue arrays each hold eight entries of 1 and must keep equal lengths.
         dGainRedLocal = New Double() {1, 1, 1, 1, 1, 1, 1, 1}
@@ -40,19 +40,19 @@ Partial Public Class CameraTestForm
 
         ' To connect to IDS, you must determine the serial number prior to connection
         Select Case AcqHardware
-            Case ObmeRel.VisionEnviron.AcquireHardware.Aravis
-                vsEnviron = New ObmeRel.VisionEnviron(ObmeRel.VisionEnviron.AcquireHardware.Aravis, "C:\iPortConfig.xml")
-            Case ObmeRel.VisionEnviron.AcquireHardware.Genie ' using the GigE camera
+            Case ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_IPORT
+                vsEnviron = New ObmeRel.VisionEnviron(ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_IPORT, "C:\iPortConfig.xml")
+            Case ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_GENIE ' using the GigE camera
                 Console.WriteLine("Genie camera type specified")
                 vsEnviron = New ObmeRel.VisionEnviron(AcqHardware, "")
-            Case ObmeRel.VisionEnviron.AcquireHardware.DirectShow
+            Case ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_DIRECT_SHOW
                 Console.WriteLine("DirectShow camera type specified")
                 vsEnviron = New ObmeRel.VisionEnviron(AcqHardware, "")
-            Case ObmeRel.VisionEnviron.AcquireHardware.IDS_uEye
+            Case ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_UEYE
                 Console.WriteLine("IDS uEye camera type specified")
                 ' The fixed string passed here is the camera identifier for this hardware type.
                 vsEnviron = New ObmeRel.VisionEnviron(AcqHardware, "<UI124xML-C 33>")
-            Case ObmeRel.VisionEnviron.AcquireHardware.IDS_Peak
+            Case ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_PEAK
                 Console.WriteLine("IDS Peak camera type specified")
                 vsEnviron = New ObmeRel.VisionEnviron(AcqHardware, "")
             Case Else
@@ -69,18 +69,18 @@ Partial Public Class CameraTestForm
         Console.WriteLine("vsEnvInfo.Inq() is complete")
 
         Select Case AcqHardware
-            Case ObmeRel.VisionEnviron.AcquireHardware.Aravis
+            Case ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_IPORT
                 ' The Aravis count is fixed at 2 rather than taken from detection.
                 iNumCams = 2
-            Case ObmeRel.VisionEnviron.AcquireHardware.Genie ' using the GigE camera
+            Case ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_GENIE ' using the GigE camera
                 iNumCams = vsEnvInfo.iNumGenieCamsDetected
-            Case ObmeRel.VisionEnviron.AcquireHardware.IDS_uEye
+            Case ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_UEYE
                 iNumCams = vsEnvInfo.iNumUEyeCamsDetected
                 Console.WriteLine("iNumCams = " + CStr(iNumCams))
-            Case ObmeRel.VisionEnviron.AcquireHardware.IDS_Peak
+            Case ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_PEAK
                 iNumCams = vsEnvInfo.iNumPeakCamsDetected
                 Console.WriteLine("iNumCams = " + CStr(iNumCams))
-            Case ObmeRel.VisionEnviron.AcquireHardware.DirectShow
+            Case ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_DIRECT_SHOW
                 iNumCams = vsEnvInfo.iNumDSCamsDetected ' This defines number of cams to accept in the XML
                 Console.WriteLine("iNumCams = " + CStr(iNumCams))
             Case Else
@@ -92,7 +92,7 @@ Partial Public Class CameraTestForm
         ' Only DirectShow cameras get new settings; other hardware keeps what Inq reported.
         For iCamIndex = 0 To iNumCams - 1
             Select Case AcqHardware
-                Case ObmeRel.VisionEnviron.AcquireHardware.DirectShow
+                Case ObmeRel.VisionEnviron.AcquireHardware.ACQUIRE_DIRECT_SHOW
                     vsEnvInfo.DirectShowCameras(iCamIndex).iSelectedResolution = 0
                     ' Width and height match the buffers created below at IMAGE_WIDTH by
                     ' IMAGE_HEIGHT.
@@ -113,16 +113,16 @@ Partial Public Class CameraTestForm
         End If
 
         ' Create instance of an image
-        vsCamImage = New ObmeRel.CamImage(vsEnviron.oVisionEnv, 0, 0, IMAGE_WIDTH, IMAGE_HEIGHT, BufferType, ObmeRel.CamImage.ImagePixelSize.iBit8Grey, -1) ' or iBit16YCbCr411 or iBit3BGR
+        vsCamImage = New ObmeRel.CamImage(vsEnviron.oVisionEnv, 0, 0, IMAGE_WIDTH, IMAGE_HEIGHT, BufferType, ObmeRel.CamImage.ImagePixelSize.BUFFER_HOST_BYTE, -1) ' or iBit16YCbCr411 or iBit3BGR
 
         ' Create an image used for Area of Interests
-        vsCamImageAOI = New ObmeRel.CamImage(vsEnviron.oVisionEnv, 0, 0, IMAGE_WIDTH, IMAGE_HEIGHT, BufferType, ObmeRel.CamImage.ImagePixelSize.iBit8Grey, -1) ' or iBit16YCbCr411 or iBit3BGR
+        vsCamImageAOI = New ObmeRel.CamImage(vsEnviron.oVisionEnv, 0, 0, IMAGE_WIDTH, IMAGE_HEIGHT, BufferType, ObmeRel.CamImage.ImagePixelSize.BUFFER_HOST_BYTE, -1) ' or iBit16YCbCr411 or iBit3BGR
 
         ' Create instance of an intermediate image
-        vsCamImageB = New ObmeRel.CamImage(vsEnviron.oVisionEnv, vsCamImage.oCamImage, 0, IMAGE_WIDTH, IMAGE_HEIGHT, BufferType, ObmeRel.CamImage.ImagePixelSize.iBit8Grey, -1) ' or iBit16YCbCr411 or iBit3BGR
+        vsCamImageB = New ObmeRel.CamImage(vsEnviron.oVisionEnv, vsCamImage.oCamImage, 0, IMAGE_WIDTH, IMAGE_HEIGHT, BufferType, ObmeRel.CamImage.ImagePixelSize.BUFFER_HOST_BYTE, -1) ' or iBit16YCbCr411 or iBit3BGR
 
         ' Create an instance of an image for live video - One less buffer is used in flipflop if this is used.
-        vsCamImageLive = New ObmeRel.CamImage(vsEnviron.oVisionEnv, 0, 0, IMAGE_WIDTH, IMAGE_HEIGHT, BufferType, ObmeRel.CamImage.ImagePixelSize.iBit8Grey, -1) ' or iBit16YCbCr411 or iBit3BGR
+        vsCamImageLive = New ObmeRel.CamImage(vsEnviron.oVisionEnv, 0, 0, IMAGE_WIDTH, IMAGE_HEIGHT, BufferType, ObmeRel.CamImage.ImagePixelSize.BUFFER_HOST_BYTE, -1) ' or iBit16YCbCr411 or iBit3BGR
 
         ' Create an instance of the Edge Locator
         tEdgeLocator = New ObmeRel.EdgeLocator(vsCamImage.oCamImage, 200, 5)

@@ -124,14 +124,14 @@ Partial Public Class CameraTestForm
         Console.WriteLine("Display mode: " & CInt(displayInfo.eDisplayMode))
         ' Inq is called before changing fields, so fields left alone still hold current values
         ' when Set is called.
-        displayInfo.eDisplayMode = ObmeRel.VisionEnviron.DisplayInfo.DisplayMode.Threshold
+        displayInfo.eDisplayMode = ObmeRel.VisionEnviron.DisplayInfo.DisplayMode.DISPLAY_DYNAMIC_BINARY
         displayInfo.iLowThreshold = 32
         displayInfo.iHighThreshold = 192
         displayInfo.yDeferred = 0
         displayInfo.Set()
         tFileIO.pcFileName = "CalibrationSheet.gif"
         If tFileIO.LoadImageData(vsCamImage.oCamImage) = 0 Then
-            tFileIO.eFileType = ObmeRel.LoadStoreImage.FileType.BMP
+            tFileIO.eFileType = ObmeRel.LoadStoreImage.FileType.FFORMAT_BMP
             tFileIO.pcFileName = "CalibrationSheet.bmp"
             tFileIO.SaveImageData(vsCamImage.oCamImage)
             Console.WriteLine("Saved CalibrationSheet.gif as CalibrationSheet.bmp")
@@ -211,12 +211,12 @@ Partial Public Class CameraTestForm
         imageInfo.dOffset = 3
         imageInfo.Set()
         imageInfo.Inq()
-        vsCamImage.Acquire(ObmeRel.CamImage.Wait.WaitForAcquire)
+        vsCamImage.Acquire(ObmeRel.CamImage.Wait.ACQUIRE_WAIT_COMPLETE)
         ' The reverse conversion into toolRectB is tried only after the forward conversion
         ' succeeds.
-        If vsCamImage.ConvertRect(ObmeRel.CamImage.ConvType.ToolToImage, toolRect, imRect) <> 0 Then
+        If vsCamImage.ConvertRect(ObmeRel.CamImage.ConvType.VSRECT_TO_IMRECT, toolRect, imRect) <> 0 Then
             Console.WriteLine("ConvertRect failed")
-        ElseIf vsCamImage.ConvertRect(ObmeRel.CamImage.ConvType.ImageToTool, toolRectB, imRect) <> 0 Then
+        ElseIf vsCamImage.ConvertRect(ObmeRel.CamImage.ConvType.IMRECT_TO_VSRECT, toolRectB, imRect) <> 0 Then
             Console.WriteLine("ConvertRect failed")
         End If
         localPt = New Double() {256, 240}
@@ -246,7 +246,7 @@ Partial Public Class CameraTestForm
         ' Source and destination are the same image, so the Laplacian, the user kernel, the
         ' copy and the threshold below each work on the previous result.
         convolver = New ObmeRel.Convolve(vsCamImage.oCamImage, 7, toolRect, vsCamImage.oCamImage)
-        convolver.vbFilterType = ObmeRel.Convolve.FilterType.Laplacian
+        convolver.vbFilterType = ObmeRel.Convolve.FilterType.CONV_FILTER_LAPLACIAN
         If convolver.DoIt() <> 0 Then
             Console.WriteLine("Convolve failed")
             Console.WriteLine(convolver.ErrorString())
@@ -285,7 +285,7 @@ Partial Public Class CameraTestForm
             Console.WriteLine("Failed to load image file " & tFileIO.pcFileName)
             Console.WriteLine(tFileIO.ErrorString())
         End If
-        pixelCounter = New ObmeRel.CountPixels(vsCamImage.oCamImage, ObmeRel.CountPixels.Mode.Grayscale, 7, toolRect, -1)
+        pixelCounter = New ObmeRel.CountPixels(vsCamImage.oCamImage, ObmeRel.CountPixels.Mode.PIXCNTR_GRAYSCALE_STATS, 7, toolRect, -1)
         If pixelCounter.DoIt() <> 0 Then
             Console.WriteLine("Pixel counter failed")
             Console.WriteLine(pixelCounter.ErrorString())
@@ -300,7 +300,7 @@ Partial Public Class CameraTestForm
             Console.WriteLine(thresholdTool2.ErrorString())
         End If
         thresholdTool2.Dispose()
-        pixelCounter.eMode = ObmeRel.CountPixels.Mode.Binary
+        pixelCounter.eMode = ObmeRel.CountPixels.Mode.PIXCNTR_BINARY_STATS
         ' The count is run twice, first with white pixels selected (-1) and then with black
         ' (0).
         pixelCounter.yCountWhitePixels = -1
@@ -371,7 +371,7 @@ Partial Public Class CameraTestForm
             Console.WriteLine("tBlobEnv.DoIt found " & blobTool.iNumTotalBlobs & " blobs")
             ' A nonzero return from FirstBlob means nothing can be selected, so the scan below
             ' runs only when at least one blob exists.
-            If blobTool.FindConnectivityBlob(ObmeRel.Connectivity.Relation.FirstBlob) <> 0 Then
+            If blobTool.FindConnectivityBlob(ObmeRel.Connectivity.Relation.CONN_FIRST_BLOB) <> 0 Then
                 Console.WriteLine("No blobs found")
             Else
                 Dim maxArea, area As Double
@@ -387,23 +387,23 @@ Partial Public Class CameraTestForm
                 maxArea = 0
                 maxBlobIndex = 0
                 Do
-                    area = blobTool.GetConnectivityDoubleFeature(ObmeRel.Connectivity.Feature.Area)
+                    area = blobTool.GetConnectivityDoubleFeature(ObmeRel.Connectivity.Feature.CONN_BLOB_AREA)
                     ' The strict > keeps the first blob on ties. A blob of area 0 never
                     ' replaces the initial maxArea of 0, so blobCenter stays (0,0) if every
                     ' area is 0.
                     If area > maxArea Then
                         maxArea = area
-                        maxBlobIndex = blobTool.GetConnectivityLongFeature(ObmeRel.Connectivity.Feature.BlobIndex)
-                        blobCenter(0) = blobTool.GetConnectivityDoubleFeature(ObmeRel.Connectivity.Feature.CenterX)
-                        blobCenter(1) = blobTool.GetConnectivityDoubleFeature(ObmeRel.Connectivity.Feature.CenterY)
+                        maxBlobIndex = blobTool.GetConnectivityLongFeature(ObmeRel.Connectivity.Feature.CONN_BLOB_INDEX)
+                        blobCenter(0) = blobTool.GetConnectivityDoubleFeature(ObmeRel.Connectivity.Feature.CONN_X_CENTROID)
+                        blobCenter(1) = blobTool.GetConnectivityDoubleFeature(ObmeRel.Connectivity.Feature.CONN_Y_CENTROID)
                     End If
-                Loop While blobTool.FindConnectivityBlob(ObmeRel.Connectivity.Relation.NextBlob) = 0
+                Loop While blobTool.FindConnectivityBlob(ObmeRel.Connectivity.Relation.CONN_NEXT_BLOB) = 0
                 Console.WriteLine("The largest blob has index #" & maxBlobIndex & " with area " & maxArea)
                 ' The feature calls take no blob index, so they read whichever blob the last
                 ' Find call selected. After the loop that is no longer the largest blob, so it
                 ' is selected again by its saved center before the border and chain calls.
                 blobTool.FindConnectivityBlobAtLoc(blobCenter(0), blobCenter(1))
-                Console.WriteLine("  # border pixels on right of blob = " & blobTool.GetConnectivityBlobImageBorder(ObmeRel.Connectivity.WhichSide.Right, borderData, borderRange))
+                Console.WriteLine("  # border pixels on right of blob = " & blobTool.GetConnectivityBlobImageBorder(ObmeRel.Connectivity.WhichSide.CONN_IMAGE_RIGHT, borderData, borderRange))
                 chainLength = blobTool.GetConnectivityBorderChain(chain, chainStart)
                 Console.WriteLine("  Got the chain encoding of length " & chainLength)
                 chainSteps(1, 0) = 1
@@ -432,7 +432,7 @@ Partial Public Class CameraTestForm
             End If
         End If
         blobTool.Dispose()
-        edgeTool = New ObmeRel.EdgeFilter(vsCamImage.oCamImage, 7, toolRect, ObmeRel.EdgeFilter.Method.Sobel, 0, vsCamImage.oCamImage, 7, 0)
+        edgeTool = New ObmeRel.EdgeFilter(vsCamImage.oCamImage, 7, toolRect, ObmeRel.EdgeFilter.Method.EFILTER_SOBEL, 0, vsCamImage.oCamImage, 7, 0)
         If edgeTool.DoIt() <> 0 Then
             Console.WriteLine("EdgeFilter failed")
             Console.WriteLine(edgeTool.ErrorString())
@@ -441,7 +441,7 @@ Partial Public Class CameraTestForm
         morphTable = New Byte(511) {}
         ' Source and destination are the same image, so the user-defined pass below runs on
         ' the dilated result.
-        binaryMorph = New ObmeRel.BMorph(vsCamImage.oCamImage, 7, toolRect, ObmeRel.BMorph.Operation.Dilate, vsCamImage.oCamImage, 7, 0)
+        binaryMorph = New ObmeRel.BMorph(vsCamImage.oCamImage, 7, toolRect, ObmeRel.BMorph.Operation.BMORPH_DILATE, vsCamImage.oCamImage, 7, 0)
         If binaryMorph.DoIt() <> 0 Then
             Console.WriteLine("BMorph (dilation) failed")
             Console.WriteLine(binaryMorph.ErrorString())
@@ -453,7 +453,7 @@ Partial Public Class CameraTestForm
             ' The table must be defined at index 2 before eOperation is switched to
             ' UserDefined.
             binaryMorph.DefineBMorph(2, morphTable)
-            binaryMorph.eOperation = ObmeRel.BMorph.Operation.UserDefined
+            binaryMorph.eOperation = ObmeRel.BMorph.Operation.BMORPH_USER
             If binaryMorph.DoIt() <> 0 Then
                 Console.WriteLine("BMorph (user-defined) failed")
                 Console.WriteLine(binaryMorph.ErrorString())
@@ -507,7 +507,7 @@ Partial Public Class CameraTestForm
             Console.WriteLine(transformer.ErrorString())
         End If
         ' The result is written over the second operand, vsCamImageB, which is then displayed.
-        arithTool = New ObmeRel.Arithmetic(vsCamImage.oCamImage, vsCamImageB.oCamImage, toolRect, ObmeRel.Arithmetic.Operation.Subtract, vsCamImageB.oCamImage)
+        arithTool = New ObmeRel.Arithmetic(vsCamImage.oCamImage, vsCamImageB.oCamImage, toolRect, ObmeRel.Arithmetic.Operation.ARITH_SUBTRACT, vsCamImageB.oCamImage)
         If arithTool.DoIt() <> 0 Then
             Console.WriteLine("Arithmetic failed")
             Console.WriteLine(arithTool.ErrorString())

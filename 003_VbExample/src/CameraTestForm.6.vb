@@ -134,7 +134,7 @@ Partial Public Class CameraTestForm
         Dim vbConvolve1 As New Convolve( _
              vsCamImage.oCamImage, 7, tToolRect, vsCamImage.oCamImage _
         )
-        vbConvolve1.vbFilterType = Convolve.FilterType.SharpenKey
+        vbConvolve1.vbFilterType = Convolve.FilterType.CONV_FILTER_SHARP
         vbConvolve1.eInDisplayMode = DisplayMode.EXTVISION5_OVRL_DISP_VIS2
         vbConvolve1.DoIt()
         ' Redraw the image to show the effects
@@ -325,17 +325,17 @@ Partial Public Class CameraTestForm
         vsCamImageA(0) = New CamImage( _
              vsEnviron.oVisionEnv, 0, 0, _
              IMAGE_WIDTH, IMAGE_HEIGHT, _
-             BufferType, CamImage.ImagePixelSize.im_pix_size_8_bit, -1)
+             BufferType, CamImage.ImagePixelSize.BUFFER_HOST_BYTE, -1)
 
         vsCamImageA(1) = New CamImage( _
              vsEnviron.oVisionEnv, vsCamImageA(0).oCamImage, 0, _
              IMAGE_WIDTH, IMAGE_HEIGHT, BufferType, _
-             CamImage.ImagePixelSize.im_pix_size_8_bit, -1)
+             CamImage.ImagePixelSize.BUFFER_HOST_BYTE, -1)
 
         vsCamImageDiffs = New CamImage( _
              vsEnviron.oVisionEnv, vsCamImageA(0).oCamImage, 0, _
              IMAGE_WIDTH, IMAGE_HEIGHT, BufferType, _
-             CamImage.ImagePixelSize.im_pix_size_8_bit, -1 _
+             CamImage.ImagePixelSize.BUFFER_HOST_BYTE, -1 _
         )
 
         ' Only the 640 x 480 region centred at (319.5, 239.5) is processed, not the full 1920 x
@@ -355,7 +355,7 @@ Partial Public Class CameraTestForm
         ' And the tool to remove the background Noise
         vbEdgeFilter1 = New EdgeFilter( _
              vsCamImageDiffs.oCamImage, 7, tToolRect, _
-             EdgeFilter.Method.PVET_METHOD_Sobel, -1, vsCamImageDiffs.oCamImage, _
+             EdgeFilter.Method.EFILTER_SOBEL, -1, vsCamImageDiffs.oCamImage, _
              7, 0 _
         )
 
@@ -376,14 +376,14 @@ Partial Public Class CameraTestForm
         ' Then count what is still left after that.
 
         yCounter = New CountPixels( _
-             vsCamImageDiffs.oCamImage, CountPixels.Mode.BrightPixels, _
+             vsCamImageDiffs.oCamImage, CountPixels.Mode.PIXCNTR_BINARY_STATS, _
              7, tToolRect, -1 _
         )
 
         ' This acquires the initial image. DON'T wait this time. Get the image
         ' on its way in from the camera, and then while its coming in, start
         ' processing (This is buffered acquisition)
-        If (vsCamImageA(0).Acquire(CamImage.Wait.NoWait) < 0) Then
+        If (vsCamImageA(0).Acquire(CamImage.Wait.ACQUIRE_NOWAIT) < 0) Then
             Console.WriteLine("Image acquire failed")
             Console.WriteLine(vsCamImageA(0).ErrorString)
         Else
@@ -397,7 +397,7 @@ Partial Public Class CameraTestForm
                 ' This takes our image on its way in. When it comes in, we'll do image processing
                 ' on the image NOW. After we are done processing, THEN we'll wait for the next
                 ' image to be acquired (we queued up the acquisition during the previous iteration).
-                If (vsCamImageA(a).Acquire(CamImage.Wait.NoWait) < 0) Then
+                If (vsCamImageA(a).Acquire(CamImage.Wait.ACQUIRE_NOWAIT) < 0) Then
                     Console.WriteLine("Image acquire failed")
                     Console.WriteLine(vsCamImageA(a).ErrorString)
                     ' Leaving here skips the display but still releases the tools and both frame
@@ -643,7 +643,7 @@ Cleanup:
 
         ' The template rectangle is converted with the calibration just made on vsCamImage, so
         ' this must follow SquaresCalibrate.
-        If (vsCamImage.ConvertRect(CamImage.ConvType.ImageToPhysical, tCalibToolRect, _
+        If (vsCamImage.ConvertRect(CamImage.ConvType.IMRECT_TO_VSRECT, tCalibToolRect, _
              tCalibImRect) <> 0) Then
             Console.WriteLine("ConvertRect failed")
         End If
@@ -682,7 +682,7 @@ Cleanup:
         tCalibImRect.iHeight = IMAGE_HEIGHT
 
         If (vsCamImage.ConvertRect( _
-             CamImage.ConvType.ImageToPhysical, vbFinderToolRect, tCalibImRect _
+             CamImage.ConvType.IMRECT_TO_VSRECT, vbFinderToolRect, tCalibImRect _
         ) <> 0) Then
             Console.WriteLine("ConvertRect failed")
         End If
@@ -861,7 +861,7 @@ AllDone:
         ' report below.
         ElapsedTime.Seconds()
         For i = 1 To 100
-            If (vsCamImage.Acquire(CamImage.Wait.WaitForImage) < 0) Then
+            If (vsCamImage.Acquire(CamImage.Wait.ACQUIRE_WAIT_COMPLETE) < 0) Then
                 Console.WriteLine("Image acquire failed")
                 Console.WriteLine(vsCamImage.ErrorString)
             End If
@@ -898,7 +898,7 @@ AllDone:
             vsCamImageMulti(iTstImgs) = New CamImage( _
                  vsEnviron.oVisionEnv, 0, 0, _
                  IMAGE_WIDTH, IMAGE_HEIGHT, _
-                 BufferType, CamImage.ImagePixelSize.im_pix_size_8_bit, -1 _
+                 BufferType, CamImage.ImagePixelSize.BUFFER_HOST_BYTE, -1 _
             )
 
             Dim vbCamImageInfo As CamImage.CamImageInfo
@@ -925,7 +925,7 @@ AllDone:
         ' camera 1, is waited on below before the clock is read, using the iReason it returned.
         For iTstAcqs = 1 To 500
             For iTstImgs = 0 To 1
-                iReason = vsCamImageMulti(iTstImgs).Acquire(CamImage.Wait.NoWait)
+                iReason = vsCamImageMulti(iTstImgs).Acquire(CamImage.Wait.ACQUIRE_NOWAIT)
                 If (iReason < 0) Then
                     Console.WriteLine("Image acquire failed")
                     Console.WriteLine(vsCamImageMulti(iTstImgs).ErrorString)
@@ -935,7 +935,7 @@ AllDone:
             Next iTstImgs
         Next iTstAcqs
 
-        If (vsCamImageMulti(1).WaitAcquire(iReason, CamImage.Wait.WaitForImage) <> 0) Then
+        If (vsCamImageMulti(1).WaitAcquire(iReason, CamImage.Wait.ACQUIRE_WAIT_COMPLETE) <> 0) Then
             Console.WriteLine("WaitAcquire failed")
             Console.WriteLine(vsCamImageMulti(1).ErrorString)
         Else

@@ -48,7 +48,7 @@ Partial Public Class CameraTestForm
         ' This is skipped for FIREWIRE.
         If AcqHardware <> VisionEnviron.AcquireHardware.FIREWIRE Then
             vsEnvInfo.Inq()
-            vsEnvInfo.eAcquireHardware = VisionEnviron.AcquireHardware.NONE
+            vsEnvInfo.eAcquireHardware = VisionEnviron.AcquireHardware.ACQUIRE_NONE
             ' A True result from Set is treated as failure.
             If vsEnvInfo.Set() Then Console.WriteLine("vsEnvInfo.Set() failed")
             vsEnvInfo.eAcquireHardware = AcqHardware
@@ -72,13 +72,13 @@ Partial Public Class CameraTestForm
         If tCountRotPixels Is Nothing Then
             tCountRotPixels = New CountRotPixels(vsCamImage.oCamImage)
         End If
-        tCountRotPixels.eMode = CountRotPixels.Mode.COUNT_ROT_PIXELS_GRAYSCALE
+        tCountRotPixels.eMode = CountRotPixels.Mode.PIXCNT_ROT_GRAYSCALE_STATS
         tCountRotPixels.yCircular = 0 'FALSE
         tCountRotPixels.yCountWhitePixels = -1 ' -1 means unknown (calculate if needed)
         tCountRotPixels.yComputeMinPixelExactly = -1 ' calculates if needed
         ' The mode is set to grayscale just above, so this branch picks 20. The value 80 only
         ' applies if eMode changes.
-        If tCountRotPixels.eMode = CountRotPixels.Mode.COUNT_ROT_PIXELS_BINARY_COUNT Then
+        If tCountRotPixels.eMode = CountRotPixels.Mode.PIXCNT_ROT_BINARY_STATS Then
             tCountRotPixels.iEdgeThreshold = 80
         Else
             tCountRotPixels.iEdgeThreshold = 20
@@ -111,18 +111,18 @@ Partial Public Class CameraTestForm
         Console.WriteLine("CountRotPixels with mask area " & tCountRotPixels.iMaskPixelCount & " returned:")
 
         Select Case tCountRotPixels.eMode
-            Case CountRotPixels.Mode.COUNT_ROT_PIXELS_BINARY_COUNT
+            Case CountRotPixels.Mode.PIXCNT_ROT_BINARY_STATS
                 Console.WriteLine("Bin count = " & tCountRotPixels.iBinaryCount & _
                         ", Centroid = (" & tCountRotPixels.dCentroid(0) & _
                         ", " & tCountRotPixels.dCentroid(1) & ")")
-            Case CountRotPixels.Mode.COUNT_ROT_PIXELS_GRAYSCALE
+            Case CountRotPixels.Mode.PIXCNT_ROT_GRAYSCALE_STATS
                 Console.WriteLine("Pixel sum = " & tCountRotPixels.dPixelSum & _
                     ", SumSq = " & tCountRotPixels.dPixelSumSqr & _
                     ", iMinPix = " & tCountRotPixels.iMinPixelVal & _
                     ", iMaxPix = " & tCountRotPixels.iMaxPixelVal & _
                     ", mean = " & tCountRotPixels.dMean & _
                     ", StdDev = " & tCountRotPixels.dStdDev)
-            Case CountRotPixels.Mode.COUNT_ROT_PIXELS_EDGE_COUNT
+            Case CountRotPixels.Mode.PIXCNT_ROT_EDGE_COUNT
                 Console.WriteLine("Edge count = " & tCountRotPixels.iEdgeCount)
         End Select
     End Sub
@@ -160,9 +160,9 @@ Partial Public Class CameraTestForm
                 If tCountRotPixels(k, j) Is Nothing Then
                     tCountRotPixels(k, j) = New CountRotPixels(vsCamImage.oCamImage)
                 End If
-                tCountRotPixels(k, j).eMode = CountRotPixels.Mode.COUNT_ROT_PIXELS_EDGE_COUNT
+                tCountRotPixels(k, j).eMode = CountRotPixels.Mode.PIXCNT_ROT_EDGE_COUNT
                 tCountRotPixels(k, j).yCircular = -1
-                If tCountRotPixels(k, j).eMode = CountRotPixels.Mode.COUNT_ROT_PIXELS_BINARY_COUNT Then
+                If tCountRotPixels(k, j).eMode = CountRotPixels.Mode.PIXCNT_ROT_BINARY_STATS Then
                     tCountRotPixels(k, j).iEdgeThreshold = 128
                 Else
                     tCountRotPixels(k, j).iEdgeThreshold = 20
@@ -234,7 +234,7 @@ Partial Public Class CameraTestForm
         Dim jj As Integer
         Dim startTime, endTime As Double
         Const Count As Integer = 100
-        tFileIO.eFileType = LoadStoreImage.FileType.PNG
+        tFileIO.eFileType = LoadStoreImage.FileType.FFORMAT_PNG
         tFileIO.pcFileName = "Monochrome.png"
         ' DateAndTime.Timer counts seconds since midnight, so a run that crosses midnight gives a
         ' negative average.
@@ -253,7 +253,7 @@ Partial Public Class CameraTestForm
 
 
     Private Sub SaveRed_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveRed.Click
-        tFileIO.eFileType = LoadStoreImage.FileType.BMP
+        tFileIO.eFileType = LoadStoreImage.FileType.FFORMAT_BMP
         tFileIO.pcFileName = "Red.bmp"
         If tFileIO.SaveImageData(vsCamImage.oRedImage) Then
             Console.WriteLine("Failed to save image Red.bmp")
@@ -265,7 +265,7 @@ Partial Public Class CameraTestForm
 
 
     Private Sub SaveGreen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveGreen.Click
-        tFileIO.eFileType = LoadStoreImage.FileType.BMP
+        tFileIO.eFileType = LoadStoreImage.FileType.FFORMAT_BMP
         tFileIO.pcFileName = "Green.bmp"
         If tFileIO.SaveImageData(vsCamImage.oGreenImage) Then
             Console.WriteLine("Failed to save image Green.bmp")
@@ -276,7 +276,7 @@ Partial Public Class CameraTestForm
     End Sub
 
     Private Sub SaveBlue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveBlue.Click
-        tFileIO.eFileType = LoadStoreImage.FileType.BMP
+        tFileIO.eFileType = LoadStoreImage.FileType.FFORMAT_BMP
         tFileIO.pcFileName = "Blue.bmp"
         If tFileIO.SaveImageData(vsCamImage.oBlueImage) Then
             Console.WriteLine("Failed to save image BLue.bmp")
@@ -287,7 +287,7 @@ Partial Public Class CameraTestForm
     End Sub
 
     Private Sub LoadImage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LoadImage.Click
-        tFileIO.eFileType = LoadStoreImage.FileType.BMP
+        tFileIO.eFileType = LoadStoreImage.FileType.FFORMAT_BMP
         tFileIO.pcFileName = "Part1.bmp"
         ' The loop runs 11 times because 0 To 10 includes both ends.
         For i = 0 To 10
@@ -549,7 +549,7 @@ Partial Public Class CameraTestForm
                IMAGE_WIDTH, _
                IMAGE_HEIGHT, _
                BufferType, _
-               CamImage.ImagePixelSize.GRAYSCALE_8BITS, _
+               CamImage.ImagePixelSize.BUFFER_HOST_BYTE, _
                -1)
 
         ' Copy

@@ -72,7 +72,7 @@ Partial Public Class CameraTestForm
          tLineFitter.tToolRect.dAngle = 181
          tLineFitter.tToolRect.dWidth = 177
          tLineFitter.tToolRect.dHeight = 67
-         tLineFitter.sUseWhichEdges = ObmeRel.LineFitter.UseWhichEdges.automatic
+         tLineFitter.sUseWhichEdges = ObmeRel.LineFitter.UseWhichEdges.FITLINE_MAX_GRADIENTS
          tLineFitter.eDisplayMode = DisplayMode.Green
          If tLineFitter.FitLine() <> 0 Then
             Console.WriteLine("FitLine failed")
@@ -115,7 +115,7 @@ Partial Public Class CameraTestForm
          tLineFitter.tToolRect.dAngle = -90
          tLineFitter.tToolRect.dWidth = 142
          tLineFitter.tToolRect.dHeight = 70
-         tLineFitter.sUseWhichEdges = ObmeRel.LineFitter.UseWhichEdges.automatic
+         tLineFitter.sUseWhichEdges = ObmeRel.LineFitter.UseWhichEdges.FITLINE_MAX_GRADIENTS
          tLineFitter.eDisplayMode = DisplayMode.Green
          If tLineFitter.FitLine() <> 0 Then
             Console.WriteLine("FitLine failed")
@@ -158,7 +158,7 @@ Partial Public Class CameraTestForm
          tLineFitter.tToolRect.dAngle = 0
          tLineFitter.tToolRect.dWidth = 179
          tLineFitter.tToolRect.dHeight = 57
-         tLineFitter.sUseWhichEdges = ObmeRel.LineFitter.UseWhichEdges.automatic
+         tLineFitter.sUseWhichEdges = ObmeRel.LineFitter.UseWhichEdges.FITLINE_MAX_GRADIENTS
          tLineFitter.eDisplayMode = DisplayMode.Green
          If tLineFitter.FitLine() <> 0 Then
             Console.WriteLine("FitLine failed")
@@ -201,7 +201,7 @@ Partial Public Class CameraTestForm
          tLineFitter.tToolRect.dAngle = 89
          tLineFitter.tToolRect.dWidth = 137
          tLineFitter.tToolRect.dHeight = 59
-         tLineFitter.sUseWhichEdges = ObmeRel.LineFitter.UseWhichEdges.automatic
+         tLineFitter.sUseWhichEdges = ObmeRel.LineFitter.UseWhichEdges.FITLINE_MAX_GRADIENTS
          tLineFitter.eDisplayMode = DisplayMode.Green
          If tLineFitter.FitLine() <> 0 Then
             Console.WriteLine("FitLine failed")
@@ -378,7 +378,7 @@ Partial Public Class CameraTestForm
       tArcFitter.yBrightCircle = 0
       tArcFitter.sMaxEdgePoints = 200
       tArcFitter.eDisplayMode = ObmeRel.DisplayMode.EdgeGraphic
-      tArcFitter.eDrawEdgePoints = ArcFitter.DrawEdgePoints.show
+      tArcFitter.eDrawEdgePoints = ArcFitter.DrawEdgePoints.DRAW_ALL_EDGE_POINTS
 
       If tArcFitter.FitArc() <> 0 Then
          Console.WriteLine("FitArc failed")
@@ -424,9 +424,9 @@ Partial Public Class CameraTestForm
             ' Every image after (0,0) is created with the handle of image (0,0). The loop order
             ' guarantees (0,0) exists before any of them.
             If iFileY = 0 And iFileX = 0 Then
-               vsImage(iFileY, iFileX) = New CamImage(vsEnviron.oVisionEnv, 0, 0, iWidth, iHeight, CamImage.ImageBufType.normal, CamImage.ImagePixelSize.BpP24, -1)
+               vsImage(iFileY, iFileX) = New CamImage(vsEnviron.oVisionEnv, 0, 0, iWidth, iHeight, CamImage.ImageBufType.SINGLE_BUFFER, CamImage.ImagePixelSize.BpP24, -1)
             Else
-               vsImage(iFileY, iFileX) = New CamImage(vsEnviron.oVisionEnv, 0, vsImage(0, 0).oCamImage, iWidth, iHeight, CamImage.ImageBufType.normal, CamImage.ImagePixelSize.BpP24, -1)
+               vsImage(iFileY, iFileX) = New CamImage(vsEnviron.oVisionEnv, 0, vsImage(0, 0).oCamImage, iWidth, iHeight, CamImage.ImageBufType.SINGLE_BUFFER, CamImage.ImagePixelSize.BpP24, -1)
             End If
          Next iFileX
       Next iFileY
@@ -574,7 +574,7 @@ Partial Public Class CameraTestForm
       ' Input and output are the same image, so each DoIt smooths the previous result. The three
       ' passes below compound the smoothing, and the image changes on screen between passes.
       vsConvolve = New ObmeRel.Convolve(vsCamImage.oCamImage, 7, vsOnRect, vsCamImage.oCamImage)
-      vsConvolve.vbFilterType = ObmeRel.Convolve.FilterType.SmoothY 'smooth in Y
+      vsConvolve.vbFilterType = ObmeRel.Convolve.FilterType.CONV_FILTER_LOWPASS_V 'smooth in Y
       vsConvolve.eOutDisplayMode = ObmeRel.DisplayMode.Green
       vsConvolve.yAbsoluteValue = 0 'dont take absolute value
 

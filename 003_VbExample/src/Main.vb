@@ -5,7 +5,7 @@ Module Main
     '  The main entry point for the application.
     '</summary>
     <STAThread()>
-    Public Sub RunApplication()
+    Public Sub Main()
         Console.WriteLine("VbExample Main started...")
 
         While True

@@ -116,7 +116,7 @@ Partial Public Class CameraTestForm
         For i = 1 To iTotalFrames
             'Get image, need to check for error
             If AcqWaitCheckBox.Checked Then
-                iIndex = vsCamImgRoll.Acquire(CamImage.Wait.ACQ_WAIT)
+                iIndex = vsCamImgRoll.Acquire(CamImage.Wait.ACQUIRE_WAIT_COMPLETE)
                 If (iIndex < 0) Then
                     Console.WriteLine("Image acquire failed")
                     Console.WriteLine(vsCamImgRoll.ErrorString())
@@ -125,7 +125,7 @@ Partial Public Class CameraTestForm
                 ' Only in this branch does a failed acquire leave the loop, jumping past
                 ' WaitAcquire and the AOI read-back. An ACQ_WAIT failure is logged and the loop
                 ' continues.
-                iIndex = vsCamImgRoll.Acquire(CamImage.Wait.START_WAIT)
+                iIndex = vsCamImgRoll.Acquire(CamImage.Wait.ACQUIRE_WAIT_START)
                 If (iIndex < 0) Then
                     Console.WriteLine("Image acquire failed")
                     Console.WriteLine(vsCamImgRoll.ErrorString())
@@ -136,7 +136,7 @@ Partial Public Class CameraTestForm
 
         'Wait for last image, even if started with ACQ_WAIT, need to make sure it's done
         'Should check returned value for success
-        If (vsCamImgRoll.WaitAcquire(iIndex, CamImage.Wait.ACQ_WAIT) <> 0) Then
+        If (vsCamImgRoll.WaitAcquire(iIndex, CamImage.Wait.ACQUIRE_WAIT_COMPLETE) <> 0) Then
             Console.WriteLine("WaitAcquire failed")
             Console.WriteLine(vsCamImageB.ErrorString())
         Else
@@ -186,10 +186,10 @@ ShowImage:
 
         If (ColorBufferCheckBox.Checked) Then
             vsCamImageAOI = New CamImage(vsEnviron.oVisionEnv, 0, 0, aoiImageWidth, aoiImageHeight,
-                                    CamImage.ImageBufType.COLOR_BUF, CamImage.ImagePixelSize.DEFAULT_FORMAT, -1)
+                                    CamImage.ImageBufType.COLOR_BUFFER, CamImage.ImagePixelSize.DEFAULT_FORMAT, -1)
         Else
             vsCamImageAOI = New CamImage(vsEnviron.oVisionEnv, 0, 0, aoiImageWidth, aoiImageHeight,
-                                    CamImage.ImageBufType.MONO8_BUF, CamImage.ImagePixelSize.DEFAULT_FORMAT, -1)
+                                    CamImage.ImageBufType.SINGLE_BUFFER, CamImage.ImagePixelSize.DEFAULT_FORMAT, -1)
         End If
 
 
@@ -546,9 +546,9 @@ Public Class Live4CamClass
     Private yKeepLooping As Integer
     Private yThreadActive As Integer = 0
     Private tCopy(4) As Copy
-    Private DisplayBufferType As CamImage.ImageBufType = CamImage.ImageBufType.COLOR_BUF
+    Private DisplayBufferType As CamImage.ImageBufType = CamImage.ImageBufType.COLOR_BUFFER
     Private tColorCopy(4, 3) As Copy
-    Private CamBufferType As CamImage.ImageBufType = CamImage.ImageBufType.COLOR_BUF
+    Private CamBufferType As CamImage.ImageBufType = CamImage.ImageBufType.COLOR_BUFFER
     Sub New()
 
         Dim vsToolRect(4) As vbVsToolRect
@@ -774,7 +774,7 @@ Public Class Live4CamClass
                 ' Cameras are acquired one after another with ACQ_WAIT, so one display round takes
                 ' at least the sum of their acquisition times. A failed acquire is only logged;
                 ' the copies below still run on whatever that buffer holds.
-                iIndex = vsCamImg(iCam).Acquire(CamImage.Wait.ACQ_WAIT)
+                iIndex = vsCamImg(iCam).Acquire(CamImage.Wait.ACQUIRE_WAIT_COMPLETE)
                 If (iIndex < 0) Then
                     Console.WriteLine("Image acquire failed")
                     Console.WriteLine(vsCamImg(iCam).ErrorString())
