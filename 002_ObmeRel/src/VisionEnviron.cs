@@ -159,18 +159,18 @@ namespace ObmeRel
                         this.iPortDevice[i].IPname = Text(ports[i].IPname);
                     }
                     this.iNumDSCamsDetected = info->iNumDSCamsDetected;
-                    this.DirectShowCameras = new VsDirectShowCameras[info->iNumDSCamsDetected];
+                    this.DirectShowCameras = new VsDirectShowCameras[8];
                     VsStDSCamera* cameras = (VsStDSCamera*)info->DirectShowCameras;
-                    for (int i = 0; i < this.iNumDSCamsDetected; i++)
+                    for (int i = 0; i < 8; i++)
                     {
                         VsStDSCamera* cam = cameras + i;
                         VsDirectShowCameras managed = default(VsDirectShowCameras);
                         managed.DeviceName = Text(cam->DeviceName);
                         managed.iNumResolutions = cam->iNumResolutions;
                         managed.iVirtualCamNum = cam->iVirtualCamNum;
-                        managed.tResolutions = new VsDSResolutions[cam->iNumResolutions];
+                        managed.tResolutions = new VsDSResolutions[16];
                         VsStDSResolutions* resolutions = (VsStDSResolutions*)cam->tResolutions;
-                        for (int r = 0; r < cam->iNumResolutions; r++)
+                        for (int r = 0; r < 16; r++)
                         {
                             VsStDSResolutions* res = resolutions + r;
                             managed.tResolutions[r].iResolution = res->iResolution;
@@ -188,9 +188,9 @@ namespace ObmeRel
                         }
                         managed.iSelectedResolution = cam->iSelectedResolution;
                         managed.iNumProperties = cam->iNumProperties;
-                        managed.tProperties = new VsDSProperties[cam->iNumProperties];
+                        managed.tProperties = new VsDSProperties[16];
                         VsStDSProperties* properties = (VsStDSProperties*)cam->tProperties;
-                        for (int p = 0; p < cam->iNumProperties; p++)
+                        for (int p = 0; p < 16; p++)
                         {
                             VsStDSProperties* prop = properties + p;
                             managed.tProperties[p].PropertyName = Text(prop->PropertyName);
@@ -211,9 +211,9 @@ namespace ObmeRel
                         this.DirectShowCameras[i] = managed;
                     }
                     this.iNumGenieCamsDetected = info->iNumGenieCamsDetected;
-                    this.GenieCameras = new VsGenieCameras[info->iNumGenieCamsDetected];
+                    this.GenieCameras = new VsGenieCameras[8];
                     VsStGenieCamera* genies = (VsStGenieCamera*)info->GenieCameras;
-                    for (int i = 0; i < this.iNumGenieCamsDetected; i++)
+                    for (int i = 0; i < 8; i++)
                     {
                         this.GenieCameras[i].MACname = Text(genies[i].MACname);
                         this.GenieCameras[i].iVirtualCamNum = genies[i].iVirtualCamNum;

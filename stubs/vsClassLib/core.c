@@ -791,8 +791,7 @@ VS_API int32_t vsFill(vsHandle oCamImage, uint32_t uValue)
     return 0;
 }
 
-/* The rect's pixels row by row along its own axes: pixel (i, j) sits at s = i - (W-1)/2, t = j - (H-1)/2.
- * iDepth is the bytes per pixel of the caller's buffer (1: grey; 2: grey in the low byte of a 16-bit word). */
+/* The rect's pixels row by row along its own axes: pixel (i, j) sits at s = i - (W-1)/2, t = j - (H-1)/2. */
 static int rectWalk(VsImg *img, const VsStToolRect *r, int *W, int *H, VsPixRect *pr)
 {
     vsToolRectToPix(img, r, pr);
@@ -801,26 +800,32 @@ static int rectWalk(VsImg *img, const VsStToolRect *r, int *W, int *H, VsPixRect
     return *W > 0 && *H > 0;
 }
 
+static int rectPixel(VsImg *img, const VsPixRect *pr, int W, int H, double i, double j)
+{
+    double x, y;
+    vsPixRectPoint(pr, (i - (W - 1) * 0.5) * pr->w / W, (j - (H - 1) * 0.5) * pr->h / H, &x, &y);
+    int px = (int)floor(x + 0.5), py = (int)floor(y + 0.5);
+    return (px >= 0 && py >= 0 && px < img->iWidth && py < img->iHeight) ? *vsPix(img, px, py) : 0;
+}
+
+/* iDepth is the pyramid level: 1 reads every pixel, 2 the means of 2 x 2 blocks (a rect of half the size), ... */
 VS_API int32_t vsReadRect(vsHandle oCamImage, const VsStToolRect *ptToolRect, int32_t iDepth, uint8_t *pbDst, int32_t iDstLen)
 {
     VsImg *img = vsImg(oCamImage);
     VsPixRect pr;
     int W, H;
-    if (!img || !ptToolRect || !pbDst || iDepth < 1 || iDepth > 2 || !rectWalk(img, ptToolRect, &W, &H, &pr))
+    if (!img || !ptToolRect || !pbDst || iDepth < 1 || iDepth > 8 || !rectWalk(img, ptToolRect, &W, &H, &pr))
         return -1;
-    if ((int64_t)W * H * iDepth > iDstLen)
+    int step = 1 << (iDepth - 1), OW = W / step, OH = H / step;
+    if (OW < 1 || OH < 1 || (int64_t)OW * OH > iDstLen)
         return -1;
-    double sx = pr.w / W, sy = pr.h / H;
-    for (int j = 0; j < H; j++)
-        for (int i = 0; i < W; i++) {
-            double x, y;
-            vsPixRectPoint(&pr, (i - (W - 1) * 0.5) * sx, (j - (H - 1) * 0.5) * sy, &x, &y);
-            int px = (int)floor(x + 0.5), py = (int)floor(y + 0.5);
-            uint8_t v = (px >= 0 && py >= 0 && px < img->iWidth && py < img->iHeight) ? *vsPix(img, px, py) : 0;
-            size_t k = ((size_t)j * W + i) * iDepth;
-            pbDst[k] = v;
-            if (iDepth == 2)
-                pbDst[k + 1] = 0;
+    for (int j = 0; j < OH; j++)
+        for (int i = 0; i < OW; i++) {
+            int sum = 0;
+            for (int b = 0; b < step; b++)
+                for (int a = 0; a < step; a++)
+                    sum += rectPixel(img, &pr, W, H, i * step + a, j * step + b);
+            pbDst[(size_t)j * OW + i] = (uint8_t)((sum + step * step / 2) / (step * step));
         }
     return 0;
 }
@@ -832,11 +837,10 @@ VS_API int32_t vsWriteRect(vsHandle oCamImage, const VsStToolRect *ptToolRect, c
     int W, H;
     if (!img || !ptToolRect || !pbSrc || !rectWalk(img, ptToolRect, &W, &H, &pr) || (int64_t)W * H > iSrcLen)
         return -1;
-    double sx = pr.w / W, sy = pr.h / H;
     for (int j = 0; j < H; j++)
         for (int i = 0; i < W; i++) {
             double x, y;
-            vsPixRectPoint(&pr, (i - (W - 1) * 0.5) * sx, (j - (H - 1) * 0.5) * sy, &x, &y);
+            vsPixRectPoint(&pr, (i - (W - 1) * 0.5) * pr.w / W, (j - (H - 1) * 0.5) * pr.h / H, &x, &y);
             int px = (int)floor(x + 0.5), py = (int)floor(y + 0.5);
             if (px >= 0 && py >= 0 && px < img->iWidth && py < img->iHeight)
                 *vsPix(img, px, py) = pbSrc[(size_t)j * W + i];

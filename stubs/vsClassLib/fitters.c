@@ -7,6 +7,12 @@
  * above the threshold an edge, at the pixel boundary where it lies.  Lines are fitted by total least
  * squares and circles by least squares, each followed by rounds that drop outlying points.
  *
+ * Line fitter: sMaxEdgePoints scans spread across the rect's width, each running along its height; per
+ * scan one edge: NEAREST_DARK / NEAREST_LIGHT the one whose far side (away from the rect's centre line) is
+ * dark / light nearest that line, NEAREST_NOMINAL the nearest, MAX_GRADIENTS the strongest, BlackToWhite
+ * the strongest dark-to-light, MAX_CONCENTRATION the one on the line most scans agree on (a small Hough
+ * search over tilts).
+ *
  * Arc fitter edge choice: yBrightCircle == 0 means a dark disc on a light ground, so the wanted edges go
  * dark-to-light outwards (else light-to-dark).  MIDDLE/INNER/OUTER/bright keep only edges of that polarity
  * and take, per ray, the one nearest the nominal radius / the innermost / the outermost / the strongest;

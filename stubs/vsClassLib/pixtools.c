@@ -1,8 +1,8 @@
 /*
  * pixtools.c - STAND-IN for the native vision library: the pixel tools.
  *
- * Copy, Threshold, Convolve, EdgeFilter, binary and grey morphology, Boxcar, Arithmetic, Transform,
- * Histogram, Projection, pixel counting in upright and rotated rects, AutoGainOffset and ClearGrip.
+ * Copy, Threshold, Convolve, EdgeFilter, binary and grey morphology, Boxcar, Arithmetic and Transform
+ * (the measuring pixel tools are in pixcount.c).
  * The real tools run pipelined on the maker's image hardware with many more options; these do the
  * plain version of each operation on the 8-bit grey plane of the handles they are given: 3x3
  * neighbourhoods, nearest or bilinear sampling, exact counts.  A tool with an output image writes the
