@@ -47,13 +47,13 @@ namespace ObmeRel
         }
 
         /// <summary>
-        /// Least squares of y ~ sum(a[k] * x[k]) over the rows; a tiny ridge keeps it solvable when the
-        /// inputs are dependent (then it gives the smallest coefficients that fit).
+        /// Least squares of y ~ sum(a[k] * x[k]) over the rows. When the inputs are dependent (all points in one
+        /// plane, say) a tiny ridge keeps it solvable, giving the smallest coefficients that fit.
         /// </summary>
         private static double[] FitLinear(double[][] x, double[] y)
         {
             int m = x[0].Length;
-            double[,] a = new double[m, m + 1];
+            double[,] normal = new double[m, m + 1];
             double trace = 0.0;
             for (int r = 0; r < x.Length; r++)
             {
@@ -61,57 +61,66 @@ namespace ObmeRel
                 {
                     for (int j = 0; j < m; j++)
                     {
-                        a[i, j] += x[r][i] * x[r][j];
+                        normal[i, j] += x[r][i] * x[r][j];
                     }
-                    a[i, m] += x[r][i] * y[r];
+                    normal[i, m] += x[r][i] * y[r];
                 }
             }
             for (int i = 0; i < m; i++)
             {
-                trace += a[i, i];
+                trace += normal[i, i];
             }
-            for (int i = 0; i < m; i++)
+            for (double ridge = 0.0; ; ridge = 1e-9 * trace / m)
             {
-                a[i, i] += 1e-12 * trace;
-            }
-            for (int c = 0; c < m; c++)
-            {
-                int p = c;
-                for (int r = c + 1; r < m; r++)
+                double[,] a = (double[,])normal.Clone();
+                for (int i = 0; i < m; i++)
                 {
-                    if (Math.Abs(a[r, c]) > Math.Abs(a[p, c]))
+                    a[i, i] += ridge;
+                }
+                bool singular = false;
+                for (int c = 0; c < m && !singular; c++)
+                {
+                    int p = c;
+                    for (int r = c + 1; r < m; r++)
                     {
-                        p = r;
-                    }
-                }
-                for (int k = 0; k <= m; k++)
-                {
-                    double t = a[c, k];
-                    a[c, k] = a[p, k];
-                    a[p, k] = t;
-                }
-                if (a[c, c] == 0.0)
-                {
-                    return null;
-                }
-                for (int r = 0; r < m; r++)
-                {
-                    if (r != c)
-                    {
-                        double f = a[r, c] / a[c, c];
-                        for (int k = c; k <= m; k++)
+                        if (Math.Abs(a[r, c]) > Math.Abs(a[p, c]))
                         {
-                            a[r, k] -= f * a[c, k];
+                            p = r;
+                        }
+                    }
+                    for (int k = 0; k <= m; k++)
+                    {
+                        double t = a[c, k];
+                        a[c, k] = a[p, k];
+                        a[p, k] = t;
+                    }
+                    singular = Math.Abs(a[c, c]) <= 1e-12 * trace;
+                    for (int r = 0; r < m && !singular; r++)
+                    {
+                        if (r != c)
+                        {
+                            double f = a[r, c] / a[c, c];
+                            for (int k = c; k <= m; k++)
+                            {
+                                a[r, k] -= f * a[c, k];
+                            }
                         }
                     }
                 }
+                if (!singular)
+                {
+                    double[] result = new double[m];
+                    for (int i = 0; i < m; i++)
+                    {
+                        result[i] = a[i, m] / a[i, i];
+                    }
+                    return result;
+                }
+                if (ridge > 0.0 || trace == 0.0)
+                {
+                    return null;
+                }
             }
-            double[] result = new double[m];
-            for (int i = 0; i < m; i++)
-            {
-                result[i] = a[i, m] / a[i, i];
-            }
-            return result;
         }
 
         /// <summary>

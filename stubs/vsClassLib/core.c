@@ -804,7 +804,7 @@ static int rectPixel(VsImg *img, const VsPixRect *pr, int W, int H, double i, do
 {
     double x, y;
     vsPixRectPoint(pr, (i - (W - 1) * 0.5) * pr->w / W, (j - (H - 1) * 0.5) * pr->h / H, &x, &y);
-    int px = (int)floor(x + 0.5), py = (int)floor(y + 0.5);
+    int px = (int)ceil(x - 0.5), py = (int)ceil(y - 0.5);   /* halves go down, as in vsPixRectBounds */
     return (px >= 0 && py >= 0 && px < img->iWidth && py < img->iHeight) ? *vsPix(img, px, py) : 0;
 }
 
@@ -841,7 +841,7 @@ VS_API int32_t vsWriteRect(vsHandle oCamImage, const VsStToolRect *ptToolRect, c
         for (int i = 0; i < W; i++) {
             double x, y;
             vsPixRectPoint(&pr, (i - (W - 1) * 0.5) * pr.w / W, (j - (H - 1) * 0.5) * pr.h / H, &x, &y);
-            int px = (int)floor(x + 0.5), py = (int)floor(y + 0.5);
+            int px = (int)ceil(x - 0.5), py = (int)ceil(y - 0.5);   /* halves go down, as in vsPixRectBounds */
             if (px >= 0 && py >= 0 && px < img->iWidth && py < img->iHeight)
                 *vsPix(img, px, py) = pbSrc[(size_t)j * W + i];
         }

@@ -94,12 +94,14 @@ static int createTemplate(vsHandle oCamImage, const VsStToolRect *ptToolRect, in
 VS_API int32_t vsCreate2DTemplate(vsHandle oCamImage, const VsStToolRect *ptToolRect, int32_t iDepth, int32_t iFlags,
                                   VsStCTemplate *pt)
 {
+    (void)iFlags;                       /* template options: the stand-in's templates have none */
     return createTemplate(oCamImage, ptToolRect, iDepth, pt, 0);
 }
 
 VS_API int32_t vsCreate1DTemplate(vsHandle oCamImage, const VsStToolRect *ptToolRect, int32_t iDepth, int32_t iFlags,
                                   VsStCTemplate *pt)
 {
+    (void)iFlags;
     return createTemplate(oCamImage, ptToolRect, iDepth, pt, 1);
 }
 
@@ -143,6 +145,7 @@ VS_API int32_t vsSaveTemplate(VsStCTemplate *pt, const char *pcFileName)
 VS_API int32_t vsLoadTemplate(int64_t lHandle, const char *pcFileName, int32_t iArg2, int32_t iArg3, int32_t iArg4,
                               int32_t yReUseTemplate, VsStCTemplate *pt)
 {
+    (void)iArg3, (void)iArg4, (void)yReUseTemplate;   /* iArg2 != 0: a 1-D template; the struct is always reused */
     if (!pt)
         return -1;
     if (pt->iStructType != VS_ST_CTEMPLATE) {

@@ -220,6 +220,14 @@ static const VsFlagName kEdgeFilter[] = {
     {0x40000u, "EFILTER_BIG_CHANGE"},
     {0x80000u, "EFILTER_SMALL_CHANGE"},
     {0, NULL}};
+static const VsFlagName kEdgeLocator[] = {
+    {0x1u, "EDGELOC_INVALID_CAM_IMAGE"},
+    {0x2u, "EDGELOC_INVALID_LENGTH"},
+    {0x4u, "EDGELOC_LINE_OUTSIDE_IMAGE"},
+    {0x8u, "EDGELOC_ALLOC_FAILED"},
+    {0x10000u, "EDGELOC_LINE_CLIPPED"},
+    {0x20000u, "EDGELOC_TOO_MANY_EDGES"},
+    {0, NULL}};
 static const VsFlagName kFTemplate[] = {
     {0x1u, "FTEMPLATE_ALLOC_FAILED"},
     {0x2u, "FTEMPLATE_DELETE_FAILED"},
@@ -270,6 +278,21 @@ static const VsFlagName kFinder[] = {
     {0x800000u, "FINDER_TOOL_CLIPPED_BY_IMAGE"},
     {0x1000000u, "FINDER_TEMPLATE_OR_IMAGE_NOT_CALIBRATED"},
     {0x2000000u, "FINDER_TEMPLATE_IMAGE_CALIBS_DIFFERENT"},
+    {0, NULL}};
+static const VsFlagName kGMorph[] = {
+    {0x1u, "GMORPH_INVALID_CAM_IMAGE"},
+    {0x2u, "GMORPH_INVALID_MSB"},
+    {0x4u, "GMORPH_INVALID_OPERATION"},
+    {0x8u, "GMORPH_RECT_OUT_BOUND"},
+    {0x10u, "GMORPH_ALLOC_FAILED"},
+    {0x10000u, "GMORPH_RECT_CLIPPED"},
+    {0, NULL}};
+static const VsFlagName kHistogram[] = {
+    {0x1u, "HISTOGRAM_INVALID_CAM_IMAGE"},
+    {0x2u, "HISTOGRAM_INVALID_MSB"},
+    {0x4u, "HISTOGRAM_RECT_OUT_BOUND"},
+    {0x8u, "HISTOGRAM_ALLOC_FAILED"},
+    {0x10000u, "HISTOGRAM_RECT_CLIPPED"},
     {0, NULL}};
 static const VsFlagName kLineFitter[] = {
     {0x1u, "FITLINE_UNREASONABLE_COORD"},
@@ -475,8 +498,11 @@ VS_API char *vsErrorString(void *ptObject)
     case VS_ST_CONVOLVE: return vsFlagsMessage("Convolve", kConvolve, flags);
     case VS_ST_CORRELATE: return vsFlagsMessage("Correlate2D", kCorrelate, flags);
     case VS_ST_EDGEFILTER: return vsFlagsMessage("EdgeFilter", kEdgeFilter, flags);
+    case VS_ST_EDGELOCATOR: return vsFlagsMessage("EdgeLocator", kEdgeLocator, flags);
     case VS_ST_FTEMPLATE: return vsFlagsMessage("FTemplate", kFTemplate, flags);
     case VS_ST_FINDER: return vsFlagsMessage("Finder", kFinder, flags);
+    case VS_ST_GMORPH: return vsFlagsMessage("GMorph", kGMorph, flags);
+    case VS_ST_HISTOGRAM: return vsFlagsMessage("Histogram", kHistogram, flags);
     case VS_ST_LINEFITTER: return vsFlagsMessage("LineFitter", kLineFitter, flags);
     case VS_ST_PIXCNTROT: return vsFlagsMessage("CountRotPixels", kCountRotPixels, flags);
     case VS_ST_PIXELCOUNTER: return vsFlagsMessage("CountPixels", kCountPixels, flags);

@@ -15,13 +15,6 @@ namespace ObmeRel.Tests
 
         private static vbVsToolRect Whole() => Vision.Rect(99.5, 74.5, W, H);
 
-        private static byte[] Pixels(CamImage img)
-        {
-            byte[] px = new byte[W * H];
-            Assert.Equal(0, img.ReadRect(Whole(), 1, ref px));
-            return px;
-        }
-
         private static void SetPixels(CamImage img, Func<int, int, int> value)
         {
             byte[] px = new byte[W * H];
