@@ -190,11 +190,12 @@ int vsGrabFrame(VsImg *img)
     VsImg *planes[3] = {img->ptRed, img->ptGreen, img->ptBlue};
     /* the ground's grey level (quarter steps) -> the pixel values it gives, per plane; index 3 is the grey plane */
     enum { LEVELS = 4 * 256 };
-    uint8_t *lut = malloc(4 * LEVELS), *bx = malloc(sizeof(double) * (size_t)w);
+    uint8_t *lut = malloc(4 * LEVELS);
+    double *gx = malloc(sizeof(double) * (size_t)w);
     uint16_t *qrow = malloc(sizeof(uint16_t) * (size_t)w);
-    if (!lut || !bx || !qrow) {
+    if (!lut || !gx || !qrow) {
         free(lut);
-        free(bx);
+        free(gx);
         free(qrow);
         return 0x400;   /* ACQUIRE_ALLOCATION_FAILED */
     }
@@ -210,7 +211,6 @@ int vsGrabFrame(VsImg *img)
         }
         (isDisc ? disc : lut + 3 * LEVELS)[isDisc ? 3 : q] = clip8(0.299 * rgb[0] + 0.587 * rgb[1] + 0.114 * rgb[2]);
     }
-    double *gx = (double *)bx;
     for (int x = 0; x < w; x++)
         gx[x] = 40 + 120 * ((ax + x) * sx + (sx - 1) / 2) / cam.iWidth;
     for (int y = 0; y < h; y++) {
@@ -240,7 +240,7 @@ int vsGrabFrame(VsImg *img)
         }
     }
     free(lut);
-    free(bx);
+    free(gx);
     free(qrow);
     img->iAcqNum++;
     img->iLastAcqNum = img->iAcqNum;

@@ -8,15 +8,12 @@
 #include "vsInternal.h"
 #include <pthread.h>
 
-#define VS_ACQUIRE_IPORT 3005
 #define VS_ACQUIRE_DIRECT_SHOW 3008
-#define VS_ACQUIRE_NONE 3100
 
 /* Acquire result flags (CamImage.ResultFlags). */
 #define VS_ACQ_INVALID_CAM_IMAGE 0x1
 #define VS_ACQ_INVALID_WAIT 0x10
 #define VS_ACQ_TIMED_OUT 0x40
-#define VS_ACQ_INVALID_VISION_OBJECT 0x100
 #define VS_ACQ_NO_CAMERA 0x8000
 #define VS_ACQ_NEVER_ACQUIRED 0x40000
 #define VS_ACQ_CLIPPED 0x80000
