@@ -3,8 +3,10 @@
  * DirectShow hardware kind reports two fixed cameras with their resolutions and properties, and an acquire draws a
  * frame from the camera number, a frame counter and the camera's settings (a bright disc that moves across a
  * gradient; brightness, contrast, gain, offset, exposure, binning, capture AOI and the red/green/blue gains all act on
- * it).  Live acquisition is a thread that keeps acquiring into its image until it is stopped.  No other hardware kind
- * reports cameras, and the cameras have no trigger input, so a triggered acquire waits out its timeout.
+ * it).  The colour camera 0 has a light of four LED banks (set by lightcontrol.c) that lights its frames: each bank
+ * adds a quarter of its LED brightness to them; the mono camera 1 has no light.  Live acquisition is a thread that
+ * keeps acquiring into its image until it is stopped.  No other hardware kind reports cameras, and the cameras have
+ * no trigger input, so a triggered acquire waits out its timeout.
  */
 #include "vsEnv.h"
 #include <stdio.h>
@@ -77,6 +79,7 @@ void vsDiscoverCameras(VsEnv *env)
         cam->iFrameRate = 30;
         cam->yColorCamera = color ? -1 : 0;
         cam->yEnabled = -1;
+        env->tCam[c].iNumLedBanks = color ? VS_MAX_LED_BANKS : 0;
     }
     info->iNumDSCamsDetected = 2;
 }
@@ -180,6 +183,8 @@ int vsGrabFrame(VsImg *img)
     double gain = pow(2.0, (expo + 6) / 4) * pow(10.0, cam.tProperties[P_GAIN].lCurrentValue / 40.0) *
                   cam.tProperties[P_CONTRAST].lCurrentValue / 50.0 * s->dGain;
     double offset = cam.tProperties[P_BRIGHTNESS].lCurrentValue - 128 + cam.tProperties[P_OFFSET].lCurrentValue + s->dOffset;
+    for (int b = 0; b < st.iNumLedBanks; b++)
+        offset += st.iLedBrightness[b] / 4.0;
     /* scene in full-resolution sensor pixels: a gradient and a disc moving with the frame counter */
     double sx = st.yBinX ? 2 : 1, sy = st.yBinY ? 2 : 1;
     double dr = cam.iHeight / 8.0, dxc = fmod(60 + frame * 23.0 + c * 300.0, cam.iWidth);

@@ -21,11 +21,16 @@
 #define VS_ACQ_DS_SET_PROPERTY_FAILED 40
 #define VS_ACQ_DS_BAD_SELECTED_RESOLUTION 37
 
+#define VS_MAX_LED_BANKS 4
+#define VS_MAX_LED_BRIGHTNESS 255
+
 /* What the camera stand-in keeps per camera beyond its DirectShow description. */
 typedef struct VsCamState {
     double dGainRed, dGainGreen, dGainBlue;
     int32_t yBinX, yBinY;
     int32_t iFrame;                     /* frames delivered so far */
+    int32_t iNumLedBanks;               /* banks of its built-in light, 0 when it has none */
+    int32_t iLedBrightness[VS_MAX_LED_BANKS];
 } VsCamState;
 
 typedef struct VsStVisionEnviron {

@@ -318,14 +318,28 @@ namespace ObmeRel.Tests
         }
 
         [Fact]
-        public void LightControlIsNotSupportedByTheCameras()
+        public void LightControlRefusesAMissingLightBankOrBrightness()
         {
             using (CamImage img = Vision.Grey(16, 16))
             {
                 LightControl light = new LightControl(img.oCamImage);
+                Assert.True(light.IsSupported());                              // the colour camera 0
+                light.bankSelect = 4;
+                light.ledBrightness = 0;
+                Assert.Equal(-1, light.DoIt());
+                Assert.Equal(LightControl.ResultFlags.LIGHTCONTROL_NOT_SUPPORTED, light.iResultFlags);
+                light.bankSelect = 3;
+                light.ledBrightness = 256;
+                Assert.Equal(-1, light.DoIt());
+                light.ledBrightness = 0;
+                Assert.Equal(0, light.DoIt());
+                Assert.Equal(LightControl.ResultFlags.OK, light.iResultFlags);
+
+                CamImage.CamImageInfo info = new CamImage.CamImageInfo(img.oCamImage);
+                info.Inq();
+                info.sPhysCamNum = 1;                                          // the mono camera has no light
+                info.Set();
                 Assert.False(light.IsSupported());
-                light.bankSelect = 2;
-                light.ledBrightness = 50;
                 Assert.Equal(-1, light.DoIt());
                 Assert.Equal(LightControl.ResultFlags.LIGHTCONTROL_NOT_SUPPORTED, light.iResultFlags);
             }

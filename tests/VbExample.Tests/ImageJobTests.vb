@@ -43,8 +43,17 @@ Public Class ImageJobTests
     End Sub
 
     <Fact>
-    Public Sub TempTestAsksForLightControl()
+    Public Sub TempTestLightsTheColourCameraOnly()
         Using run As New FormRun()
+            Dim image = run.Image("vsCamImage")
+            run.Form.Acquire.PerformClick()
+            Dim unlit = FormRun.Checksum(image)
+            run.Form.txtTestArg.Text = "200"
+            run.Form.TempTest.PerformClick()
+            Assert.Contains("LightControl supported: True", run.Printed)
+            run.Form.Acquire.PerformClick()
+            Assert.True(FormRun.Checksum(image) > unlit)
+            run.Form.CamNumber.Value = 2
             run.Form.TempTest.PerformClick()
             Assert.Contains("LightControl supported: False", run.Printed)
         End Using
