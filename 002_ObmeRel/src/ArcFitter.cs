@@ -209,6 +209,7 @@ namespace ObmeRel
         {
             Module1.vsDispose(this.ptFitArc);
             Module1.free(this.ptFitArc);
+            this.ptFitArc = null;
             GC.KeepAlive(this);
         }
 

@@ -125,6 +125,7 @@ namespace ObmeRel
 		{
 			Module1.vsDispose(this.ptArithmetic);
 			Module1.free(this.ptArithmetic);
+			this.ptArithmetic = null;
 			GC.KeepAlive(this);
 		}
 

@@ -105,6 +105,7 @@ namespace ObmeRel
 		{
 			Module1.vsDispose(pt2DTemplate);
 			Module1.free(pt2DTemplate);
+			pt2DTemplate = null;
 			GC.KeepAlive(this);
 		}
 

@@ -590,6 +590,7 @@ namespace ObmeRel
             if (disposing)
             {
                 Module1.vsDispose(_oCamImage);
+                _oCamImage = null;
                 GC.KeepAlive(this);
             }
         }

@@ -136,6 +136,7 @@ namespace ObmeRel
 		{
 			Module1.vsDispose(ptCorrelate);
 			Module1.free(ptCorrelate);
+			ptCorrelate = null;
 			GC.KeepAlive(this);
 		}
 

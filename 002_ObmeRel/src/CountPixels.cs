@@ -130,6 +130,7 @@ namespace ObmeRel
 		{
 			Module1.vsDispose(ptPixCntr);
 			Module1.free(ptPixCntr);
+			ptPixCntr = null;
 			GC.KeepAlive(this);
 		}
 

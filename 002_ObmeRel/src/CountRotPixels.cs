@@ -144,6 +144,7 @@ namespace ObmeRel
 		{
 			Module1.vsDispose(ptPixCntRot);
 			Module1.free(ptPixCntRot);
+			ptPixCntRot = null;
 			GC.KeepAlive(this);
 		}
 

@@ -114,6 +114,7 @@ namespace ObmeRel
         {
             Module1.vsDispose((void*)this.ptTransform);
             Module1.free((void*)this.ptTransform);
+            this.ptTransform = null;
             GC.KeepAlive(this);
         }
 

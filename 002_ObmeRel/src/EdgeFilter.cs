@@ -123,6 +123,7 @@ namespace ObmeRel
 		{
 			Module1.vsDispose(ptEdgeFilter);
 			Module1.free(ptEdgeFilter);
+			ptEdgeFilter = null;
 			GC.KeepAlive(this);
 		}
 

@@ -108,6 +108,7 @@ namespace ObmeRel
         {
             Module1.vsDispose((void*)this.ptEdgeLocator);
             Module1.free((void*)this.ptEdgeLocator);
+            this.ptEdgeLocator = null;
             GC.KeepAlive(this);
         }
 

@@ -393,6 +393,7 @@ namespace ObmeRel
 		{
 			Module1.vsDispose(ptFTemplate_priv);
 			Module1.free(ptFTemplate_priv);
+			ptFTemplate_priv = null;
 			GC.KeepAlive(this);
 		}
 

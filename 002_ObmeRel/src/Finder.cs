@@ -184,6 +184,7 @@ namespace ObmeRel
 		{
 			Module1.vsDispose(ptFinder);
 			Module1.free(ptFinder);
+			ptFinder = null;
 			GC.KeepAlive(this);
 		}
 

@@ -92,6 +92,7 @@ namespace ObmeRel
 		{
 			Module1.vsDispose(ptGMorph);
 			Module1.free(ptGMorph);
+			ptGMorph = null;
 			GC.KeepAlive(this);
 		}
 

@@ -83,6 +83,7 @@ namespace ObmeRel
 		{
 			Module1.vsDispose(ptHistogram);
 			Module1.free(ptHistogram);
+			ptHistogram = null;
 			GC.KeepAlive(this);
 		}
 

@@ -196,6 +196,7 @@ namespace ObmeRel
         {
             Module1.vsDispose((void*)this.ptFitLine);
             Module1.free((void*)this.ptFitLine);
+            this.ptFitLine = null;
             GC.KeepAlive(this);
         }
 

@@ -127,6 +127,7 @@ public class AutoGainOffset : IDisposable
     { // Managed & Unmanaged
       vsDispose ( ptAutoGainOffset );
       free ( ptAutoGainOffset );
+      ptAutoGainOffset = null;
       GC.KeepAlive(this);
     }
     else
@@ -292,6 +293,7 @@ public class BMorph : IDisposable
     { // Managed & Unmanaged
       vsDispose ( ptBMorph );
       free ( ptBMorph );
+      ptBMorph = null;
       GC.KeepAlive(this);
     }
     else
@@ -417,6 +419,7 @@ public class Boxcar : IDisposable
     { // Managed & Unmanaged
       vsDispose ( ptBoxcar );
       free ( ptBoxcar );
+      ptBoxcar = null;
       GC.KeepAlive(this);
     }
     else
@@ -562,6 +565,7 @@ public partial class ClearGrip : IDisposable
     { // Managed & Unmanaged
       vsDispose ( ptClearGrip );
       free ( ptClearGrip );
+      ptClearGrip = null;
       GC.KeepAlive(this);
     }
     else
@@ -872,6 +876,7 @@ public class Connectivity : IDisposable
     { // Managed & Unmanaged
       vsDispose ( ptConnEnv );
       free ( ptConnEnv );
+      ptConnEnv = null;
       GC.KeepAlive(this);
     }
     else
@@ -1054,6 +1059,7 @@ public class Convolve : IDisposable
     { // Managed & Unmanaged
       vsDispose ( ptConvolve );
       free ( ptConvolve );
+      ptConvolve = null;
       GC.KeepAlive(this);
     }
     else
@@ -1214,6 +1220,7 @@ public class Copy : IDisposable
     { // Managed & Unmanaged
       vsDispose ( ptCopy );
       free ( ptCopy );
+      ptCopy = null;
       GC.KeepAlive(this);
     }
     else
@@ -1353,6 +1360,7 @@ templateREUSE_TEMPLATE = 1;
     { // Managed & Unmanaged
       vsDispose ( pt1DTemplate );
       free ( pt1DTemplate );
+      pt1DTemplate = null;
       GC.KeepAlive(this);
     }
     else
@@ -1543,6 +1551,7 @@ public class Correlate1D : IDisposable
     { // Managed & Unmanaged
       vsDispose ( ptCorrelate );
       free ( ptCorrelate );
+      ptCorrelate = null;
       GC.KeepAlive(this);
     }
     else

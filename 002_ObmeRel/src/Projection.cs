@@ -144,6 +144,7 @@ namespace ObmeRel
         {
             Module1.vsDispose((void*)this.ptProjection);
             Module1.free((void*)this.ptProjection);
+            this.ptProjection = null;
             GC.KeepAlive(this);
         }
 

@@ -145,6 +145,7 @@ namespace ObmeRel
         {
             Module1.vsDispose((void*)this.ptSelfInspect);
             Module1.free((void*)this.ptSelfInspect);
+            this.ptSelfInspect = null;
             GC.KeepAlive(this);
         }
 

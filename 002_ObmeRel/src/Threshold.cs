@@ -136,6 +136,7 @@ namespace ObmeRel
         {
             Module1.vsDispose((void*)this.ptThreshold);
             Module1.free((void*)this.ptThreshold);
+            this.ptThreshold = null;
             GC.KeepAlive(this);
         }
 

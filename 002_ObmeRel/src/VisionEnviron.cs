@@ -758,6 +758,7 @@ namespace ObmeRel
                 this.displayedImage = 0L;
             }
             Module1.vsDispose(this._oVisionEnv);
+            this._oVisionEnv = null;
             GC.KeepAlive(this);
         }
 

@@ -318,6 +318,29 @@ namespace ObmeRel.Tests
         }
 
         [Fact]
+        public void ToolsDisposedTwiceFreeTheirNativeStructOnce()
+        {
+            using (CamImage img = Vision.Grey(40, 40))
+            {
+                long o = img.oCamImage;
+                vbVsToolRect rect = Vision.Rect(19.5, 19.5, 20, 20);
+                FTemplate[] templates = { new FTemplate(o, Path.Combine(Path.GetTempPath(), "no_such_template.tpl")) };
+                IDisposable[] tools =
+                {
+                    new ArcFitter(o), new CountRotPixels(o), new Transform(o, 0, rect, o),
+                    new EdgeFilter(o, 7, rect, EdgeFilter.Method.EFILTER_SOBEL, -1, o, 7, 0),
+                    new AutoGainOffset(o, rect, 7, 100, 100, 0), new Projection(o, rect, 0),
+                    new Finder(o, rect, 1, ref templates), templates[0], new LineFitter(o)
+                };
+                foreach (IDisposable tool in tools)
+                {
+                    tool.Dispose();
+                    tool.Dispose();                                  // a second Dispose frees nothing again
+                }
+            }
+        }
+
+        [Fact]
         public void LightControlRefusesAMissingLightBankOrBrightness()
         {
             using (CamImage img = Vision.Grey(16, 16))
