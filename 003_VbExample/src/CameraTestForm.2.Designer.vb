@@ -928,9 +928,9 @@ Partial Public Class CameraTestForm
         Me.ThroughputTextBox.Size = New System.Drawing.Size(48, 20)
         Me.ThroughputTextBox.TabIndex = 50
         Me.ThroughputTextBox.Text = "0"
-        Me.ThroughputTextBox.Location = New System.Drawing.Point(568, 32)
+        Me.ThroughputTextBox.Location = New System.Drawing.Point(166, 63)
         Me.ThroughputTextBox.Name = "ThroughputTextBox"
-        Me.ThroughputTextBox.Size = New System.Drawing.Size(32, 20)
+        Me.ThroughputTextBox.Size = New System.Drawing.Size(48, 20)
         Me.ThroughputTextBox.TabIndex = 50
         Me.ThroughputTextBox.Text = "0"
         '

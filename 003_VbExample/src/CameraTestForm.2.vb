@@ -216,6 +216,7 @@ Partial Public Class CameraTestForm
             vsCamImageLive.Dispose()
             vsCamImageB.Dispose()
             vsCamImage.Dispose()
+            vsCamImageAOI.Dispose()
             Live4Video.Dispose(True)
             If Not (components Is Nothing) Then
                 components.Dispose()

@@ -18,8 +18,9 @@ Partial Public Class CameraTestForm
             rect.Width = 5
             rect.Height = 5
 
-            g.DrawRectangle(New System.Drawing.Pen(System.Drawing.Color.Red), rect)
+            g.DrawRectangle(System.Drawing.Pens.Red, rect)
         Next
+        g.Dispose()
         Update()
 
     End Sub
@@ -101,7 +102,7 @@ Partial Public Class CameraTestForm
 
             'Shutter tends to stay at max as camera starts streaming, with EPIX camera, it drops a lot as camera starts streaming
             'So starting the camera restarts streaming and sets the shutter to max
-            vsEnvInfo.DirectShowCameras(0).tProperties(11).lCurrentValue = vsEnvInfo.DirectShowCameras(0).tProperties(11).lMax
+            vsEnvInfo.DirectShowCameras(tCamInfo.sPhysCamNum).tProperties(11).lCurrentValue = vsEnvInfo.DirectShowCameras(tCamInfo.sPhysCamNum).tProperties(11).lMax
 
             ' Settings are written back only when the Inq above succeeded.
             If vsEnvInfo.Set() <> 0 Then
@@ -402,9 +403,9 @@ Partial Public Class CameraTestForm
         tImRect.iY = dHandles(0, 1)
 
         ' The +1 undoes the -1 used in CalcEdgeRectangleHandles for inclusive edges. For
-        ' example, left 10 and right 30 give 20 + 1 = 21, plus the extra 0.5.
-        tImRect.iWidth = dHandles(3, 0) - dHandles(2, 0) + 1.5
-        tImRect.iHeight = dHandles(1, 1) - dHandles(0, 1) + 1.5
+        ' example, left 10 and right 30 give 20 + 1 = 21, plus the extra 0.5 that Int rounds down.
+        tImRect.iWidth = Int(dHandles(3, 0) - dHandles(2, 0) + 1.5)
+        tImRect.iHeight = Int(dHandles(1, 1) - dHandles(0, 1) + 1.5)
 
         vsCamImage.ConvertRect(CType(2, CamImage.ConvType), tToolRect, tImRect)
 

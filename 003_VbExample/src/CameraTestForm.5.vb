@@ -330,8 +330,8 @@ Partial Public Class CameraTestForm
             Console.WriteLine(histTool.ErrorString())
         Else
             Console.WriteLine("Histogram counts:")
-            For idx = 0 To 247 Step 8
-                For i = 0 To 8
+            For idx = 0 To 255 Step 8
+                For i = 0 To 7
                     Console.Write(histTool.plData(idx + i) & " ")
                 Next
                 Console.WriteLine("")
@@ -506,6 +506,7 @@ Partial Public Class CameraTestForm
             Console.WriteLine("Transform failed")
             Console.WriteLine(transformer.ErrorString())
         End If
+        transformer.Dispose()
         ' The result is written over the second operand, vsCamImageB, which is then displayed.
         arithTool = New ObmeRel.Arithmetic(vsCamImage.oCamImage, vsCamImageB.oCamImage, toolRect, ObmeRel.Arithmetic.Operation.ARITH_SUBTRACT, vsCamImageB.oCamImage)
         If arithTool.DoIt() <> 0 Then
@@ -751,11 +752,11 @@ Partial Public Class CameraTestForm
                         Console.WriteLine("Score: " & fTemplates(0).ptFPoint(0).dScore)
                     End If
                     status = vsEnviron.Display(vsCamImage.oCamImage, -1, -1)
-                    finder.Dispose()
                 End If
+                finder.Dispose()
             End If
-            fTemplate.Dispose()
         End If
+        fTemplate.Dispose()
         tFileIO.pcFileName = "Office1.gif"
         If tFileIO.LoadImageData(vsCamImage.oCamImage) <> 0 Then
             Console.WriteLine("Failed to load image file " & tFileIO.pcFileName)
@@ -785,10 +786,10 @@ Partial Public Class CameraTestForm
                     Console.WriteLine("2-D correlation found " & correlator2D.iNumResultPoints & " points")
                     Console.WriteLine("Match at (" & correlator2D.ptCPoint(0).dLoc(0) & ", " & correlator2D.ptCPoint(0).dLoc(1) & "), with score " & correlator2D.ptCPoint(0).dScore)
                 End If
-                correlator2D.Dispose()
             End If
-            template2D.Dispose()
+            correlator2D.Dispose()
         End If
+        template2D.Dispose()
         tFileIO.pcFileName = "Office1.gif"
         If tFileIO.LoadImageData(vsCamImage.oCamImage) <> 0 Then
             Console.WriteLine("Failed to load image file " & tFileIO.pcFileName)

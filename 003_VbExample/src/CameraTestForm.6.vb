@@ -452,6 +452,7 @@ Cleanup:
         vbArith1.Dispose()
         vsCamImageA(0).Dispose()
         vsCamImageA(1).Dispose()
+        vsCamImageDiffs.Dispose()
 
     End Sub
 

@@ -464,7 +464,7 @@ Partial Public Class CameraTestForm
         Dim thisTime As Double
         meanTime = 0
         sumSqTimes = 0
-        For i = 0 To testNumber
+        For i = 0 To testNumber - 1
             If vsFinder.Find(1, aFTemplate) <= 0 Then
                 Console.WriteLine("Finder failed")
                 Console.WriteLine(vsFinder.ErrorString)
@@ -506,7 +506,7 @@ Partial Public Class CameraTestForm
         ' Timing
         ElapsedTime.Seconds()
 
-        For c = 0 To iterations
+        For c = 0 To iterations - 1
             If vsTransform.DoIt <> 0 Then
                 Console.WriteLine("Transform failed")
                 Console.WriteLine(vsTransform.ErrorString)
@@ -516,6 +516,7 @@ Partial Public Class CameraTestForm
         ' The factor 10 is 1000 ms divided by 100 iterations. It must change if iterations
         ' changes.
         Console.WriteLine("Time per Transform = " & ((ElapsedTime.Seconds) * 10) & " ms")
+        vsTransform.Dispose()
     End Sub
 
     Private Sub DisplayGrayscale_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DisplayGrayscale.Click

@@ -432,6 +432,9 @@ Partial Public Class CameraTestForm
       Next iFileY
 
       Console.WriteLine("LotsOfCamImages succeeded")
+      For Each vsImg As CamImage In vsImage
+         vsImg.Dispose()
+      Next
 
    End Sub
 
@@ -690,6 +693,7 @@ Partial Public Class CameraTestForm
       ' well.
       barcodeReader.ReadDatabar = True
       barcodeReader.ScanBarCodeFromBitmap(bmpdraw)
+      bmpdraw.Dispose()
    End Sub
 
 

@@ -138,7 +138,7 @@ Partial Public Class CameraTestForm
         'Should check returned value for success
         If (vsCamImgRoll.WaitAcquire(iIndex, CamImage.Wait.ACQUIRE_WAIT_COMPLETE) <> 0) Then
             Console.WriteLine("WaitAcquire failed")
-            Console.WriteLine(vsCamImageB.ErrorString())
+            Console.WriteLine(vsCamImgRoll.ErrorString())
         Else
             'Done, print out sample, note ending time and print results
 
@@ -149,7 +149,7 @@ Partial Public Class CameraTestForm
             'Display Cam image.
             If (vsEnviron.Display(vsCamImgRoll.oCamImage, -1, -1) <> 0) Then
                 Console.WriteLine("Display failed")
-                Console.WriteLine(vsCamImageB.ErrorString())
+                Console.WriteLine(vsCamImgRoll.ErrorString())
             End If
 
             'Reload AOI after long Acq sequence to ensure AOI did not change
@@ -171,18 +171,17 @@ ShowImage:
     End Sub
 
     ''' <summary>
-    ''' The old buffer is disposed first. If any size box holds non-numeric text, CInt throws before
-    ''' a new vsCamImageAOI is assigned, leaving the disposed one in place. AOITest and TrigPolSet
-    ''' use whatever buffer this leaves.
+    ''' If any size box holds non-numeric text, CInt throws before the old buffer is disposed, so
+    ''' vsCamImageAOI stays as it was. AOITest and TrigPolSet use whatever buffer this leaves.
     ''' </summary>
     Private Sub SetCameraAndImageBufferResolutionButton_Click(sender As Object, e As EventArgs) Handles SetCameraAndImageBufferResolutionButton.Click
-
-        vsCamImageAOI.Dispose()
 
         aoiImageWidth = CInt(ImageBufferSizeXTextBox.Text)
         aoiImageHeight = CInt(ImageBufferSizeYTextBox.Text)
         aoiCamResWidth = CInt(CameraResolutionXTextBox.Text)
         aoiCamResHeight = CInt(CameraResolutionYTextBox.Text)
+
+        vsCamImageAOI.Dispose()
 
         If (ColorBufferCheckBox.Checked) Then
             vsCamImageAOI = New CamImage(vsEnviron.oVisionEnv, 0, 0, aoiImageWidth, aoiImageHeight,

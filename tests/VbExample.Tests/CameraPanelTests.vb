@@ -183,6 +183,9 @@ Public Class CameraPanelTests
             Assert.Equal(600, run.Info("vsCamImageAOI").iBufHeight)
             Assert.Equal(1280, run.Environ().DirectShowCameras(0).iWidth)
             Assert.Equal(1, run.Environ().DirectShowCameras(0).iSelectedResolution)
+            run.Form.ImageBufferSizeXTextBox.Text = "wide"
+            Assert.Throws(Of InvalidCastException)(Sub() run.Form.SetCameraAndImageBufferResolutionButton.PerformClick())
+            Assert.Equal(800, run.Info("vsCamImageAOI").iBufWidth)        ' the buffer stays usable
         End Using
     End Sub
 

@@ -15,6 +15,8 @@ Public Class LotsOfStuffTests
             Assert.Contains("LocalToGlobal: (256, 240 transforms to", run.Printed)
             Assert.Contains("GlobalToLocal: (", run.Printed)
             Assert.Equal(24.0, run.Number("Pixel counter: Average = [\d.E]+, Min = (\d+)"))
+            ' The 256 histogram bins, eight to a row.
+            Assert.Matches("Histogram counts:\r?\n((\d+ ){8}\r?\n){32}(?!\d)", run.Printed)
             Assert.Equal(6.0, run.Number("tBlobEnv.DoIt found (\d+) blobs"))     ' five blobs and the ring's hole
             Assert.InRange(run.Number("The largest blob has index #\d+ with area ([\d.]+)"), 11000.0, 11500.0)
             Assert.Contains("Edge locator found", run.Printed)

@@ -72,6 +72,10 @@ Public Class ToolJobTests
         Using run As New FormRun()
             run.Form.LotsOfCamImages.PerformClick()
             Assert.Contains("LotsOfCamImages succeeded", run.Printed)
+            ' The 231 images of 1600 x 1200 colour pixels, over a gigabyte, are released before the next click.
+            Dim before = Diagnostics.Process.GetCurrentProcess().VirtualMemorySize64
+            run.Form.LotsOfCamImages.PerformClick()
+            Assert.InRange(Diagnostics.Process.GetCurrentProcess().VirtualMemorySize64 - before, -1000000000L, 500000000L)
         End Using
     End Sub
 
