@@ -591,6 +591,7 @@ namespace ObmeRel
             {
                 Module1.vsDispose(_oCamImage);
                 _oCamImage = null;
+                this.oCamImage = 0L;
                 GC.KeepAlive(this);
             }
         }
