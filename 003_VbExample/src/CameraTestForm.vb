@@ -5,6 +5,8 @@ Imports ObmeRel
 
 Imports SoftekBarcodeNet
 
+Imports Pv
+
 Partial Public Class CameraTestForm
     Inherits System.Windows.Forms.Form
 #Region " Windows Form Designer generated code "

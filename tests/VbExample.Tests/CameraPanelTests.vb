@@ -1,5 +1,6 @@
 ''' <summary>
-''' The start and the camera panel (CameraTestForm.2/.3/.4.vb, uEyeCameraSupportForm.vb, Main.vb).
+''' The start and the camera panel (CameraTestForm.vb, CameraTestForm.Lifetime.vb, CameraTestForm.CameraPanel.vb,
+''' uEyeCameraSupportForm.vb, Main.vb).
 ''' </summary>
 Public Class CameraPanelTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The jobs of CameraTestForm.7.vb: binning Y, rediscover, rotated pixel counter, light control, counter timing,
+''' The jobs of CameraTestForm.ImageTests.vb: binning Y, rediscover, rotated pixel counter, light control, counter timing,
 ''' colour planes, save and load, tilt, time it, threshold, scaling calibration.
 ''' </summary>
 Public Class ImageJobTests

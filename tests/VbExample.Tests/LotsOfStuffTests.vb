@@ -1,5 +1,5 @@
 ''' <summary>
-''' The job of CameraTestForm.5.vb: Test > "Lots of stuff" runs every tool of the wrapper in turn.
+''' The job of CameraTestForm.LotsOfStuff.vb: Test > "Lots of stuff" runs every tool of the wrapper in turn.
 ''' </summary>
 Public Class LotsOfStuffTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The jobs of CameraTestForm.6.vb: fit line, handles, motion detection, clear grip, calibration and finder,
+''' The jobs of CameraTestForm.TestRoutines.vb: fit line, handles, motion detection, clear grip, calibration and finder,
 ''' acquire timing, binning X.
 ''' </summary>
 Public Class MeasuringJobTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The jobs of CameraTestForm.8.vb: self inspect, DS brightness, DirectShow discover, RGB gains, fit arc, lots of
+''' The jobs of CameraTestForm.ToolsMenu.vb: self inspect, DS brightness, DirectShow discover, RGB gains, fit arc, lots of
 ''' images, rotated finder, smoothing, bar code.
 ''' </summary>
 Public Class ToolJobTests

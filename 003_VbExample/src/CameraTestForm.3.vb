@@ -1,9 +1,0 @@
-Imports Pv
-Partial Public Class CameraTestForm
-    Inherits System.Windows.Forms.Form
-
-#Region " Windows Form Designer generated code "
-
-#End Region
-
-End Class
