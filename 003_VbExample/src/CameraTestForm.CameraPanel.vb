@@ -48,7 +48,7 @@ Partial Public Class CameraTestForm
         ' Only the Acquire call is timed. Setting the gains happens before the stopwatch
         ' starts.
         sw = Stopwatch.StartNew()
-        iRet = vsCamImage.Acquire(CType(3, CamImage.Wait))
+        iRet = vsCamImage.Acquire(CamImage.Wait.ACQUIRE_WAIT_COMPLETE)
         sw.Stop()
 
         If iRet < 0 Then
@@ -240,7 +240,7 @@ Partial Public Class CameraTestForm
                 ' The first locator runs at 0 degrees and the second at 90.
                 tEdgeLocator(i).dAngle = i * 90
                 tEdgeLocator(i).sThresh = 30
-                tEdgeLocator(i).eDisplayMode = CType(&H64, DisplayMode)
+                tEdgeLocator(i).eDisplayMode = DisplayMode.DRAW_GRAPHICS
                 tEdgeLocator(i).LocateEdges()
             Next
             vsEnviron.Display(vsCamImage.oCamImage, -1, -1)
@@ -376,7 +376,7 @@ Partial Public Class CameraTestForm
     ''' </summary>
     Private Sub CalcEdgeRectangleHandles(ByVal vsCamImage As CamImage, ByVal tToolRect As vbVsToolRect, ByRef dHandles(,) As Double)
         Dim tImRect As New vbVsImRect
-        vsCamImage.ConvertRect(CType(1, CamImage.ConvType), tToolRect, tImRect)
+        vsCamImage.ConvertRect(CamImage.ConvType.VSRECT_TO_IMRECT, tToolRect, tImRect)
 
         dHandles(0, 0) = tImRect.iX + (tImRect.iWidth - 1) * 0.5
         dHandles(0, 1) = tImRect.iY
@@ -407,7 +407,7 @@ Partial Public Class CameraTestForm
         tImRect.iWidth = Int(dHandles(3, 0) - dHandles(2, 0) + 1.5)
         tImRect.iHeight = Int(dHandles(1, 1) - dHandles(0, 1) + 1.5)
 
-        vsCamImage.ConvertRect(CType(2, CamImage.ConvType), tToolRect, tImRect)
+        vsCamImage.ConvertRect(CamImage.ConvType.IMRECT_TO_VSRECT, tToolRect, tImRect)
 
 
     End Sub

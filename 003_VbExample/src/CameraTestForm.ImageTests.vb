@@ -429,8 +429,8 @@ Partial Public Class CameraTestForm
         tSearchRect.dCenter = New Double(1) {}
         tSearchRect.dCenter(0) = 320
         tSearchRect.dCenter(1) = 240
-        tSearchRect.dWidth = 1920
-        tSearchRect.dHeight = 1080
+        tSearchRect.dWidth = IMAGE_WIDTH
+        tSearchRect.dHeight = IMAGE_HEIGHT
         Dim vsFinder As New Finder(vsCamImage.oCamImage, tSearchRect, 1, aFTemplate, 20)
         If vsFinder.iResultFlags Then
             Console.WriteLine(vsFinder.ErrorString)

@@ -149,8 +149,8 @@ Partial Public Class CameraTestForm
         targetCalib.tToolRect.dCenter(0) = 319.5
         targetCalib.tToolRect.dCenter(1) = 239.5
         targetCalib.tToolRect.dAngle = 0
-        targetCalib.tToolRect.dWidth = 1920
-        targetCalib.tToolRect.dHeight = 1080
+        targetCalib.tToolRect.dWidth = IMAGE_WIDTH
+        targetCalib.tToolRect.dHeight = IMAGE_HEIGHT
         autoThresh.oCamImage = vsCamImage.oCamImage
         ' Structure assignment copies the fields, but dCenter is an array, so both rects share
         ' the same center array.
@@ -719,8 +719,8 @@ Partial Public Class CameraTestForm
                 finderRect.dCenter = New Double(1) {}
                 finderRect.dCenter(0) = 320
                 finderRect.dCenter(1) = 240
-                finderRect.dWidth = 1920
-                finderRect.dHeight = 1080
+                finderRect.dWidth = IMAGE_WIDTH
+                finderRect.dHeight = IMAGE_HEIGHT
                 finder = New ObmeRel.Finder(vsCamImage.oCamImage, finderRect, 1, fTemplates, 20)
                 If finder.iResultFlags <> 0 Then
                     Console.WriteLine(finder.ErrorString())
@@ -772,8 +772,8 @@ Partial Public Class CameraTestForm
             templates2D(0) = template2D
             corrRect.dCenter(0) = 320
             corrRect.dCenter(1) = 240
-            corrRect.dWidth = 1920
-            corrRect.dHeight = 1080
+            corrRect.dWidth = IMAGE_WIDTH
+            corrRect.dHeight = IMAGE_HEIGHT
             Dim correlator2D As New ObmeRel.Correlate2D(vsCamImage.oCamImage, corrRect, templates2D)
             If (correlator2D.iResultFlags And 65535) <> 0 Then
                 Console.WriteLine("2DCorrelate creation failed")

@@ -412,8 +412,8 @@ Partial Public Class CameraTestForm
       aFileRect.dCenter = New Double(2) {}
 
       'use a half pixel accent since must specify center in middle of pixel
-      aFileRect.dCenter(0) = CDbl(iWidth) / 2 - 0.5
-      aFileRect.dCenter(1) = CDbl(iHeight) / 2 - 0.5 'the vertical center
+      aFileRect.dCenter(0) = iWidth / 2 - 0.5
+      aFileRect.dCenter(1) = iHeight / 2 - 0.5 'the vertical center
 
       aFileRect.dAngle = 0                  'no rotation
       aFileRect.dWidth = iWidth            'specify interior width
