@@ -1,7 +1,7 @@
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using System.Security;
-using b;
+using CrtImplementationDetails;
 using DirectShowAPI = Precise.DirectShowAPI;
 
 internal partial class Module1

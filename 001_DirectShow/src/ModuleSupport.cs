@@ -1,7 +1,7 @@
 using System;
 using System.Collections;
 
-namespace b
+namespace CrtImplementationDetails
 {
     internal class ModuleLoadException : Exception
     {

@@ -1145,7 +1145,7 @@ namespace Precise.DirectShowAPI.hs.__l5
     }
 }
 
-namespace b
+namespace CrtImplementationDetails
 {
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
     internal struct LanguageSupport
