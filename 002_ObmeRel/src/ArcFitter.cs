@@ -205,7 +205,7 @@ namespace ObmeRel
             return result;
         }
 
-        private unsafe void unsafe_Dispose()
+        private unsafe void DisposeNative()
         {
             Module1.vsDispose(this.ptFitArc);
             Module1.free(this.ptFitArc);
@@ -213,7 +213,7 @@ namespace ObmeRel
             GC.KeepAlive(this);
         }
 
-        private unsafe void unsafe_fin()
+        private unsafe void FreeNative()
         {
             Module1.free(this.ptFitArc);
             GC.KeepAlive(this);
@@ -238,11 +238,11 @@ namespace ObmeRel
         {
             if (disposing)
             {
-                this.unsafe_Dispose();
+                this.DisposeNative();
             }
             else
             {
-                this.unsafe_fin();
+                this.FreeNative();
             }
         }
 

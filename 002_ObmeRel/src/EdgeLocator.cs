@@ -104,7 +104,7 @@ namespace ObmeRel
             GC.KeepAlive(this);
         }
 
-        private unsafe void unsafe_Dispose()
+        private unsafe void DisposeNative()
         {
             Module1.vsDispose((void*)this.ptEdgeLocator);
             Module1.free((void*)this.ptEdgeLocator);
@@ -112,7 +112,7 @@ namespace ObmeRel
             GC.KeepAlive(this);
         }
 
-        private unsafe void unsafe_fin()
+        private unsafe void FreeNative()
         {
             Module1.free((void*)this.ptEdgeLocator);
             GC.KeepAlive(this);
@@ -137,11 +137,11 @@ namespace ObmeRel
         {
             if (disposing)
             {
-                this.unsafe_Dispose();
+                this.DisposeNative();
             }
             else
             {
-                this.unsafe_fin();
+                this.FreeNative();
             }
         }
 

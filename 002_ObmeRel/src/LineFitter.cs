@@ -192,7 +192,7 @@ namespace ObmeRel
             return result;
         }
 
-        private unsafe void unsafe_Dispose()
+        private unsafe void DisposeNative()
         {
             Module1.vsDispose((void*)this.ptFitLine);
             Module1.free((void*)this.ptFitLine);
@@ -200,7 +200,7 @@ namespace ObmeRel
             GC.KeepAlive(this);
         }
 
-        private unsafe void unsafe_fin()
+        private unsafe void FreeNative()
         {
             Module1.free((void*)this.ptFitLine);
             GC.KeepAlive(this);
@@ -225,11 +225,11 @@ namespace ObmeRel
         {
             if (disposing)
             {
-                this.unsafe_Dispose();
+                this.DisposeNative();
             }
             else
             {
-                this.unsafe_fin();
+                this.FreeNative();
             }
         }
 

@@ -140,7 +140,7 @@ namespace ObmeRel
             return result;
         }
 
-        private unsafe void unsafe_Dispose()
+        private unsafe void DisposeNative()
         {
             Module1.vsDispose((void*)this.ptProjection);
             Module1.free((void*)this.ptProjection);
@@ -148,7 +148,7 @@ namespace ObmeRel
             GC.KeepAlive(this);
         }
 
-        private unsafe void unsafe_fin()
+        private unsafe void FreeNative()
         {
             Module1.free((void*)this.ptProjection);
             GC.KeepAlive(this);
@@ -159,11 +159,11 @@ namespace ObmeRel
         {
             if (disposing)
             {
-                this.unsafe_Dispose();
+                this.DisposeNative();
             }
             else
             {
-                this.unsafe_fin();
+                this.FreeNative();
             }
         }
 

@@ -141,7 +141,7 @@ namespace ObmeRel
             return result;
         }
 
-        private unsafe void unsafe_Dispose()
+        private unsafe void DisposeNative()
         {
             Module1.vsDispose((void*)this.ptSelfInspect);
             Module1.free((void*)this.ptSelfInspect);
@@ -149,7 +149,7 @@ namespace ObmeRel
             GC.KeepAlive(this);
         }
 
-        private unsafe void unsafe_fin()
+        private unsafe void FreeNative()
         {
             Module1.free((void*)this.ptSelfInspect);
             GC.KeepAlive(this);
@@ -174,11 +174,11 @@ namespace ObmeRel
         {
             if (disposing)
             {
-                this.unsafe_Dispose();
+                this.DisposeNative();
             }
             else
             {
-                this.unsafe_fin();
+                this.FreeNative();
             }
         }
 

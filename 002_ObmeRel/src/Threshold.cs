@@ -132,7 +132,7 @@ namespace ObmeRel
             return result;
         }
 
-        private unsafe void unsafe_Dispose()
+        private unsafe void DisposeNative()
         {
             Module1.vsDispose((void*)this.ptThreshold);
             Module1.free((void*)this.ptThreshold);
@@ -140,7 +140,7 @@ namespace ObmeRel
             GC.KeepAlive(this);
         }
 
-        private unsafe void unsafe_fin()
+        private unsafe void FreeNative()
         {
             Module1.free((void*)this.ptThreshold);
             GC.KeepAlive(this);
@@ -151,11 +151,11 @@ namespace ObmeRel
         {
             if (disposing)
             {
-                this.unsafe_Dispose();
+                this.DisposeNative();
             }
             else
             {
-                this.unsafe_fin();
+                this.FreeNative();
             }
         }
 
