@@ -225,9 +225,9 @@ namespace ObmeRel
             this.ptFitArc = (VsStArcFitter*)((void*)ptr);
             this.dNominalCenter = new double[2];
             this.dFoundCenter = new double[2];
-            int num = Module1.vsCreateArcFitter(oCamImage, (VsStArcFitter*)((void*)ptr));
+            int result = Module1.vsCreateArcFitter(oCamImage, (VsStArcFitter*)((void*)ptr));
             this.InitInputs();
-            if (num != 0)
+            if (result != 0)
             {
                 this.iResultFlags = (ResultFlags)uint.MaxValue;
             }

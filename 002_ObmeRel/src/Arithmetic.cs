@@ -49,9 +49,9 @@ namespace ObmeRel
 			this.dCenterB = new double[2];
 			this.dOutCenter = new double[2];
 			VsStToolRect rect = VsStToolRect.From(tToolRectA);
-			int num = Module1.vsCreateArithmetic(oInCamImageA, oInCamImageB, &rect, (int)eOperation, oOutCamImage, (VsStArithmetic*)ptr);
+			int result = Module1.vsCreateArithmetic(oInCamImageA, oInCamImageB, &rect, (int)eOperation, oOutCamImage, (VsStArithmetic*)ptr);
 			this.InitInputs();
-			if (num != 0)
+			if (result != 0)
 			{
 				this.iResultFlags = (Arithmetic.ResultFlags)(-1);
 			}

@@ -29,9 +29,9 @@ namespace ObmeRel
             this.tOutClipToolRect.dCenter = new double[2];
             this.dTrans = new double[3, 3];
             VsStToolRect rect = VsStToolRect.From(tToolRect);
-            int num = Module1.vsCreateTransform(oInCamImage, yBilinear, &rect, oOutCamImage, (VsStTransform*)ptr);
+            int result = Module1.vsCreateTransform(oInCamImage, yBilinear, &rect, oOutCamImage, (VsStTransform*)ptr);
             this.InitInputs();
-            if (num != 0)
+            if (result != 0)
             {
                 this.iResultFlags = (ResultFlags)(-1);
             }

@@ -123,10 +123,10 @@ namespace ObmeRel
             void* ptr = Module1.malloc(336uL);
             this.ptEdgeLocator = (VsStEdgeLocator*)ptr;
             this.dStart = new double[2];
-            int num = Module1.vsCreateEdgeLocator(oCamImage, iMaxEdges, sFilterWidth, (VsStEdgeLocator*)ptr);
+            int result = Module1.vsCreateEdgeLocator(oCamImage, iMaxEdges, sFilterWidth, (VsStEdgeLocator*)ptr);
             this.pdEdgeCoords = new double[2 * Math.Max(this.ptEdgeLocator->iMaxEdges, 1)];
             this.InitInputs();
-            if (num != 0)
+            if (result != 0)
             {
                 this.iResultFlags = (ResultFlags)(-1);
             }

@@ -212,9 +212,9 @@ namespace ObmeRel
             this.ptFitLine = (VsStLineFitter*)ptr;
             this.tToolRect.dCenter = new double[2];
             this.dFoundCenter = new double[2];
-            int num = Module1.vsCreateLineFitter(oCamImage, (VsStLineFitter*)ptr);
+            int result = Module1.vsCreateLineFitter(oCamImage, (VsStLineFitter*)ptr);
             this.InitInputs();
-            if (num != 0)
+            if (result != 0)
             {
                 this.iResultFlags = (ResultFlags)uint.MaxValue;
             }

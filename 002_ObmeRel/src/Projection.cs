@@ -62,9 +62,9 @@ namespace ObmeRel
             this._oCamImage = (void*)oCamImage;
             this.tToolRect.dCenter = new double[2];
             VsStToolRect rect = VsStToolRect.From(tToolRect);
-            int num = Module1.vsCreateProjection(oCamImage, &rect, iShift, (VsStProjection*)ptr);
+            int result = Module1.vsCreateProjection(oCamImage, &rect, iShift, (VsStProjection*)ptr);
             this.InitInputs();
-            if (num != 0)
+            if (result != 0)
             {
                 this.iResultFlags = (ResultFlags)(-1);
             }

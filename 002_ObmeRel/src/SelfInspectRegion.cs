@@ -161,9 +161,9 @@ namespace ObmeRel
             this.ptSelfInspect = (VsStSelfInspectRegion*)ptr;
             this._oInCamImage = (void*)oInCamImage;
             this._oOutCamImage = (void*)oOutCamImage;
-            int num = Module1.vsCreateSelfInspectRegion(oInCamImage, oOutCamImage, (VsStSelfInspectRegion*)ptr);
+            int result = Module1.vsCreateSelfInspectRegion(oInCamImage, oOutCamImage, (VsStSelfInspectRegion*)ptr);
             this.InitInputs();
-            if (num != 0)
+            if (result != 0)
             {
                 this.iResultFlags = (ResultFlags)(-1);
             }

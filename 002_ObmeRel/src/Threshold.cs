@@ -63,9 +63,9 @@ namespace ObmeRel
             this.tToolRect.dCenter = new double[2];
             this.dOutCenter = new double[2];
             VsStToolRect rect = VsStToolRect.From(tToolRect);
-            int num = Module1.vsCreateThreshold(oInCamImage, iInMSB, lBlackToWhite, lWhiteToBlack, &rect, oOutCamImage, iOutBitPlane, yProtectBits, (VsStThreshold*)ptr);
+            int result = Module1.vsCreateThreshold(oInCamImage, iInMSB, lBlackToWhite, lWhiteToBlack, &rect, oOutCamImage, iOutBitPlane, yProtectBits, (VsStThreshold*)ptr);
             this.InitInputs();
-            if (num != 0)
+            if (result != 0)
             {
                 this.iResultFlags = (ResultFlags)(-1);
             }
