@@ -32,15 +32,15 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void faq(std.kw* p0);
+    internal static extern unsafe void TidyString(std.String* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void far(std.kw* p0, std.kw* p1);
+    internal static extern unsafe void ConstructStringFrom(std.String* p0, std.String* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe sbyte* fat(std.mx* p0);
+    internal static extern unsafe sbyte* StringValuePointer(std.StringValue* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]

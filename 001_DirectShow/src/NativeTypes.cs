@@ -374,7 +374,7 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 32), NativeCppClass]
-    internal struct kw
+    internal struct String
     {
         private long alignmentMember;
     }
@@ -386,13 +386,13 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 32), NativeCppClass]
-    internal struct mt
+    internal struct StringPair
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 32), NativeCppClass]
-    internal struct mx
+    internal struct StringValue
     {
         private long alignmentMember;
 
@@ -410,7 +410,7 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 1), NativeCppClass]
-    internal struct nb
+    internal struct CharAllocator
     {
         private long alignmentMember;
     }

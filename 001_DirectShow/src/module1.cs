@@ -431,58 +431,58 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe void InitStringPair(std.mt* s)
+    internal static unsafe void InitStringPair(std.StringPair* s)
     {
     }
 
-    internal static unsafe void InitStringValue(std.mx* s)
+    internal static unsafe void InitStringValue(std.StringValue* s)
     {
     }
 
-    internal static unsafe std.nb* GetStringAllocator(std.kw* s)
+    internal static unsafe std.CharAllocator* GetStringAllocator(std.String* s)
     {
-        return (std.nb*)s;
+        return (std.CharAllocator*)s;
     }
 
-    internal static unsafe std.nb* GetStringAllocatorConst(std.kw* s)
+    internal static unsafe std.CharAllocator* GetStringAllocatorConst(std.String* s)
     {
-        return (std.nb*)s;
+        return (std.CharAllocator*)s;
     }
 
-    internal static unsafe void InitStringBuffer(std.mx._Bxty* s)
+    internal static unsafe void InitStringBuffer(std.StringValue._Bxty* s)
     {
     }
 
-    internal static unsafe std.nb* CopyCharAllocator(std.nb* s, std.nb* _Al)
+    internal static unsafe std.CharAllocator* CopyCharAllocator(std.CharAllocator* s, std.CharAllocator* _Al)
     {
         return s;
     }
 
     [SpecialName]
-    internal static unsafe std.nb* AssignCharAllocator(std.nb* s, std.nb* A_0)
+    internal static unsafe std.CharAllocator* AssignCharAllocator(std.CharAllocator* s, std.CharAllocator* A_0)
     {
         return s;
     }
 
-    internal static unsafe std.nb* GetPairAllocator(std.mt* s)
+    internal static unsafe std.CharAllocator* GetPairAllocator(std.StringPair* s)
     {
-        return (std.nb*)s;
+        return (std.CharAllocator*)s;
     }
 
-    internal static unsafe std.nb* GetPairAllocatorConst(std.mt* s)
+    internal static unsafe std.CharAllocator* GetPairAllocatorConst(std.StringPair* s)
     {
-        return (std.nb*)s;
+        return (std.CharAllocator*)s;
     }
 
-    internal static unsafe void PropagateStringAllocator(std.kw* s, std.kw* _Right)
-    {
-    }
-
-    internal static unsafe void DestroyStringBuffer(std.mx._Bxty* s)
+    internal static unsafe void PropagateStringAllocator(std.String* s, std.String* _Right)
     {
     }
 
-    internal static unsafe void DestroyStringValue(std.mx* s)
+    internal static unsafe void DestroyStringBuffer(std.StringValue._Bxty* s)
+    {
+    }
+
+    internal static unsafe void DestroyStringValue(std.StringValue* s)
     {
     }
 
@@ -519,12 +519,12 @@ internal partial class Module1
         return result;
     }
 
-    internal static unsafe std.nb* ForwardCharAllocator(std.nb* _Arg)
+    internal static unsafe std.CharAllocator* ForwardCharAllocator(std.CharAllocator* _Arg)
     {
         return _Arg;
     }
 
-    internal static unsafe std.mx* AddressOfStringValue(std.mx* _Val)
+    internal static unsafe std.StringValue* AddressOfStringValue(std.StringValue* _Val)
     {
         return _Val;
     }
@@ -549,22 +549,22 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe ulong StringMaxSize(std.kw* s)
+    internal static unsafe ulong StringMaxSize(std.String* s)
     {
         return long.MaxValue;
     }
 
-    internal static unsafe ulong CharAllocatorMaxSize(std.nb* A_0)
+    internal static unsafe ulong CharAllocatorMaxSize(std.CharAllocator* A_0)
     {
         return ulong.MaxValue;
     }
 
-    internal static unsafe std.nb* PassCharAllocator(std.nb* _Arg)
+    internal static unsafe std.CharAllocator* PassCharAllocator(std.CharAllocator* _Arg)
     {
         return _Arg;
     }
 
-    internal static unsafe sbyte* AllocateForCapacity(std.nb* _Al, ulong* _Capacity)
+    internal static unsafe sbyte* AllocateForCapacity(std.CharAllocator* _Al, ulong* _Capacity)
     {
         *(long*)_Capacity = *(long*)_Capacity + 1;
         ulong size = (ulong)(*(long*)_Capacity);
@@ -593,7 +593,7 @@ internal partial class Module1
         return long.MaxValue;
     }
 
-    internal static unsafe sbyte* AllocateChars(std.nb* _Al, ulong* _Count)
+    internal static unsafe sbyte* AllocateChars(std.CharAllocator* _Al, ulong* _Count)
     {
         ulong count = (ulong)(*(long*)_Count);
         return AllocateCharBuffer(_Al, count);
@@ -604,7 +604,7 @@ internal partial class Module1
         return _Arg;
     }
 
-    internal static unsafe sbyte* AllocateCharBuffer(std.nb* s, ulong _Count)
+    internal static unsafe sbyte* AllocateCharBuffer(std.CharAllocator* s, ulong _Count)
     {
         void* result;
         if (_Count == 0)
@@ -835,14 +835,14 @@ internal partial class Module1
         fel(s);
     }
 
-    internal static unsafe std.kw* AssignString(std.kw* s, std.kw* _Right)
+    internal static unsafe std.String* AssignString(std.String* s, std.String* _Right)
     {
         if (s == _Right)
         {
             return s;
         }
-        faq(s);
-        far(s, _Right);
+        TidyString(s);
+        ConstructStringFrom(s, _Right);
         return s;
     }
 
@@ -883,21 +883,21 @@ internal partial class Module1
         return (std.VideoFormatAllocator*)s;
     }
 
-    internal static unsafe std.kw* ForwardString(std.kw* _Val)
+    internal static unsafe std.String* ForwardString(std.String* _Val)
     {
         return _Val;
     }
 
-    internal static unsafe void PropagateCharAllocator(std.nb* _Left, std.nb* _Right)
+    internal static unsafe void PropagateCharAllocator(std.CharAllocator* _Left, std.CharAllocator* _Right)
     {
     }
 
-    internal static unsafe std.kw* MoveString(std.kw* _Val)
+    internal static unsafe std.String* MoveString(std.String* _Val)
     {
         return _Val;
     }
 
-    internal static unsafe void PropagateCharAllocatorOnMove(std.nb* _Left, std.nb* _Right)
+    internal static unsafe void PropagateCharAllocatorOnMove(std.CharAllocator* _Left, std.CharAllocator* _Right)
     {
     }
 
@@ -924,7 +924,7 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe std.nb* InitCharAllocator(std.nb* s)
+    internal static unsafe std.CharAllocator* InitCharAllocator(std.CharAllocator* s)
     {
         return s;
     }
@@ -1235,7 +1235,7 @@ internal partial class Module1
         return (DirectShowAPI.DirectShowVideoFormat*)result;
     }
 
-    internal static unsafe std.kw* ForwardStringArg(std.kw* _Arg)
+    internal static unsafe std.String* ForwardStringArg(std.String* _Arg)
     {
         return _Arg;
     }
@@ -1295,9 +1295,9 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe sbyte* StringData(std.kw* s)
+    internal static unsafe sbyte* StringData(std.String* s)
     {
-        return fat((std.mx*)s);
+        return StringValuePointer((std.StringValue*)s);
     }
 
     internal static unsafe ulong VideoFormatMaxSize(std.VideoFormatVector* s)
@@ -1403,7 +1403,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool CharAllocatorsEqual(std.nb* _Lhs, std.nb* _Rhs)
+    internal static unsafe bool CharAllocatorsEqual(std.CharAllocator* _Lhs, std.CharAllocator* _Rhs)
     {
         return true;
     }
@@ -1583,7 +1583,7 @@ internal partial class Module1
         return _Arg;
     }
 
-    internal static unsafe std.nb* ForwardCharAllocatorArg(std.nb* _Arg)
+    internal static unsafe std.CharAllocator* ForwardCharAllocatorArg(std.CharAllocator* _Arg)
     {
         return _Arg;
     }
@@ -1632,7 +1632,7 @@ internal partial class Module1
         return (DirectShowAPI.DirectShowCameraDevice*)result;
     }
 
-    internal static unsafe std.nb* MoveCharAllocator(std.nb* _Arg)
+    internal static unsafe std.CharAllocator* MoveCharAllocator(std.CharAllocator* _Arg)
     {
         return _Arg;
     }
@@ -1770,9 +1770,9 @@ internal partial class Module1
         return _Where;
     }
 
-    internal static unsafe sbyte* StringDataConst(std.kw* s)
+    internal static unsafe sbyte* StringDataConst(std.String* s)
     {
-        return fat((std.mx*)s);
+        return StringValuePointer((std.StringValue*)s);
     }
 
     internal static unsafe int* PassInt(int* _Arg)
