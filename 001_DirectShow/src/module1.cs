@@ -613,7 +613,7 @@ internal partial class Module1
         }
         else if (_Count >= 4096)
         {
-            result = fcg(_Count);
+            result = AllocateLarge(_Count);
         }
         else
         {
@@ -630,7 +630,7 @@ internal partial class Module1
         }
         if (_Bytes >= 4096)
         {
-            return fcg(_Bytes);
+            return AllocateLarge(_Bytes);
         }
         return AllocateMemory(_Bytes);
     }
@@ -1002,7 +1002,7 @@ internal partial class Module1
     {
         if (_Count > 768614336404564650L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         ulong num = _Count * 24;
         void* result;
@@ -1012,7 +1012,7 @@ internal partial class Module1
         }
         else if (num >= 4096)
         {
-            result = fcg(num);
+            result = AllocateLarge(num);
         }
         else
         {
@@ -1040,7 +1040,7 @@ internal partial class Module1
     {
         if (_Count > 768614336404564650L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         return _Count * 24;
     }
@@ -1462,7 +1462,7 @@ internal partial class Module1
     {
         if (_Count > 384307168202282325L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         ulong num = _Count * 48;
         void* result;
@@ -1472,7 +1472,7 @@ internal partial class Module1
         }
         else if (num >= 4096)
         {
-            result = fcg(num);
+            result = AllocateLarge(num);
         }
         else
         {
@@ -1599,7 +1599,7 @@ internal partial class Module1
     {
         if (_Count > 384307168202282325L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         return _Count * 48;
     }
@@ -1613,7 +1613,7 @@ internal partial class Module1
     {
         if (_Count > 153722867280912930L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         ulong num = _Count * 120;
         void* result;
@@ -1623,7 +1623,7 @@ internal partial class Module1
         }
         else if (num >= 4096)
         {
-            result = fcg(num);
+            result = AllocateLarge(num);
         }
         else
         {
@@ -1700,7 +1700,7 @@ internal partial class Module1
     {
         if (_Count > 153722867280912930L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         return _Count * 120;
     }
@@ -2234,7 +2234,7 @@ internal partial class Module1
     {
         if (_Count > 1152921504606846975L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         ulong num = _Count * 16;
         void* result;
@@ -2244,7 +2244,7 @@ internal partial class Module1
         }
         else if (num >= 4096)
         {
-            result = fcg(num);
+            result = AllocateLarge(num);
         }
         else
         {
@@ -2313,7 +2313,7 @@ internal partial class Module1
     {
         if (_Count > 1152921504606846975L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         return _Count * 16;
     }
@@ -2326,7 +2326,7 @@ internal partial class Module1
     {
         if (_Count > 2305843009213693951L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         ulong num = _Count * 8;
         void* result;
@@ -2336,7 +2336,7 @@ internal partial class Module1
         }
         else if (num >= 4096)
         {
-            result = fcg(num);
+            result = AllocateLarge(num);
         }
         else
         {
@@ -2374,7 +2374,7 @@ internal partial class Module1
     {
         if (_Count > 2305843009213693951L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         return _Count * 8;
     }
@@ -3325,7 +3325,7 @@ internal partial class Module1
     {
         if (_Count > 128102389400760775L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         ulong num = _Count * 144;
         void* result;
@@ -3335,7 +3335,7 @@ internal partial class Module1
         }
         else if (num >= 4096)
         {
-            result = fcg(num);
+            result = AllocateLarge(num);
         }
         else
         {
@@ -3353,7 +3353,7 @@ internal partial class Module1
     {
         if (_Count > 4611686018427387903L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         ulong num = _Count * 4;
         void* result;
@@ -3363,7 +3363,7 @@ internal partial class Module1
         }
         else if (num >= 4096)
         {
-            result = fcg(num);
+            result = AllocateLarge(num);
         }
         else
         {
@@ -3376,7 +3376,7 @@ internal partial class Module1
     {
         if (_Count > 2305843009213693951L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         ulong num = _Count * 8;
         void* result;
@@ -3386,7 +3386,7 @@ internal partial class Module1
         }
         else if (num >= 4096)
         {
-            result = fcg(num);
+            result = AllocateLarge(num);
         }
         else
         {
@@ -3429,7 +3429,7 @@ internal partial class Module1
     {
         if (_Count > 128102389400760775L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         return _Count * 144;
     }
@@ -3443,7 +3443,7 @@ internal partial class Module1
     {
         if (_Count > 4611686018427387903L)
         {
-            ezc();
+            ThrowBadArrayNewLength();
         }
         return _Count * 4;
     }
