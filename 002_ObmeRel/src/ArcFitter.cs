@@ -115,8 +115,7 @@ namespace ObmeRel
         {
             this.CopyInputs();
             int result = Module1.vsFitArc(this.ptFitArc);
-            int res = (result == 0) ? 1 : 0;
-            this.CopyOutputs(res);
+            this.CopyOutputs((result == 0) ? 1 : 0);
             return result;
         }
 

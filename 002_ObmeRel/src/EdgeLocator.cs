@@ -42,8 +42,7 @@ namespace ObmeRel
         {
             this.CopyInputs();
             int result = Module1.vsLocateEdges(this.ptEdgeLocator);
-            int res = (result >= 0) ? 1 : 0;
-            this.CopyOutputs(res);
+            this.CopyOutputs((result >= 0) ? 1 : 0);
             return result;
         }
 

@@ -110,8 +110,7 @@ namespace ObmeRel
         {
             this.CopyInputs();
             int result = Module1.vsFitLine(this.ptFitLine);
-            int res = (result == 0) ? 1 : 0;
-            this.CopyOutputs(res);
+            this.CopyOutputs((result == 0) ? 1 : 0);
             return result;
         }
 

@@ -69,8 +69,7 @@ public class AutoGainOffset : IDisposable
   {
     CopyInputs();
     int rc = vsAutoGainOffset ( ptAutoGainOffset );
-    int zero = ( rc == 0 ) ?  1  :  0 ;
-    CopyOutputs ( zero );
+    CopyOutputs ( ( rc == 0 ) ? 1 : 0 );
     return rc;
   }
 
@@ -222,8 +221,7 @@ public class BMorph : IDisposable
   {
     CopyInputs();
     int rc = vsBMorph ( ptBMorph );
-    int zero = ( rc == 0 ) ?  1  :  0 ;
-    CopyOutputs ( zero );
+    CopyOutputs ( ( rc == 0 ) ? 1 : 0 );
     return rc;
   }
 
@@ -368,8 +366,7 @@ public class Boxcar : IDisposable
   {
     CopyInputs();
     int rc = vsBoxcar ( ptBoxcar );
-    int zero = ( rc == 0 ) ?  1  :  0 ;
-    CopyOutputs ( zero );
+    CopyOutputs ( ( rc == 0 ) ? 1 : 0 );
     return rc;
   }
 
@@ -542,8 +539,7 @@ public partial class ClearGrip : IDisposable
   {
     CopyInputs();
     int rc = vsClearGrip ( ptClearGrip );
-    int zero = ( rc == 0 ) ?  1  :  0 ;
-    CopyOutputs ( zero );
+    CopyOutputs ( ( rc == 0 ) ? 1 : 0 );
     return rc;
   }
 
@@ -741,8 +737,7 @@ public class Connectivity : IDisposable
   {
     CopyInputs();
     int rc = vsConnectivity ( ptConnEnv );
-    int zero = ( rc == 0 ) ?  1  :  0 ;
-    CopyOutputs ( zero );
+    CopyOutputs ( ( rc == 0 ) ? 1 : 0 );
     return rc;
   }
 
@@ -984,8 +979,7 @@ public class Convolve : IDisposable
   {
     CopyInputs();
     int rc = vsConvolve ( ptConvolve );
-    int zero = ( rc == 0 ) ?  1  :  0 ;
-    CopyOutputs ( zero );
+    CopyOutputs ( ( rc == 0 ) ? 1 : 0 );
     return rc;
   }
 
@@ -1151,8 +1145,7 @@ public class Copy : IDisposable
   {
     CopyInputs();
     int rc = vsCopy ( ptCopy );
-    int zero = ( rc == 0 ) ?  1  :  0 ;
-    CopyOutputs ( zero );
+    CopyOutputs ( ( rc == 0 ) ? 1 : 0 );
     return rc;
   }
 
@@ -1476,8 +1469,7 @@ public class Correlate1D : IDisposable
   {
     CopyInputs();
     int rc = vsCorrelate ( ptCorrelate );
-    int zero = ( rc == 0 ) ?  1  :  0 ;
-    CopyOutputs ( zero );
+    CopyOutputs ( ( rc == 0 ) ? 1 : 0 );
     return rc;
   }
 

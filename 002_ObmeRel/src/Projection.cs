@@ -121,8 +121,7 @@ namespace ObmeRel
         {
             this.CopyInputs();
             int result = Module1.vsProjection(this.ptProjection);
-            int res = (result == 0) ? 1 : 0;
-            this.CopyOutputs(res);
+            this.CopyOutputs((result == 0) ? 1 : 0);
             return result;
         }
 
