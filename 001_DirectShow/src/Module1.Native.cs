@@ -52,15 +52,15 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fco(std.CameraDeviceBuffer* p0);
+    internal static extern unsafe void TidyCameraDeviceBuffer(std.CameraDeviceBuffer* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fcp(std.ResolutionVector* p0);
+    internal static extern unsafe void TidyResolutionVector(std.ResolutionVector* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fde(std.DoubleVector* p0);
+    internal static extern unsafe void TidyDoubleVector(std.DoubleVector* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -68,19 +68,19 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fel(std.VideoFormatVector* p0);
+    internal static extern unsafe void TidyVideoFormatVector(std.VideoFormatVector* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void feu(std.ResolutionVector* p0, DirectShowAPI.ResolutionInfo* p1);
+    internal static extern unsafe void EmplaceResolution(std.ResolutionVector* p0, DirectShowAPI.ResolutionInfo* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern void ffi();
+    internal static extern void ThrowResolutionVectorTooLong();
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void ffj(std.ResolutionVector* p0, ulong p1);
+    internal static extern unsafe void ReallocateResolutions(std.ResolutionVector* p0, ulong p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -100,19 +100,19 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fmq(std.CameraDeviceVector* p0, DirectShowAPI.DirectShowCameraDevice* p1);
+    internal static extern unsafe void EmplaceDirectShowDevice(std.CameraDeviceVector* p0, DirectShowAPI.DirectShowCameraDevice* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fmu(std.VideoFormatVector* p0, DirectShowAPI.DirectShowVideoFormat* p1);
+    internal static extern unsafe void EmplaceVideoFormat(std.VideoFormatVector* p0, DirectShowAPI.DirectShowVideoFormat* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern void fnx();
+    internal static extern void ThrowVideoFormatVectorTooLong();
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fny(std.VideoFormatVector* p0, ulong p1);
+    internal static extern unsafe void ReallocateVideoFormats(std.VideoFormatVector* p0, ulong p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -147,31 +147,31 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fzu(std.VideoFormatPointerVector* p0);
+    internal static extern unsafe void TidyVideoFormatPointerVector(std.VideoFormatPointerVector* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fzx(std.GuidVector* p0);
+    internal static extern unsafe void TidyGuidVector(std.GuidVector* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void gam(std.VideoFormatPointerVector* p0, DirectShowAPI.DirectShowVideoFormat** p1);
+    internal static extern unsafe void EmplaceVideoFormatPointer(std.VideoFormatPointerVector* p0, DirectShowAPI.DirectShowVideoFormat** p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void gap(std.GuidVector* p0, _GUID* p1);
+    internal static extern unsafe void EmplaceGuid(std.GuidVector* p0, _GUID* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void gaw(std.VideoFormatVector* p0, DirectShowAPI.DirectShowVideoFormat* p1);
+    internal static extern unsafe void EmplaceVideoFormatCopy(std.VideoFormatVector* p0, DirectShowAPI.DirectShowVideoFormat* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern void gbd();
+    internal static extern void ThrowGuidVectorTooLong();
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void gbe(std.GuidVector* p0, ulong p1);
+    internal static extern unsafe void ReallocateGuids(std.GuidVector* p0, ulong p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -283,23 +283,23 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void grq(std.IntVector* p0);
+    internal static extern unsafe void TidyIntVector(std.IntVector* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void grs(std.CameraDeviceVector* p0);
+    internal static extern unsafe void TidyCameraDeviceVector(std.CameraDeviceVector* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void hcs(std.CameraDeviceBuffer* p0, DirectShowAPI.CameraDevice* p1);
+    internal static extern unsafe void EmplaceCameraDevice(std.CameraDeviceBuffer* p0, DirectShowAPI.CameraDevice* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void hda(std.IntVector* p0, int* p1);
+    internal static extern unsafe void EmplaceInt(std.IntVector* p0, int* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void hdd(std.DoubleVector* p0, double* p1);
+    internal static extern unsafe void EmplaceDouble(std.DoubleVector* p0, double* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]

@@ -678,12 +678,12 @@ internal partial class Module1
 
     internal static unsafe void DestroyCameraDeviceBuffer(std.CameraDeviceBuffer* s)
     {
-        fco(s);
+        TidyCameraDeviceBuffer(s);
     }
 
     internal static unsafe void DestroyResolutionVector(std.ResolutionVector* s)
     {
-        fcp(s);
+        TidyResolutionVector(s);
     }
 
     internal static unsafe std.CameraDeviceBufferAllocator* GetCameraDeviceBufferAllocator(std.CameraDeviceBuffer* s)
@@ -752,7 +752,7 @@ internal partial class Module1
 
     internal static unsafe void DestroyDoubleVector(std.DoubleVector* s)
     {
-        fde(s);
+        TidyDoubleVector(s);
     }
 
     internal static unsafe std.DoubleAllocator* GetDoubleAllocator(std.DoubleVector* s)
@@ -821,7 +821,7 @@ internal partial class Module1
 
     internal static unsafe void PushResolution(std.ResolutionVector* s, DirectShowAPI.ResolutionInfo* _Val)
     {
-        feu(s, _Val);
+        EmplaceResolution(s, _Val);
     }
 
     internal static unsafe DirectShowAPI.DirectShowVideoFormat* VideoFormatAt(std.VideoFormatVector* s, ulong _Pos)
@@ -832,7 +832,7 @@ internal partial class Module1
 
     internal static unsafe void DestroyVideoFormatVector(std.VideoFormatVector* s)
     {
-        fel(s);
+        TidyVideoFormatVector(s);
     }
 
     internal static unsafe std.String* AssignString(std.String* s, std.String* _Right)
@@ -906,7 +906,7 @@ internal partial class Module1
         ulong num = (ulong)(*(long*)s);
         if (num != 0)
         {
-            fcp((std.ResolutionVector*)num);
+            TidyResolutionVector((std.ResolutionVector*)num);
         }
     }
 
@@ -914,9 +914,9 @@ internal partial class Module1
     {
         if (_Newcapacity > ResolutionMaxSize(s))
         {
-            ffi();
+            ThrowResolutionVectorTooLong();
         }
-        ffj(s, _Newcapacity);
+        ReallocateResolutions(s, _Newcapacity);
     }
 
     internal static unsafe std.ResolutionAllocator* InitResolutionAllocator(std.ResolutionAllocator* s)
@@ -1099,7 +1099,7 @@ internal partial class Module1
 
     internal static unsafe void PushDirectShowDevice(std.CameraDeviceVector* s, DirectShowAPI.DirectShowCameraDevice* _Val)
     {
-        fmq(s, _Val);
+        EmplaceDirectShowDevice(s, _Val);
     }
 
     internal static unsafe void DestroyMutexState(std.xm* s)
@@ -1109,7 +1109,7 @@ internal partial class Module1
 
     internal static unsafe void PushVideoFormat(std.VideoFormatVector* s, DirectShowAPI.DirectShowVideoFormat* _Val)
     {
-        fmu(s, _Val);
+        EmplaceVideoFormat(s, _Val);
     }
 
     internal static unsafe long CountNanoseconds(std.chrono.Nanoseconds* s)
@@ -1255,7 +1255,7 @@ internal partial class Module1
         ulong num = (ulong)(*(long*)s);
         if (num != 0)
         {
-            fel((std.VideoFormatVector*)num);
+            TidyVideoFormatVector((std.VideoFormatVector*)num);
         }
     }
 
@@ -1273,9 +1273,9 @@ internal partial class Module1
     {
         if (_Newcapacity > VideoFormatMaxSize(s))
         {
-            fnx();
+            ThrowVideoFormatVectorTooLong();
         }
-        fny(s, _Newcapacity);
+        ReallocateVideoFormats(s, _Newcapacity);
     }
 
     internal static unsafe std.VideoFormatAllocator* InitVideoFormatAllocator(std.VideoFormatAllocator* s)
@@ -1912,7 +1912,7 @@ internal partial class Module1
 
     internal static unsafe void* DeleteVideoFormatPointerVector(std.VideoFormatPointerVector* s, uint A_0)
     {
-        fzu(s);
+        TidyVideoFormatPointerVector(s);
         if ((A_0 & 1) != 0)
         {
             delete((void*)s, 24uL);
@@ -1975,12 +1975,12 @@ internal partial class Module1
 
     internal static unsafe void PushVideoFormatPointer(std.VideoFormatPointerVector* s, DirectShowAPI.DirectShowVideoFormat** _Val)
     {
-        gam(s, _Val);
+        EmplaceVideoFormatPointer(s, _Val);
     }
 
     internal static unsafe void DestroyVideoFormatPointerVector(std.VideoFormatPointerVector* s)
     {
-        fzu(s);
+        TidyVideoFormatPointerVector(s);
     }
 
     internal static unsafe _GUID* FirstGuid(std.GuidVector* s)
@@ -1997,12 +1997,12 @@ internal partial class Module1
 
     internal static unsafe void PushGuid(std.GuidVector* s, _GUID* _Val)
     {
-        gap(s, _Val);
+        EmplaceGuid(s, _Val);
     }
 
     internal static unsafe void DestroyGuidVector(std.GuidVector* s)
     {
-        fzx(s);
+        TidyGuidVector(s);
     }
 
     internal static unsafe std.GuidAllocator* InitGuidAllocator(std.GuidAllocator* s)
@@ -2018,7 +2018,7 @@ internal partial class Module1
 
     internal static unsafe void PushVideoFormatCopy(std.VideoFormatVector* s, DirectShowAPI.DirectShowVideoFormat* _Val)
     {
-        gaw(s, _Val);
+        EmplaceVideoFormatCopy(s, _Val);
     }
 
     internal static unsafe std.aci* InitGuidIterator(std.aci* s, _GUID* A_0, std._Container_base0* A_1)
@@ -2121,7 +2121,7 @@ internal partial class Module1
         ulong num = (ulong)(*(long*)s);
         if (num != 0)
         {
-            fzx((std.GuidVector*)num);
+            TidyGuidVector((std.GuidVector*)num);
         }
     }
 
@@ -2134,9 +2134,9 @@ internal partial class Module1
     {
         if (_Newcapacity > GuidMaxSize(s))
         {
-            gbd();
+            ThrowGuidVectorTooLong();
         }
-        gbe(s, _Newcapacity);
+        ReallocateGuids(s, _Newcapacity);
     }
 
     internal static unsafe DirectShowAPI.DirectShowVideoFormat* GetVideoFormatIteratorPointer(std.acg* s)
@@ -2612,7 +2612,7 @@ internal partial class Module1
 
     internal static unsafe void AppendCameraDevice(std.CameraDeviceBuffer* s, DirectShowAPI.CameraDevice* _Val)
     {
-        hcs(s, _Val);
+        EmplaceCameraDevice(s, _Val);
     }
 
     internal static unsafe int* IntAt(std.IntVector* s, ulong _Pos)
@@ -2629,17 +2629,17 @@ internal partial class Module1
 
     internal static unsafe void PushInt(std.IntVector* s, int* _Val)
     {
-        hda(s, _Val);
+        EmplaceInt(s, _Val);
     }
 
     internal static unsafe void DestroyIntVector(std.IntVector* s)
     {
-        grq(s);
+        TidyIntVector(s);
     }
 
     internal static unsafe void PushDouble(std.DoubleVector* s, double* _Val)
     {
-        hdd(s, _Val);
+        EmplaceDouble(s, _Val);
     }
 
     internal static unsafe _GUID* GuidAt(std.GuidVector* s, ulong _Pos)
@@ -2656,7 +2656,7 @@ internal partial class Module1
 
     internal static unsafe void DestroyDirectShowDeviceVector(std.CameraDeviceVector* s)
     {
-        grs(s);
+        TidyCameraDeviceVector(s);
     }
 
     internal static unsafe std.agw* InitIntIterator(std.agw* s, int* A_0, std._Container_base0* A_1)
