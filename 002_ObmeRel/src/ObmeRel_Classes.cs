@@ -115,9 +115,9 @@ public class AutoGainOffset : IDisposable
   }
 
   public unsafe string ErrorString() {
-    string stemp = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptAutoGainOffset )); // Getting Error Message in a String
+    string result = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptAutoGainOffset )); // Getting Error Message in a String
     GC.KeepAlive(this);
-    return stemp;
+    return result;
   }
 
   unsafe void __dtor ( bool releaseAll )
@@ -280,9 +280,9 @@ public class BMorph : IDisposable
   }
 
   public unsafe string ErrorString() {
-    string stemp = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptBMorph )); // Getting Error Message in a String
+    string result = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptBMorph )); // Getting Error Message in a String
     GC.KeepAlive(this);
-    return stemp;
+    return result;
   }
 
   unsafe void __dtor ( bool releaseAll )
@@ -405,9 +405,9 @@ public class Boxcar : IDisposable
   }
 
   public unsafe string ErrorString() {
-    string stemp = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptBoxcar )); // Getting Error Message in a String
+    string result = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptBoxcar )); // Getting Error Message in a String
     GC.KeepAlive(this);
-    return stemp;
+    return result;
   }
 
   unsafe void __dtor ( bool releaseAll )
@@ -550,9 +550,9 @@ public partial class ClearGrip : IDisposable
   }
 
   public unsafe string ErrorString() {
-    string stemp = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptClearGrip )); // Getting Error Message in a String
+    string result = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptClearGrip )); // Getting Error Message in a String
     GC.KeepAlive(this);
-    return stemp;
+    return result;
   }
 
   unsafe void __dtor ( bool releaseAll )
@@ -743,22 +743,22 @@ public class Connectivity : IDisposable
 
   public unsafe int GetConnectivityBlobImageBorder(WhichSide eSide, byte[] data, int[] range)
   {
-    int zyx;
+    int rc;
     fixed ( byte* pData = data )
     fixed ( int* pRange = range )
-      zyx = vsGetConnectivityBlobImageBorder ( ptConnEnv , (int) eSide, pData, data == null ? 0 : data.Length, ( range != null && range.Length >= 2 ) ? pRange : null );
+      rc = vsGetConnectivityBlobImageBorder ( ptConnEnv , (int) eSide, pData, data == null ? 0 : data.Length, ( range != null && range.Length >= 2 ) ? pRange : null );
     GC.KeepAlive(this);
-    return zyx;
+    return rc;
   }
 
   public unsafe int GetConnectivityBorderChain(ChainDirections[] chain, double[] start)
   {
-    int zyx;
+    int rc;
     fixed ( ChainDirections* pChain = chain )
     fixed ( double* pStart = start )
-      zyx = vsGetConnectivityBorderChain ( ptConnEnv , (int*) pChain, chain == null ? 0 : chain.Length, ( start != null && start.Length >= 2 ) ? pStart : null );
+      rc = vsGetConnectivityBorderChain ( ptConnEnv , (int*) pChain, chain == null ? 0 : chain.Length, ( start != null && start.Length >= 2 ) ? pStart : null );
     GC.KeepAlive(this);
-    return zyx;
+    return rc;
   }
 
   unsafe void InitInputs()
@@ -827,30 +827,30 @@ public class Connectivity : IDisposable
 
   public unsafe int FindConnectivityBlob(Relation eRelation)
   {
-    int zyx = vsFindConnectivityBlob ( ptConnEnv , (int) eRelation);
+    int rc = vsFindConnectivityBlob ( ptConnEnv , (int) eRelation);
     GC.KeepAlive(this);
-    return zyx;
+    return rc;
   }
 
   public unsafe int FindConnectivityBlobAtLoc(double dXLoc, double dYLoc)
   {
-    int zyx = vsFindConnectivityBlobAtLoc ( ptConnEnv , dXLoc, dYLoc);
+    int rc = vsFindConnectivityBlobAtLoc ( ptConnEnv , dXLoc, dYLoc);
     GC.KeepAlive(this);
-    return zyx;
+    return rc;
   }
 
   public unsafe double GetConnectivityDoubleFeature(Feature eFeature)
   {
-    double zyx = vsGetConnectivityDoubleFeature ( ptConnEnv , (int) eFeature);
+    double rc = vsGetConnectivityDoubleFeature ( ptConnEnv , (int) eFeature);
     GC.KeepAlive(this);
-    return zyx;
+    return rc;
   }
 
   public unsafe int GetConnectivityLongFeature(Feature eFeature)
   {
-    int zyx = vsGetConnectivityLongFeature ( ptConnEnv , (int) eFeature);
+    int rc = vsGetConnectivityLongFeature ( ptConnEnv , (int) eFeature);
     GC.KeepAlive(this);
-    return zyx;
+    return rc;
   }
 
   public unsafe void ErrorPrint() {
@@ -860,9 +860,9 @@ public class Connectivity : IDisposable
   }
 
   public unsafe string ErrorString() {
-    string stemp = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptConnEnv )); // Getting Error Message in a String
+    string result = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptConnEnv )); // Getting Error Message in a String
     GC.KeepAlive(this);
-    return stemp;
+    return result;
   }
 
   unsafe void __dtor ( bool releaseAll )
@@ -1042,9 +1042,9 @@ public class Convolve : IDisposable
   }
 
   public unsafe string ErrorString() {
-    string stemp = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptConvolve )); // Getting Error Message in a String
+    string result = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptConvolve )); // Getting Error Message in a String
     GC.KeepAlive(this);
-    return stemp;
+    return result;
   }
 
   unsafe void __dtor ( bool releaseAll )
@@ -1202,9 +1202,9 @@ public class Copy : IDisposable
   }
 
   public unsafe string ErrorString() {
-    string stemp = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptCopy )); // Getting Error Message in a String
+    string result = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptCopy )); // Getting Error Message in a String
     GC.KeepAlive(this);
-    return stemp;
+    return result;
   }
 
   unsafe void __dtor ( bool releaseAll )
@@ -1313,10 +1313,10 @@ public partial class CTemplate1D : IDisposable
   {
     sbyte* pcpFileName = (sbyte*) Marshal.StringToHGlobalAnsi(pcFileName);
     CopyInputs();
-    int zyx = vsSaveTemplate ( pt1DTemplate , pcpFileName);
+    int rc = vsSaveTemplate ( pt1DTemplate , pcpFileName);
     Marshal.FreeHGlobal((IntPtr)pcpFileName);
     GC.KeepAlive(this);
-    return zyx;
+    return rc;
   }
 
   public unsafe int LoadTemplate(string pcFileName, int yReUseTemplate)
@@ -1342,9 +1342,9 @@ templateREUSE_TEMPLATE = 1;
   }
 
   public unsafe string ErrorString() {
-    string stemp = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( pt1DTemplate )); // Getting Error Message in a String
+    string result = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( pt1DTemplate )); // Getting Error Message in a String
     GC.KeepAlive(this);
-    return stemp;
+    return result;
   }
 
   unsafe void __dtor ( bool releaseAll )
@@ -1532,9 +1532,9 @@ public class Correlate1D : IDisposable
   }
 
   public unsafe string ErrorString() {
-    string stemp = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptCorrelate )); // Getting Error Message in a String
+    string result = Marshal.PtrToStringAnsi((IntPtr)vsErrorString ( ptCorrelate )); // Getting Error Message in a String
     GC.KeepAlive(this);
-    return stemp;
+    return result;
   }
 
   unsafe void __dtor ( bool releaseAll )
