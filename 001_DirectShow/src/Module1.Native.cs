@@ -48,7 +48,7 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fcj(DirectShowAPI.CameraDevice* p0);
+    internal static extern unsafe void CameraDeviceDestructor(DirectShowAPI.CameraDevice* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -64,7 +64,7 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fds(DirectShowAPI.CameraDevice* p0, DirectShowAPI.CameraDevice* p1);
+    internal static extern unsafe void CopyConstructCameraDevice(DirectShowAPI.CameraDevice* p0, DirectShowAPI.CameraDevice* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -88,7 +88,7 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fjh(DirectShowAPI.DirectShowCameraDevice* p0);
+    internal static extern unsafe void DirectShowDeviceDestructor(DirectShowAPI.DirectShowCameraDevice* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -120,15 +120,15 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void ftk(DirectShowAPI.DirectShowCameraProperties* p0);
+    internal static extern unsafe void CameraPropertiesDestructor(DirectShowAPI.DirectShowCameraProperties* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fwp(_AMMediaType* p0);
+    internal static extern unsafe void FreeMediaTypeContents(_AMMediaType* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fyn(DirectShowAPI.DirectShowVideoFormat* p0, DirectShowAPI.DirectShowVideoFormat* p1);
+    internal static extern unsafe void CopyConstructVideoFormat(DirectShowAPI.DirectShowVideoFormat* p0, DirectShowAPI.DirectShowVideoFormat* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -179,7 +179,7 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void gex(DirectShowAPI.UVCCamera* p0);
+    internal static extern unsafe void UvcCameraDestructor(DirectShowAPI.UVCCamera* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -345,7 +345,7 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void jdq(DirectShowAPI.DirectShowCameraDevice* p0, DirectShowAPI.DirectShowCameraDevice* p1);
+    internal static extern unsafe void CopyConstructDirectShowDevice(DirectShowAPI.DirectShowCameraDevice* p0, DirectShowAPI.DirectShowCameraDevice* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]

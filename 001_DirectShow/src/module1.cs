@@ -662,7 +662,7 @@ internal partial class Module1
 
     internal static unsafe void* DeleteUvcCamera(DirectShowAPI.UVCCamera* s, uint A_0)
     {
-        gex(s);
+        UvcCameraDestructor(s);
         if ((A_0 & 1) != 0)
         {
             delete((void*)s, 48uL);
@@ -717,12 +717,12 @@ internal partial class Module1
 
     internal static unsafe void DestroyCameraDevice(std.CameraDeviceBufferAllocator* __unnamed000, DirectShowAPI.CameraDevice* _Ptr)
     {
-        fcj(_Ptr);
+        CameraDeviceDestructor(_Ptr);
     }
 
     internal static unsafe void* DeleteCameraDevice(DirectShowAPI.CameraDevice* s, uint A_0)
     {
-        fcj(s);
+        CameraDeviceDestructor(s);
         if ((A_0 & 1) != 0)
         {
             delete((void*)s, 144uL);
@@ -1077,7 +1077,7 @@ internal partial class Module1
 
     internal static unsafe void* DeleteCameraProperties(DirectShowAPI.DirectShowCameraProperties* s, uint A_0)
     {
-        ftk(s);
+        CameraPropertiesDestructor(s);
         if ((A_0 & 1) != 0)
         {
             delete((void*)s, 144uL);
@@ -1364,7 +1364,7 @@ internal partial class Module1
 
     internal static unsafe void DestroyDirectShowDevice(std.CameraDeviceAllocator* __unnamed000, DirectShowAPI.DirectShowCameraDevice* _Ptr)
     {
-        fjh(_Ptr);
+        DirectShowDeviceDestructor(_Ptr);
     }
 
     internal static unsafe DirectShowAPI.DirectShowCameraDevice* ForwardDirectShowDevice(DirectShowAPI.DirectShowCameraDevice* _Arg)
@@ -1416,7 +1416,7 @@ internal partial class Module1
 
     internal static unsafe void* DeleteDirectShowDevice(DirectShowAPI.DirectShowCameraDevice* s, uint A_0)
     {
-        fjh(s);
+        DirectShowDeviceDestructor(s);
         if ((A_0 & 1) != 0)
         {
             delete((void*)s, 120uL);
@@ -1549,7 +1549,7 @@ internal partial class Module1
 
     internal static unsafe void ConstructDirectShowDevice(DirectShowAPI.DirectShowCameraDevice* _Obj, DirectShowAPI.DirectShowCameraDevice* s)
     {
-        jdq(_Obj, s);
+        CopyConstructDirectShowDevice(_Obj, s);
     }
 
     internal static unsafe DirectShowAPI.DirectShowCameraDevice* AllocateDirectShowDevicesFor(std.CameraDeviceAllocator* _Al, ulong* _Count)
@@ -1560,7 +1560,7 @@ internal partial class Module1
 
     internal static unsafe void ConstructDirectShowDeviceAt(std.CameraDeviceAllocator* __unnamed000, DirectShowAPI.DirectShowCameraDevice* _Ptr, DirectShowAPI.DirectShowCameraDevice* s)
     {
-        jdq(_Ptr, s);
+        CopyConstructDirectShowDevice(_Ptr, s);
     }
 
     internal static unsafe DirectShowAPI.DirectShowCameraDevice* UnwrapDirectShowDeviceIterator(DirectShowAPI.DirectShowCameraDevice** _It)
@@ -1570,7 +1570,7 @@ internal partial class Module1
 
     internal static unsafe void ConstructVideoFormatAt(std.VideoFormatAllocator* __unnamed000, DirectShowAPI.DirectShowVideoFormat* _Ptr, DirectShowAPI.DirectShowVideoFormat* s)
     {
-        fyn(_Ptr, s);
+        CopyConstructVideoFormat(_Ptr, s);
     }
 
     internal static unsafe DirectShowAPI.DirectShowVideoFormat* UnwrapVideoFormatIteratorConst(DirectShowAPI.DirectShowVideoFormat** _It)
@@ -1693,7 +1693,7 @@ internal partial class Module1
 
     internal static unsafe void ConstructVideoFormatCopy(std.VideoFormatAllocator* __unnamed000, DirectShowAPI.DirectShowVideoFormat* _Ptr, DirectShowAPI.DirectShowVideoFormat* s)
     {
-        fyn(_Ptr, s);
+        CopyConstructVideoFormat(_Ptr, s);
     }
 
     internal static ulong DirectShowDeviceByteCount(ulong _Count)
@@ -1800,7 +1800,7 @@ internal partial class Module1
         ulong num = (ulong)(*(long*)amMediaType);
         if (num != 0)
         {
-            fwp((_AMMediaType*)num);
+            FreeMediaTypeContents((_AMMediaType*)num);
             CoTaskMemFree((void*)(*(long*)amMediaType));
             *(long*)amMediaType = 0;
         }
@@ -2306,7 +2306,7 @@ internal partial class Module1
 
     internal static unsafe void ConstructVideoFormatFrom(std.VideoFormatAllocator* __unnamed000, DirectShowAPI.DirectShowVideoFormat* _Ptr, DirectShowAPI.DirectShowVideoFormat* s)
     {
-        fyn(_Ptr, s);
+        CopyConstructVideoFormat(_Ptr, s);
     }
 
     internal static ulong GuidByteCount(ulong _Count)
@@ -3232,7 +3232,7 @@ internal partial class Module1
 
     internal static unsafe void ConstructCameraDevice(std.CameraDeviceBufferAllocator* __unnamed000, DirectShowAPI.CameraDevice* _Ptr, DirectShowAPI.CameraDevice* s)
     {
-        fds(_Ptr, s);
+        CopyConstructCameraDevice(_Ptr, s);
     }
 
     internal static unsafe DirectShowAPI.CameraDevice* AllocateCameraDevicesFor(std.CameraDeviceBufferAllocator* _Al, ulong* _Count)
@@ -3483,7 +3483,7 @@ internal partial class Module1
 
     internal static unsafe void ConstructCameraDeviceAt(std.CameraDeviceBufferAllocator* __unnamed000, DirectShowAPI.CameraDevice* _Ptr, DirectShowAPI.CameraDevice* s)
     {
-        fds(_Ptr, s);
+        CopyConstructCameraDevice(_Ptr, s);
     }
 
     internal static unsafe void ConstructIntCopy(std.IntAllocator* __unnamed000, int* _Ptr, int* s)
