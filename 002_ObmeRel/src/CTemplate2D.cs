@@ -79,8 +79,7 @@ namespace ObmeRel
 			{
 				reuse = 1;
 			}
-			int reuseFlag = reuse;
-			int result = Module1.vsLoadTemplate(0L, (sbyte*)(void*)intPtr, 0, 0, 0, reuseFlag, pt2DTemplate);
+			int result = Module1.vsLoadTemplate(0L, (sbyte*)(void*)intPtr, 0, 0, 0, reuse, pt2DTemplate);
 			InitInputs();
 			Marshal.FreeHGlobal(intPtr);
 			GC.KeepAlive(this);

@@ -1322,13 +1322,13 @@ public partial class CTemplate1D : IDisposable
   public unsafe int LoadTemplate(string pcFileName, int yReUseTemplate)
   {
     sbyte* pcpFileName = (sbyte*) Marshal.StringToHGlobalAnsi(pcFileName);
-    int templateREUSE_TEMPLATE;
+    int reuse;
 if(yReUseTemplate == 0){
-templateREUSE_TEMPLATE = 0;
+reuse = 0;
 } else {
-templateREUSE_TEMPLATE = 1;
+reuse = 1;
 }
-    int rc = vsLoadTemplate ( 0 , pcpFileName, 1, 0, 0, templateREUSE_TEMPLATE, pt1DTemplate );
+    int rc = vsLoadTemplate ( 0 , pcpFileName, 1, 0, 0, reuse, pt1DTemplate );
     InitInputs();
     Marshal.FreeHGlobal((IntPtr)pcpFileName);
     GC.KeepAlive(this);
