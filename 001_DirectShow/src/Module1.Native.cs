@@ -84,7 +84,7 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void fhw(DirectShowAPI.gy.__l8.xj* p0);
+    internal static extern unsafe void CallCaptureThreadLambda(DirectShowAPI.gy.__l8.CaptureThreadLambda* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -116,7 +116,7 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void foq(std.thread* p0, DirectShowAPI.gy.__l8.xj* p1);
+    internal static extern unsafe void StartThread(std.thread* p0, DirectShowAPI.gy.__l8.CaptureThreadLambda* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]

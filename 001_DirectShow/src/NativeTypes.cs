@@ -488,25 +488,25 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct xy
+    internal struct ThreadStatePointer
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct xz
+    internal struct ThreadState
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct ya
+    internal struct ThreadStatePair
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 1), NativeCppClass]
-    internal struct yb
+    internal struct ThreadStateDeleter
     {
         private long alignmentMember;
     }
@@ -977,7 +977,7 @@ namespace Precise.DirectShowAPI.dx.__l2
 namespace Precise.DirectShowAPI.gy.__l8
 {
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct xj
+    internal struct CaptureThreadLambda
     {
         private long alignmentMember;
     }
@@ -1139,7 +1139,7 @@ namespace Precise.DirectShowAPI.hp.__l2
 namespace Precise.DirectShowAPI.hs.__l5
 {
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct wx
+    internal struct CameraLambda
     {
         private long alignmentMember;
     }

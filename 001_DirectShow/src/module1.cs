@@ -1085,13 +1085,13 @@ internal partial class Module1
         return (void*)s;
     }
 
-    internal static unsafe DirectShowAPI.gy.__l8.xj* InitCaptureThreadLambda(DirectShowAPI.gy.__l8.xj* s, DirectShowAPI.DirectShowCamera* _This)
+    internal static unsafe DirectShowAPI.gy.__l8.CaptureThreadLambda* InitCaptureThreadLambda(DirectShowAPI.gy.__l8.CaptureThreadLambda* s, DirectShowAPI.DirectShowCamera* _This)
     {
         *(long*)s = (long)_This;
         return s;
     }
 
-    internal static unsafe DirectShowAPI.hs.__l5.wx* InitCameraLambda(DirectShowAPI.hs.__l5.wx* s, DirectShowAPI.DirectShowCamera* _This)
+    internal static unsafe DirectShowAPI.hs.__l5.CameraLambda* InitCameraLambda(DirectShowAPI.hs.__l5.CameraLambda* s, DirectShowAPI.DirectShowCamera* _This)
     {
         *(long*)s = (long)_This;
         return s;
@@ -1207,9 +1207,9 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe std.thread* InitThread(std.thread* s, DirectShowAPI.gy.__l8.xj* _Fx)
+    internal static unsafe std.thread* InitThread(std.thread* s, DirectShowAPI.gy.__l8.CaptureThreadLambda* _Fx)
     {
-        foq(s, _Fx);
+        StartThread(s, _Fx);
         return s;
     }
 
@@ -1342,7 +1342,7 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe DirectShowAPI.gy.__l8.xj* ForwardCaptureThreadLambda(DirectShowAPI.gy.__l8.xj* _Arg)
+    internal static unsafe DirectShowAPI.gy.__l8.CaptureThreadLambda* ForwardCaptureThreadLambda(DirectShowAPI.gy.__l8.CaptureThreadLambda* _Arg)
     {
         return _Arg;
     }
@@ -1424,19 +1424,19 @@ internal partial class Module1
         return (void*)s;
     }
 
-    internal static unsafe std.xz* ReleaseThreadState(std.xy* s)
+    internal static unsafe std.ThreadState* ReleaseThreadState(std.ThreadStatePointer* s)
     {
         long result = (long)(*(long*)s);
         *(long*)s = 0;
-        return (std.xz*)result;
+        return (std.ThreadState*)result;
     }
 
-    internal static unsafe std.xz* GetThreadState(std.xy* s)
+    internal static unsafe std.ThreadState* GetThreadState(std.ThreadStatePointer* s)
     {
-        return (std.xz*)(*(long*)s);
+        return (std.ThreadState*)(*(long*)s);
     }
 
-    internal static unsafe void DestroyThreadState(std.xy* s)
+    internal static unsafe void DestroyThreadState(std.ThreadStatePointer* s)
     {
         ulong num = (ulong)(*(long*)s);
         if (num != 0)
@@ -1486,12 +1486,12 @@ internal partial class Module1
         return *(long*)s;
     }
 
-    internal static unsafe std.yb* GetThreadStateDeleter(std.ya* s)
+    internal static unsafe std.ThreadStateDeleter* GetThreadStateDeleter(std.ThreadStatePair* s)
     {
-        return (std.yb*)s;
+        return (std.ThreadStateDeleter*)s;
     }
 
-    internal static unsafe void DeleteThreadStateObject(std.yb* s, std.xz* _Ptr)
+    internal static unsafe void DeleteThreadStateObject(std.ThreadStateDeleter* s, std.ThreadState* _Ptr)
     {
         delete((void*)_Ptr, 8uL);
     }
@@ -1539,9 +1539,9 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe std.xy* MoveThreadState(std.xy* s, std.xy* _Right)
+    internal static unsafe std.ThreadStatePointer* MoveThreadState(std.ThreadStatePointer* s, std.ThreadStatePointer* _Right)
     {
-        std.xz* result = (std.xz*)(*(long*)_Right);
+        std.ThreadState* result = (std.ThreadState*)(*(long*)_Right);
         *(long*)_Right = 0;
         *(long*)s = (long)result;
         return s;
@@ -1588,11 +1588,11 @@ internal partial class Module1
         return _Arg;
     }
 
-    internal static unsafe std.xz* ExchangeThreadState(std.xz** _Val, void** _New_val)
+    internal static unsafe std.ThreadState* ExchangeThreadState(std.ThreadState** _Val, void** _New_val)
     {
         long result = (long)(*(long*)_Val);
         *(long*)_Val = (long)(*(long*)_New_val);
-        return (std.xz*)result;
+        return (std.ThreadState*)result;
     }
 
     internal static ulong VideoFormatByteCount(ulong _Count)
@@ -1604,9 +1604,9 @@ internal partial class Module1
         return _Count * 48;
     }
 
-    internal static unsafe std.yb* GetThreadStateDeleterFromPointer(std.xy* s)
+    internal static unsafe std.ThreadStateDeleter* GetThreadStateDeleterFromPointer(std.ThreadStatePointer* s)
     {
-        return (std.yb*)s;
+        return (std.ThreadStateDeleter*)s;
     }
 
     internal static unsafe DirectShowAPI.DirectShowCameraDevice* AllocateDirectShowDevices(std.CameraDeviceAllocator* s, ulong _Count)
@@ -1649,36 +1649,36 @@ internal partial class Module1
         return NanosecondsLessThanMicroseconds(_Right, _Left);
     }
 
-    internal static unsafe std.xy* InitThreadState(std.xy* s, std.xz* _Ptr)
+    internal static unsafe std.ThreadStatePointer* InitThreadState(std.ThreadStatePointer* s, std.ThreadState* _Ptr)
     {
         *(long*)s = (long)_Ptr;
         return s;
     }
 
-    internal static unsafe std.yb* ForwardThreadStateDeleter(std.yb* _Arg)
+    internal static unsafe std.ThreadStateDeleter* ForwardThreadStateDeleter(std.ThreadStateDeleter* _Arg)
     {
         return _Arg;
     }
 
-    internal static unsafe std.ya* InitThreadStatePair(std.ya* s, std._One_then_variadic_args_t __unnamed000, std.yb* _Val1, std.xz** t)
+    internal static unsafe std.ThreadStatePair* InitThreadStatePair(std.ThreadStatePair* s, std._One_then_variadic_args_t __unnamed000, std.ThreadStateDeleter* _Val1, std.ThreadState** t)
     {
         *(long*)s = (long)(*(long*)t);
         return s;
     }
 
-    internal static unsafe DirectShowAPI.gy.__l8.xj* GetCaptureThreadLambda(std.xz* _Tuple)
+    internal static unsafe DirectShowAPI.gy.__l8.CaptureThreadLambda* GetCaptureThreadLambda(std.ThreadState* _Tuple)
     {
-        return (DirectShowAPI.gy.__l8.xj*)_Tuple;
+        return (DirectShowAPI.gy.__l8.CaptureThreadLambda*)_Tuple;
     }
 
-    internal static unsafe DirectShowAPI.gy.__l8.xj* PassCaptureThreadLambda(DirectShowAPI.gy.__l8.xj* _Arg)
+    internal static unsafe DirectShowAPI.gy.__l8.CaptureThreadLambda* PassCaptureThreadLambda(DirectShowAPI.gy.__l8.CaptureThreadLambda* _Arg)
     {
         return _Arg;
     }
 
-    internal static unsafe void InvokeCaptureThreadLambda(DirectShowAPI.gy.__l8.xj* _Obj)
+    internal static unsafe void InvokeCaptureThreadLambda(DirectShowAPI.gy.__l8.CaptureThreadLambda* _Obj)
     {
-        fhw(_Obj);
+        CallCaptureThreadLambda(_Obj);
     }
 
     internal static unsafe DirectShowAPI.DirectShowCameraDevice* AddressOfDirectShowDevice(DirectShowAPI.DirectShowCameraDevice* _Val)
@@ -1719,13 +1719,13 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe std.ya* InitThreadStatePairDefault(std.ya* s, std._Zero_then_variadic_args_t __unnamed000, std.xz** t)
+    internal static unsafe std.ThreadStatePair* InitThreadStatePairDefault(std.ThreadStatePair* s, std._Zero_then_variadic_args_t __unnamed000, std.ThreadState** t)
     {
         *(long*)s = (long)(*(long*)t);
         return s;
     }
 
-    internal static unsafe std.xz** ForwardThreadStatePointer(std.xz** _Arg)
+    internal static unsafe std.ThreadState** ForwardThreadStatePointer(std.ThreadState** _Arg)
     {
         return _Arg;
     }
@@ -1735,7 +1735,7 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe std.xz** MoveThreadStatePointer(std.xz** _Arg)
+    internal static unsafe std.ThreadState** MoveThreadStatePointer(std.ThreadState** _Arg)
     {
         return _Arg;
     }
