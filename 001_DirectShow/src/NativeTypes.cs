@@ -260,13 +260,13 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct acg
+    internal struct VideoFormatIterator
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct aci
+    internal struct GuidIterator
     {
         private long alignmentMember;
     }
@@ -278,19 +278,19 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct ada
+    internal struct GuidConstIterator
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct adb
+    internal struct VideoFormatConstIterator
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 24), NativeCppClass]
-    internal struct adc
+    internal struct GuidVectorPair
     {
         private long alignmentMember;
     }
@@ -302,37 +302,37 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct adf
+    internal struct GuidGuard
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 1), NativeCppClass]
-    internal struct adh
+    internal struct GuidProxy
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 1), NativeCppClass]
-    internal struct adj
+    internal struct VideoFormatPointerProxy
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct agw
+    internal struct IntIterator
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct agx
+    internal struct IntConstIterator
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 24), NativeCppClass]
-    internal struct aip
+    internal struct IntVectorPair
     {
         private long alignmentMember;
     }
@@ -344,13 +344,13 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct aln
+    internal struct IntGuard
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct alo
+    internal struct DoubleGuard
     {
         private long alignmentMember;
     }
@@ -422,13 +422,13 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 24), NativeCppClass]
-    internal struct ru
+    internal struct CameraDeviceBufferPair
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 24), NativeCppClass]
-    internal struct rv
+    internal struct ResolutionVectorPair
     {
         private long alignmentMember;
     }
@@ -440,25 +440,25 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 24), NativeCppClass]
-    internal struct ti
+    internal struct DoubleVectorPair
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 24), NativeCppClass]
-    internal struct vp
+    internal struct VideoFormatVectorPair
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct vq
+    internal struct ResolutionGuard
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 1), NativeCppClass]
-    internal struct vs
+    internal struct VideoFormatProxy
     {
         private long alignmentMember;
     }
@@ -470,19 +470,19 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 24), NativeCppClass]
-    internal struct xp
+    internal struct CameraDeviceVectorPair
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 24), NativeCppClass]
-    internal struct xr
+    internal struct VideoFormatPointerVectorPair
     {
         private long alignmentMember;
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct xs
+    internal struct VideoFormatVectorGuard
     {
         private long alignmentMember;
     }

@@ -696,12 +696,12 @@ internal partial class Module1
         return (std.ResolutionAllocator*)s;
     }
 
-    internal static unsafe std.CameraDeviceBufferAllocator* GetCameraDeviceBufferAllocatorFromPair(std.ru* s)
+    internal static unsafe std.CameraDeviceBufferAllocator* GetCameraDeviceBufferAllocatorFromPair(std.CameraDeviceBufferPair* s)
     {
         return (std.CameraDeviceBufferAllocator*)s;
     }
 
-    internal static unsafe std.ResolutionAllocator* GetResolutionAllocatorFromPair(std.rv* s)
+    internal static unsafe std.ResolutionAllocator* GetResolutionAllocatorFromPair(std.ResolutionVectorPair* s)
     {
         return (std.ResolutionAllocator*)s;
     }
@@ -760,7 +760,7 @@ internal partial class Module1
         return (std.DoubleAllocator*)s;
     }
 
-    internal static unsafe std.DoubleAllocator* GetDoubleAllocatorFromPair(std.ti* s)
+    internal static unsafe std.DoubleAllocator* GetDoubleAllocatorFromPair(std.DoubleVectorPair* s)
     {
         return (std.DoubleAllocator*)s;
     }
@@ -862,7 +862,7 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe std.ResolutionAllocator* GetResolutionAllocatorFromPairConst(std.rv* s)
+    internal static unsafe std.ResolutionAllocator* GetResolutionAllocatorFromPairConst(std.ResolutionVectorPair* s)
     {
         return (std.ResolutionAllocator*)s;
     }
@@ -878,7 +878,7 @@ internal partial class Module1
         return _First1;
     }
 
-    internal static unsafe std.VideoFormatAllocator* GetVideoFormatAllocatorFromPair(std.vp* s)
+    internal static unsafe std.VideoFormatAllocator* GetVideoFormatAllocatorFromPair(std.VideoFormatVectorPair* s)
     {
         return (std.VideoFormatAllocator*)s;
     }
@@ -901,7 +901,7 @@ internal partial class Module1
     {
     }
 
-    internal static unsafe void ReleaseResolutionGuard(std.vq* s)
+    internal static unsafe void ReleaseResolutionGuard(std.ResolutionGuard* s)
     {
         ulong num = (ulong)(*(long*)s);
         if (num != 0)
@@ -990,7 +990,7 @@ internal partial class Module1
         return (void*)s;
     }
 
-    internal static unsafe void DestroyVideoFormatProxy(std.vs* s)
+    internal static unsafe void DestroyVideoFormatProxy(std.VideoFormatProxy* s)
     {
     }
 
@@ -1163,12 +1163,12 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe std.CameraDeviceAllocator* GetCameraDeviceAllocatorFromPair(std.xp* s)
+    internal static unsafe std.CameraDeviceAllocator* GetCameraDeviceAllocatorFromPair(std.CameraDeviceVectorPair* s)
     {
         return (std.CameraDeviceAllocator*)s;
     }
 
-    internal static unsafe std.VideoFormatAllocator* GetVideoFormatAllocatorFromPairConst(std.vp* s)
+    internal static unsafe std.VideoFormatAllocator* GetVideoFormatAllocatorFromPairConst(std.VideoFormatVectorPair* s)
     {
         return (std.VideoFormatAllocator*)s;
     }
@@ -1250,7 +1250,7 @@ internal partial class Module1
         return _Arg;
     }
 
-    internal static unsafe void ReleaseVideoFormatVectorGuard(std.xs* s)
+    internal static unsafe void ReleaseVideoFormatVectorGuard(std.VideoFormatVectorGuard* s)
     {
         ulong num = (ulong)(*(long*)s);
         if (num != 0)
@@ -1506,7 +1506,7 @@ internal partial class Module1
         return 153722867280912930L;
     }
 
-    internal static unsafe std.CameraDeviceAllocator* GetCameraDeviceAllocatorFromPairConst(std.xp* s)
+    internal static unsafe std.CameraDeviceAllocator* GetCameraDeviceAllocatorFromPairConst(std.CameraDeviceVectorPair* s)
     {
         return (std.CameraDeviceAllocator*)s;
     }
@@ -1989,7 +1989,7 @@ internal partial class Module1
         return (_GUID*)result;
     }
 
-    internal static unsafe std.aci* GuidBegin(std.GuidVector* s, std.aci* t)
+    internal static unsafe std.GuidIterator* GuidBegin(std.GuidVector* s, std.GuidIterator* t)
     {
         *(long*)t = (long)(*(long*)s);
         return t;
@@ -2010,7 +2010,7 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe std.acg* VideoFormatBegin(std.VideoFormatVector* s, std.acg* t)
+    internal static unsafe std.VideoFormatIterator* VideoFormatBegin(std.VideoFormatVector* s, std.VideoFormatIterator* t)
     {
         *(long*)t = (long)(*(long*)s);
         return t;
@@ -2021,13 +2021,13 @@ internal partial class Module1
         EmplaceVideoFormatCopy(s, _Val);
     }
 
-    internal static unsafe std.aci* InitGuidIterator(std.aci* s, _GUID* A_0, std._Container_base0* A_1)
+    internal static unsafe std.GuidIterator* InitGuidIterator(std.GuidIterator* s, _GUID* A_0, std._Container_base0* A_1)
     {
         *(long*)s = (long)A_0;
         return s;
     }
 
-    internal static unsafe std.acg* InitVideoFormatIterator(std.acg* s, DirectShowAPI.DirectShowVideoFormat* A_0, std._Container_base0* A_1)
+    internal static unsafe std.VideoFormatIterator* InitVideoFormatIterator(std.VideoFormatIterator* s, DirectShowAPI.DirectShowVideoFormat* A_0, std._Container_base0* A_1)
     {
         *(long*)s = (long)A_0;
         return s;
@@ -2038,7 +2038,7 @@ internal partial class Module1
         return (std.VideoFormatPointerAllocator*)s;
     }
 
-    internal static unsafe std.ada* InitGuidConstIterator(std.ada* s, _GUID* _Parg, std._Container_base0* _Pvector)
+    internal static unsafe std.GuidConstIterator* InitGuidConstIterator(std.GuidConstIterator* s, _GUID* _Parg, std._Container_base0* _Pvector)
     {
         *(long*)s = (long)_Parg;
         return s;
@@ -2049,28 +2049,28 @@ internal partial class Module1
         return (std.GuidAllocator*)s;
     }
 
-    internal static unsafe std.adb* InitVideoFormatConstIterator(std.adb* s, DirectShowAPI.DirectShowVideoFormat* _Parg, std._Container_base0* _Pvector)
+    internal static unsafe std.VideoFormatConstIterator* InitVideoFormatConstIterator(std.VideoFormatConstIterator* s, DirectShowAPI.DirectShowVideoFormat* _Parg, std._Container_base0* _Pvector)
     {
         *(long*)s = (long)_Parg;
         return s;
     }
 
-    internal static unsafe std.VideoFormatPointerAllocator* GetVideoFormatPointerAllocatorFromPair(std.xr* s)
+    internal static unsafe std.VideoFormatPointerAllocator* GetVideoFormatPointerAllocatorFromPair(std.VideoFormatPointerVectorPair* s)
     {
         return (std.VideoFormatPointerAllocator*)s;
     }
 
-    internal static unsafe std.GuidAllocator* GetGuidAllocatorFromPair(std.adc* s)
+    internal static unsafe std.GuidAllocator* GetGuidAllocatorFromPair(std.GuidVectorPair* s)
     {
         return (std.GuidAllocator*)s;
     }
 
-    internal static unsafe DirectShowAPI.DirectShowVideoFormat* DerefVideoFormatIterator(std.acg* _It)
+    internal static unsafe DirectShowAPI.DirectShowVideoFormat* DerefVideoFormatIterator(std.VideoFormatIterator* _It)
     {
         return (DirectShowAPI.DirectShowVideoFormat*)(*(long*)_It);
     }
 
-    internal static unsafe _GUID* DerefGuidIterator(std.aci* _It)
+    internal static unsafe _GUID* DerefGuidIterator(std.GuidIterator* _It)
     {
         return (_GUID*)(*(long*)_It);
     }
@@ -2116,7 +2116,7 @@ internal partial class Module1
         return s;
     }
 
-    internal static unsafe void ReleaseGuidGuard(std.adf* s)
+    internal static unsafe void ReleaseGuidGuard(std.GuidGuard* s)
     {
         ulong num = (ulong)(*(long*)s);
         if (num != 0)
@@ -2125,7 +2125,7 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe _GUID* GetGuidIteratorPointer(std.aci* s)
+    internal static unsafe _GUID* GetGuidIteratorPointer(std.GuidIterator* s)
     {
         return (_GUID*)(*(long*)s);
     }
@@ -2139,7 +2139,7 @@ internal partial class Module1
         ReallocateGuids(s, _Newcapacity);
     }
 
-    internal static unsafe DirectShowAPI.DirectShowVideoFormat* GetVideoFormatIteratorPointer(std.acg* s)
+    internal static unsafe DirectShowAPI.DirectShowVideoFormat* GetVideoFormatIteratorPointer(std.VideoFormatIterator* s)
     {
         return (DirectShowAPI.DirectShowVideoFormat*)(*(long*)s);
     }
@@ -2159,21 +2159,21 @@ internal partial class Module1
         return 1152921504606846975L;
     }
 
-    internal static unsafe std.GuidAllocator* GetGuidAllocatorFromPairConst(std.adc* s)
+    internal static unsafe std.GuidAllocator* GetGuidAllocatorFromPairConst(std.GuidVectorPair* s)
     {
         return (std.GuidAllocator*)s;
     }
 
-    internal static unsafe void VerifyVideoFormatRange(std.acg* _First, std.acg* _Last)
+    internal static unsafe void VerifyVideoFormatRange(std.VideoFormatIterator* _First, std.VideoFormatIterator* _Last)
     {
     }
 
-    internal static unsafe DirectShowAPI.DirectShowVideoFormat* UnwrapVideoFormatIteratorValue(std.acg* _It)
+    internal static unsafe DirectShowAPI.DirectShowVideoFormat* UnwrapVideoFormatIteratorValue(std.VideoFormatIterator* _It)
     {
         return (DirectShowAPI.DirectShowVideoFormat*)(*(long*)_It);
     }
 
-    internal static unsafe void VerifyGuidRange(std.aci* _First, std.aci* _Last)
+    internal static unsafe void VerifyGuidRange(std.GuidIterator* _First, std.GuidIterator* _Last)
     {
     }
 
@@ -2213,7 +2213,7 @@ internal partial class Module1
         return AllocateGuids(_Al, count);
     }
 
-    internal static unsafe void ReleaseGuidProxy(std.adh* s)
+    internal static unsafe void ReleaseGuidProxy(std.GuidProxy* s)
     {
     }
 
@@ -2263,7 +2263,7 @@ internal partial class Module1
         return 2305843009213693951L;
     }
 
-    internal static unsafe std.VideoFormatPointerAllocator* GetVideoFormatPointerAllocatorFromPairConst(std.xr* s)
+    internal static unsafe std.VideoFormatPointerAllocator* GetVideoFormatPointerAllocatorFromPairConst(std.VideoFormatPointerVectorPair* s)
     {
         return (std.VideoFormatPointerAllocator*)s;
     }
@@ -2318,7 +2318,7 @@ internal partial class Module1
         return _Count * 16;
     }
 
-    internal static unsafe void ReleaseVideoFormatPointerProxy(std.adj* s)
+    internal static unsafe void ReleaseVideoFormatPointerProxy(std.VideoFormatPointerProxy* s)
     {
     }
 
@@ -2621,7 +2621,7 @@ internal partial class Module1
         return (int*)obj;
     }
 
-    internal static unsafe std.agw* IntBegin(std.IntVector* s, std.agw* t)
+    internal static unsafe std.IntIterator* IntBegin(std.IntVector* s, std.IntIterator* t)
     {
         *(long*)t = (long)(*(long*)s);
         return t;
@@ -2659,13 +2659,13 @@ internal partial class Module1
         TidyCameraDeviceVector(s);
     }
 
-    internal static unsafe std.agw* InitIntIterator(std.agw* s, int* A_0, std._Container_base0* A_1)
+    internal static unsafe std.IntIterator* InitIntIterator(std.IntIterator* s, int* A_0, std._Container_base0* A_1)
     {
         *(long*)s = (long)A_0;
         return s;
     }
 
-    internal static unsafe std.agx* InitIntConstIterator(std.agx* s, int* _Parg, std._Container_base0* _Pvector)
+    internal static unsafe std.IntConstIterator* InitIntConstIterator(std.IntConstIterator* s, int* _Parg, std._Container_base0* _Pvector)
     {
         *(long*)s = (long)_Parg;
         return s;
@@ -2680,7 +2680,7 @@ internal partial class Module1
     {
     }
 
-    internal static unsafe std.IntAllocator* GetIntAllocatorFromPair(std.aip* s)
+    internal static unsafe std.IntAllocator* GetIntAllocatorFromPair(std.IntVectorPair* s)
     {
         return (std.IntAllocator*)s;
     }
@@ -3062,12 +3062,12 @@ internal partial class Module1
         return _Arg;
     }
 
-    internal static unsafe int* UnwrapIntIterator(std.agw* _It)
+    internal static unsafe int* UnwrapIntIterator(std.IntIterator* _It)
     {
         return (int*)(*(long*)_It);
     }
 
-    internal static unsafe int* UnwrapIntIteratorConst(std.agw* _It)
+    internal static unsafe int* UnwrapIntIteratorConst(std.IntIterator* _It)
     {
         return (int*)(*(long*)_It);
     }
@@ -3136,7 +3136,7 @@ internal partial class Module1
         return 128102389400760775L;
     }
 
-    internal static unsafe int* GetIntIteratorPointer(std.agw* s)
+    internal static unsafe int* GetIntIteratorPointer(std.IntIterator* s)
     {
         return (int*)(*(long*)s);
     }
@@ -3185,22 +3185,22 @@ internal partial class Module1
         return 2305843009213693951L;
     }
 
-    internal static unsafe std.CameraDeviceBufferAllocator* GetCameraDeviceBufferAllocatorFromPairConst(std.ru* s)
+    internal static unsafe std.CameraDeviceBufferAllocator* GetCameraDeviceBufferAllocatorFromPairConst(std.CameraDeviceBufferPair* s)
     {
         return (std.CameraDeviceBufferAllocator*)s;
     }
 
-    internal static unsafe std.IntAllocator* GetIntAllocatorFromPairConst(std.aip* s)
+    internal static unsafe std.IntAllocator* GetIntAllocatorFromPairConst(std.IntVectorPair* s)
     {
         return (std.IntAllocator*)s;
     }
 
-    internal static unsafe std.DoubleAllocator* GetDoubleAllocatorFromPairConst(std.ti* s)
+    internal static unsafe std.DoubleAllocator* GetDoubleAllocatorFromPairConst(std.DoubleVectorPair* s)
     {
         return (std.DoubleAllocator*)s;
     }
 
-    internal static unsafe void VerifyIntRange(std.agw* _First, std.agw* _Last)
+    internal static unsafe void VerifyIntRange(std.IntIterator* _First, std.IntIterator* _Last)
     {
     }
 
@@ -3220,12 +3220,12 @@ internal partial class Module1
         return result;
     }
 
-    internal static unsafe void SeekIntIterator(std.agw* _It, int** _UIt)
+    internal static unsafe void SeekIntIterator(std.IntIterator* _It, int** _UIt)
     {
         *(long*)_It = (long)(*(long*)_UIt);
     }
 
-    internal static unsafe void SeekIntIteratorConst(std.agw* _It, int** _UIt)
+    internal static unsafe void SeekIntIteratorConst(std.IntIterator* _It, int** _UIt)
     {
         *(long*)_It = (long)(*(long*)_UIt);
     }
@@ -3313,11 +3313,11 @@ internal partial class Module1
         return _Ptr;
     }
 
-    internal static unsafe void ReleaseIntGuard(std.aln* s)
+    internal static unsafe void ReleaseIntGuard(std.IntGuard* s)
     {
     }
 
-    internal static unsafe void ReleaseDoubleGuard(std.alo* s)
+    internal static unsafe void ReleaseDoubleGuard(std.DoubleGuard* s)
     {
     }
 
@@ -3344,7 +3344,7 @@ internal partial class Module1
         return (DirectShowAPI.CameraDevice*)result;
     }
 
-    internal static unsafe void SetIntIterator(std.agx* s, int* _It)
+    internal static unsafe void SetIntIterator(std.IntConstIterator* s, int* _It)
     {
         *(long*)s = (long)_It;
     }
