@@ -192,14 +192,14 @@ namespace ObmeRel
 
         public unsafe void ErrorPrint()
         {
-            Module1.vsErrorPrint((void*)this.ptFitArc);
+            Module1.vsErrorPrint(this.ptFitArc);
             Module1.fflush(Module1.__acrt_iob_func(2u));
             GC.KeepAlive(this);
         }
 
         public unsafe string ErrorString()
         {
-            string result = Marshal.PtrToStringAnsi(new IntPtr((void*)Module1.vsErrorString((void*)this.ptFitArc)));
+            string result = Marshal.PtrToStringAnsi(new IntPtr(Module1.vsErrorString(this.ptFitArc)));
             GC.KeepAlive(this);
             return result;
         }

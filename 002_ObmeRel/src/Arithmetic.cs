@@ -116,7 +116,7 @@ namespace ObmeRel
 
 		public unsafe string ErrorString()
 		{
-			string result = Marshal.PtrToStringAnsi((IntPtr)(void*)Module1.vsErrorString(this.ptArithmetic));
+			string result = Marshal.PtrToStringAnsi((IntPtr)Module1.vsErrorString(this.ptArithmetic));
 			GC.KeepAlive(this);
 			return result;
 		}

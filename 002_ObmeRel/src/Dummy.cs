@@ -98,29 +98,29 @@ namespace ObmeRel
 
         public unsafe void ErrorPrint()
         {
-            Module1.vsErrorPrint((void*)this.ptTransform);
+            Module1.vsErrorPrint(this.ptTransform);
             Module1.fflush(Module1.__acrt_iob_func(2));
             GC.KeepAlive(this);
         }
 
         public unsafe string ErrorString()
         {
-            string str = Marshal.PtrToStringAnsi((IntPtr)Module1.vsErrorString((void*)this.ptTransform));
+            string str = Marshal.PtrToStringAnsi((IntPtr)Module1.vsErrorString(this.ptTransform));
             GC.KeepAlive(this);
             return str;
         }
 
         private unsafe void DisposeNative()
         {
-            Module1.vsDispose((void*)this.ptTransform);
-            Module1.free((void*)this.ptTransform);
+            Module1.vsDispose(this.ptTransform);
+            Module1.free(this.ptTransform);
             this.ptTransform = null;
             GC.KeepAlive(this);
         }
 
         private unsafe void FreeNative()
         {
-            Module1.free((void*)this.ptTransform);
+            Module1.free(this.ptTransform);
             GC.KeepAlive(this);
         }
 

@@ -48,14 +48,14 @@ namespace ObmeRel
 
         public unsafe void ErrorPrint()
         {
-            Module1.vsErrorPrint((void*)this.ptEdgeLocator);
+            Module1.vsErrorPrint(this.ptEdgeLocator);
             Module1.fflush(Module1.__acrt_iob_func(2u));
             GC.KeepAlive(this);
         }
 
         public unsafe string ErrorString()
         {
-            string result = Marshal.PtrToStringAnsi(new IntPtr((void*)Module1.vsErrorString((void*)this.ptEdgeLocator)));
+            string result = Marshal.PtrToStringAnsi(new IntPtr(Module1.vsErrorString(this.ptEdgeLocator)));
             GC.KeepAlive(this);
             return result;
         }
@@ -105,15 +105,15 @@ namespace ObmeRel
 
         private unsafe void DisposeNative()
         {
-            Module1.vsDispose((void*)this.ptEdgeLocator);
-            Module1.free((void*)this.ptEdgeLocator);
+            Module1.vsDispose(this.ptEdgeLocator);
+            Module1.free(this.ptEdgeLocator);
             this.ptEdgeLocator = null;
             GC.KeepAlive(this);
         }
 
         private unsafe void FreeNative()
         {
-            Module1.free((void*)this.ptEdgeLocator);
+            Module1.free(this.ptEdgeLocator);
             GC.KeepAlive(this);
         }
 

@@ -179,29 +179,29 @@ namespace ObmeRel
 
         public unsafe void ErrorPrint()
         {
-            Module1.vsErrorPrint((void*)this.ptFitLine);
+            Module1.vsErrorPrint(this.ptFitLine);
             Module1.fflush(Module1.__acrt_iob_func(2u));
             GC.KeepAlive(this);
         }
 
         public unsafe string ErrorString()
         {
-            string result = Marshal.PtrToStringAnsi(new IntPtr((void*)Module1.vsErrorString((void*)this.ptFitLine)));
+            string result = Marshal.PtrToStringAnsi(new IntPtr(Module1.vsErrorString(this.ptFitLine)));
             GC.KeepAlive(this);
             return result;
         }
 
         private unsafe void DisposeNative()
         {
-            Module1.vsDispose((void*)this.ptFitLine);
-            Module1.free((void*)this.ptFitLine);
+            Module1.vsDispose(this.ptFitLine);
+            Module1.free(this.ptFitLine);
             this.ptFitLine = null;
             GC.KeepAlive(this);
         }
 
         private unsafe void FreeNative()
         {
-            Module1.free((void*)this.ptFitLine);
+            Module1.free(this.ptFitLine);
             GC.KeepAlive(this);
         }
 

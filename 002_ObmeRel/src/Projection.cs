@@ -127,29 +127,29 @@ namespace ObmeRel
 
         public unsafe void ErrorPrint()
         {
-            Module1.vsErrorPrint((void*)this.ptProjection);
+            Module1.vsErrorPrint(this.ptProjection);
             Module1.fflush(Module1.__acrt_iob_func(2u));
             GC.KeepAlive(this);
         }
 
         public unsafe string ErrorString()
         {
-            string result = Marshal.PtrToStringAnsi(new IntPtr((void*)Module1.vsErrorString((void*)this.ptProjection)));
+            string result = Marshal.PtrToStringAnsi(new IntPtr(Module1.vsErrorString(this.ptProjection)));
             GC.KeepAlive(this);
             return result;
         }
 
         private unsafe void DisposeNative()
         {
-            Module1.vsDispose((void*)this.ptProjection);
-            Module1.free((void*)this.ptProjection);
+            Module1.vsDispose(this.ptProjection);
+            Module1.free(this.ptProjection);
             this.ptProjection = null;
             GC.KeepAlive(this);
         }
 
         private unsafe void FreeNative()
         {
-            Module1.free((void*)this.ptProjection);
+            Module1.free(this.ptProjection);
             GC.KeepAlive(this);
         }
 

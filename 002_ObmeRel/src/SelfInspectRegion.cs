@@ -128,29 +128,29 @@ namespace ObmeRel
 
         public unsafe void ErrorPrint()
         {
-            Module1.vsErrorPrint((void*)this.ptSelfInspect);
+            Module1.vsErrorPrint(this.ptSelfInspect);
             Module1.fflush(Module1.__acrt_iob_func(2u));
             GC.KeepAlive(this);
         }
 
         public unsafe string ErrorString()
         {
-            string result = Marshal.PtrToStringAnsi(new IntPtr((void*)Module1.vsErrorString((void*)this.ptSelfInspect)));
+            string result = Marshal.PtrToStringAnsi(new IntPtr(Module1.vsErrorString(this.ptSelfInspect)));
             GC.KeepAlive(this);
             return result;
         }
 
         private unsafe void DisposeNative()
         {
-            Module1.vsDispose((void*)this.ptSelfInspect);
-            Module1.free((void*)this.ptSelfInspect);
+            Module1.vsDispose(this.ptSelfInspect);
+            Module1.free(this.ptSelfInspect);
             this.ptSelfInspect = null;
             GC.KeepAlive(this);
         }
 
         private unsafe void FreeNative()
         {
-            Module1.free((void*)this.ptSelfInspect);
+            Module1.free(this.ptSelfInspect);
             GC.KeepAlive(this);
         }
 

@@ -119,29 +119,29 @@ namespace ObmeRel
 
         public unsafe void ErrorPrint()
         {
-            Module1.vsErrorPrint((void*)this.ptThreshold);
+            Module1.vsErrorPrint(this.ptThreshold);
             Module1.fflush(Module1.__acrt_iob_func(2u));
             GC.KeepAlive(this);
         }
 
         public unsafe string ErrorString()
         {
-            string result = Marshal.PtrToStringAnsi(new IntPtr((void*)Module1.vsErrorString((void*)this.ptThreshold)));
+            string result = Marshal.PtrToStringAnsi(new IntPtr(Module1.vsErrorString(this.ptThreshold)));
             GC.KeepAlive(this);
             return result;
         }
 
         private unsafe void DisposeNative()
         {
-            Module1.vsDispose((void*)this.ptThreshold);
-            Module1.free((void*)this.ptThreshold);
+            Module1.vsDispose(this.ptThreshold);
+            Module1.free(this.ptThreshold);
             this.ptThreshold = null;
             GC.KeepAlive(this);
         }
 
         private unsafe void FreeNative()
         {
-            Module1.free((void*)this.ptThreshold);
+            Module1.free(this.ptThreshold);
             GC.KeepAlive(this);
         }
 
