@@ -133,7 +133,7 @@ internal partial class Module1
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool fyz(DirectShowAPI.DirectShowVideoFormat* p0, DirectShowAPI.DirectShowVideoFormat* p1);
+    internal static extern unsafe bool VideoFormatLess(DirectShowAPI.DirectShowVideoFormat* p0, DirectShowAPI.DirectShowVideoFormat* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -175,7 +175,7 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void geh(DirectShowAPI.DirectShowVideoFormat* p0, DirectShowAPI.DirectShowVideoFormat* p1);
+    internal static extern unsafe void SwapVideoFormats(DirectShowAPI.DirectShowVideoFormat* p0, DirectShowAPI.DirectShowVideoFormat* p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
@@ -303,11 +303,11 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe int* hkn(int* p0, int* p1, int* p2);
+    internal static extern unsafe int* CopyIntRange(int* p0, int* p1, int* p2);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe int* hor(int* p0, int* p1, int* p2);
+    internal static extern unsafe int* MoveIntRange(int* p0, int* p1, int* p2);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]

@@ -272,7 +272,7 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 1), NativeCppClass]
-    internal struct acy
+    internal struct Less
     {
         private long alignmentMember;
     }
@@ -368,7 +368,7 @@ namespace std
     }
 
     [StructLayout(LayoutKind.Sequential, Size = 1), NativeCppClass]
-    internal struct kd
+    internal struct EqualTo
     {
         private long alignmentMember;
     }

@@ -1936,7 +1936,7 @@ internal partial class Module1
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool VideoFormatsEqual(DirectShowAPI.DirectShowVideoFormat* s, DirectShowAPI.DirectShowVideoFormat* videoFormat)
     {
-        if (!fzb(s, videoFormat) && !fyz(s, videoFormat))
+        if (!fzb(s, videoFormat) && !VideoFormatLess(s, videoFormat))
         {
             return true;
         }
@@ -2380,9 +2380,9 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool CompareVideoFormats(std.acy* s, DirectShowAPI.DirectShowVideoFormat* _Left, DirectShowAPI.DirectShowVideoFormat* _Right)
+    internal static unsafe bool CompareVideoFormats(std.Less* s, DirectShowAPI.DirectShowVideoFormat* _Left, DirectShowAPI.DirectShowVideoFormat* _Right)
     {
-        return fyz(_Left, _Right);
+        return VideoFormatLess(_Left, _Right);
     }
 
     internal static unsafe DirectShowAPI.DirectShowVideoFormat*** ForwardVideoFormatPointerPointer(DirectShowAPI.DirectShowVideoFormat*** _Arg)
@@ -2405,18 +2405,18 @@ internal partial class Module1
         return _Arg;
     }
 
-    internal static unsafe void SortThreeVideoFormats(DirectShowAPI.DirectShowVideoFormat* _First, DirectShowAPI.DirectShowVideoFormat* _Mid, DirectShowAPI.DirectShowVideoFormat* _Last, std.acy _Pred)
+    internal static unsafe void SortThreeVideoFormats(DirectShowAPI.DirectShowVideoFormat* _First, DirectShowAPI.DirectShowVideoFormat* _Mid, DirectShowAPI.DirectShowVideoFormat* _Last, std.Less _Pred)
     {
-        if (fyz(_Mid, _First))
+        if (VideoFormatLess(_Mid, _First))
         {
-            geh(_Mid, _First);
+            SwapVideoFormats(_Mid, _First);
         }
-        if (fyz(_Last, _Mid))
+        if (VideoFormatLess(_Last, _Mid))
         {
-            geh(_Last, _Mid);
-            if (fyz(_Mid, _First))
+            SwapVideoFormats(_Last, _Mid);
+            if (VideoFormatLess(_Mid, _First))
             {
-                geh(_Mid, _First);
+                SwapVideoFormats(_Mid, _First);
             }
         }
     }
@@ -2834,7 +2834,7 @@ internal partial class Module1
 
     internal static unsafe int* CopyInts(int* _First, int* _Last, int* _Dest)
     {
-        return hkn(_First, _Last, _Dest);
+        return CopyIntRange(_First, _Last, _Dest);
     }
 
     internal static unsafe void DestroyIntRange(int* _First, int* _Last, std.IntAllocator* _Al)
@@ -3205,7 +3205,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IntsEqualTo(std.kd* s, int* _Left, int* _Right)
+    internal static unsafe bool IntsEqualTo(std.EqualTo* s, int* _Left, int* _Right)
     {
         int num = *_Right;
         bool result;
@@ -3449,7 +3449,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IntLess(std.acy* s, int* _Left, int* _Right)
+    internal static unsafe bool IntLess(std.Less* s, int* _Left, int* _Right)
     {
         int num = *_Right;
         bool result;
@@ -3466,7 +3466,7 @@ internal partial class Module1
 
     internal static unsafe int* MoveInts(int* _First, int* _Last, int* _Dest)
     {
-        return hor(_First, _Last, _Dest);
+        return MoveIntRange(_First, _Last, _Dest);
     }
 
     internal static unsafe void SwapInts(int* _Left, int* _Right)
@@ -3496,7 +3496,7 @@ internal partial class Module1
         return _Arg;
     }
 
-    internal static unsafe void SortThreeInts(int* _First, int* _Mid, int* _Last, std.acy _Pred)
+    internal static unsafe void SortThreeInts(int* _First, int* _Mid, int* _Last, std.Less _Pred)
     {
         int num = *_Mid;
         int num2 = *_First;
