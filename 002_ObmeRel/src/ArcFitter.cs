@@ -221,10 +221,10 @@ namespace ObmeRel
         public unsafe ArcFitter(long oCamImage)
         {
             void* ptr = Module1.malloc(736uL);
-            this.ptFitArc = (VsStArcFitter*)((void*)ptr);
+            this.ptFitArc = (VsStArcFitter*)ptr;
             this.dNominalCenter = new double[2];
             this.dFoundCenter = new double[2];
-            int result = Module1.vsCreateArcFitter(oCamImage, (VsStArcFitter*)((void*)ptr));
+            int result = Module1.vsCreateArcFitter(oCamImage, (VsStArcFitter*)ptr);
             this.InitInputs();
             if (result != 0)
             {

@@ -61,7 +61,7 @@ namespace ObmeRel
 		{
 			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
 			CopyInputs();
-			int result = Module1.vsSaveTemplate(pt2DTemplate, (sbyte*)(void*)intPtr);
+			int result = Module1.vsSaveTemplate(pt2DTemplate, (sbyte*)intPtr);
 			Marshal.FreeHGlobal(intPtr);
 			GC.KeepAlive(this);
 			return result;
@@ -79,7 +79,7 @@ namespace ObmeRel
 			{
 				reuse = 1;
 			}
-			int result = Module1.vsLoadTemplate(0L, (sbyte*)(void*)intPtr, 0, 0, 0, reuse, pt2DTemplate);
+			int result = Module1.vsLoadTemplate(0L, (sbyte*)intPtr, 0, 0, 0, reuse, pt2DTemplate);
 			InitInputs();
 			Marshal.FreeHGlobal(intPtr);
 			GC.KeepAlive(this);

@@ -43,7 +43,7 @@ namespace ObmeRel
 
         public unsafe string ErrorString()
         {
-            return Marshal.PtrToStringAnsi(checked((IntPtr)((void*)Module1.vsErrorCString(572666966u, (int)this.iResultFlags))));
+            return Marshal.PtrToStringAnsi((IntPtr)Module1.vsErrorCString(572666966u, (int)this.iResultFlags));
         }
     }
 }

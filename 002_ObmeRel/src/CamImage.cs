@@ -75,7 +75,7 @@ namespace ObmeRel
 
             public unsafe string ErrorString()
             {
-                string result = Marshal.PtrToStringAnsi(checked((IntPtr)((void*)Module1.vsErrorCString(572946576u, (int)this.iResultFlags))));
+                string result = Marshal.PtrToStringAnsi((IntPtr)Module1.vsErrorCString(572946576u, (int)this.iResultFlags));
                 GC.KeepAlive(this);
                 return result;
             }
@@ -569,7 +569,7 @@ namespace ObmeRel
 
         public unsafe string ErrorString()
         {
-            string result = Marshal.PtrToStringAnsi(checked((IntPtr)((void*)Module1.vsErrorCString(572527156u, (int)iResultFlags))));
+            string result = Marshal.PtrToStringAnsi((IntPtr)Module1.vsErrorCString(572527156u, (int)iResultFlags));
             GC.KeepAlive(this);
             return result;
         }

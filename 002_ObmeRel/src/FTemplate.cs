@@ -89,7 +89,7 @@ namespace ObmeRel
 		public unsafe FTemplate(long oCamImage, vbVsToolRect vbToolRect, int iDepth, double dMinAngle, double dMaxAngle, double[] dMinScale, double[] dMaxScale)
 		{
 			_oCamImage = (void*)oCamImage;
-			ptFTemplate_priv = (VsStFTemplate*)(void*)Module1.malloc(952uL);
+			ptFTemplate_priv = (VsStFTemplate*)Module1.malloc(952uL);
 			this.dMinScale = new double[2];
 			this.dMaxScale = new double[2];
 			iNPoints = new int[3];
@@ -123,14 +123,14 @@ namespace ObmeRel
 		{
 			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
 			_oCamImage = (void*)oCamImage;
-			ptFTemplate_priv = (VsStFTemplate*)(void*)Module1.malloc(952uL);
+			ptFTemplate_priv = (VsStFTemplate*)Module1.malloc(952uL);
 			dMinScale = new double[2];
 			dMaxScale = new double[2];
 			iNPoints = new int[3];
 			dPixelToMM = new double[3, 3];
 			tToolRect.dCenter = new double[2];
 			tPixelRect.dCenter = new double[2];
-			int loadResult = Module1.vsLoadFTemplate(_oCamImage, ptFTemplate_priv, (sbyte*)(void*)intPtr);
+			int loadResult = Module1.vsLoadFTemplate(_oCamImage, ptFTemplate_priv, (sbyte*)intPtr);
 			InitInputs_priv();
 			int yOk;
 			if (loadResult == 0)
@@ -150,7 +150,7 @@ namespace ObmeRel
 		{
 			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
 			CopyInputs_priv();
-			int result = Module1.vsSaveFTemplate(ptFTemplate_priv, (sbyte*)(void*)intPtr);
+			int result = Module1.vsSaveFTemplate(ptFTemplate_priv, (sbyte*)intPtr);
 			Marshal.FreeHGlobal(intPtr);
 			GC.KeepAlive(this);
 			return result;
@@ -159,7 +159,7 @@ namespace ObmeRel
 		public unsafe int LoadFTemplate(string pcFileName)
 		{
 			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
-			int result = Module1.vsLoadFTemplate(_oCamImage, ptFTemplate_priv, (sbyte*)(void*)intPtr);
+			int result = Module1.vsLoadFTemplate(_oCamImage, ptFTemplate_priv, (sbyte*)intPtr);
 			InitInputs_priv();
 			int yOk;
 			if (result == 0)

@@ -37,14 +37,14 @@ namespace ObmeRel
 
 		public unsafe Finder(long oCamImage, vbVsToolRect vbToolRect, int iNumTemplates, ref FTemplate[] ptFTemplates, double dTimeOut)
 		{
-			ptFinder = (VsStFinder*)(void*)Module1.malloc(920uL);
+			ptFinder = (VsStFinder*)Module1.malloc(920uL);
 			tToolRect.dCenter = new double[2];
 			Plan(oCamImage, vbToolRect, iNumTemplates, ref ptFTemplates, dTimeOut);
 		}
 
 		public unsafe Finder(long oCamImage, vbVsToolRect vbToolRect, int iNumTemplates, ref FTemplate[] ptFTemplates)
 		{
-			ptFinder = (VsStFinder*)(void*)Module1.malloc(920uL);
+			ptFinder = (VsStFinder*)Module1.malloc(920uL);
 			tToolRect.dCenter = new double[2];
 			Plan(oCamImage, vbToolRect, iNumTemplates, ref ptFTemplates, 20.0);
 		}

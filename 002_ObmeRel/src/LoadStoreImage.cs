@@ -196,7 +196,7 @@ namespace ObmeRel
 
         public unsafe string ErrorString()
         {
-            string result = Marshal.PtrToStringAnsi(checked((IntPtr)((void*)Module1.vsErrorCString(286540577u, (int)iResultFlags))));
+            string result = Marshal.PtrToStringAnsi((IntPtr)Module1.vsErrorCString(286540577u, (int)iResultFlags));
             GC.KeepAlive(this);
             return result;
         }

@@ -73,7 +73,7 @@ namespace ObmeRel
 
         public unsafe string ErrorString()
         {
-            return Marshal.PtrToStringAnsi(checked((IntPtr)((void*)Module1.vsErrorCString(572876681u, (int)this.iResultFlags))));
+            return Marshal.PtrToStringAnsi((IntPtr)Module1.vsErrorCString(572876681u, (int)this.iResultFlags));
         }
 
         public enum ResultFlags
