@@ -554,7 +554,7 @@ namespace std.chrono
 namespace msclr.interop.details
 {
     [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-    internal struct uv
+    internal struct char_buffer
     {
         private long alignmentMember;
     }

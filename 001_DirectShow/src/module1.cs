@@ -779,24 +779,24 @@ internal partial class Module1
         return _Where;
     }
 
-    internal static unsafe sbyte* ReleaseCharBuffer(msclr.interop.details.uv* s)
+    internal static unsafe sbyte* ReleaseCharBuffer(msclr.interop.details.char_buffer* s)
     {
         sbyte* result = (sbyte*)(*(long*)s);
         *(long*)s = 0L;
         return result;
     }
 
-    internal static unsafe sbyte* GetCharBuffer(msclr.interop.details.uv* s)
+    internal static unsafe sbyte* GetCharBuffer(msclr.interop.details.char_buffer* s)
     {
         return (sbyte*)(*(long*)s);
     }
 
-    internal static unsafe void FreeCharBuffer(msclr.interop.details.uv* s)
+    internal static unsafe void FreeCharBuffer(msclr.interop.details.char_buffer* s)
     {
         FreeMemory((void*)(*(long*)s));
     }
 
-    internal static unsafe msclr.interop.details.uv* InitCharBuffer(msclr.interop.details.uv* s, ulong _size)
+    internal static unsafe msclr.interop.details.char_buffer* InitCharBuffer(msclr.interop.details.char_buffer* s, ulong _size)
     {
         *(long*)s = (long)AllocateBlock(_size);
         return s;
