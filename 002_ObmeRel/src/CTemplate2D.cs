@@ -25,8 +25,7 @@ namespace ObmeRel
 		// Training happens at construction: iResultFlags then tells how it went (e.g. CTEMPLATE_UNIFORM_TEMPLATE).
 		public unsafe CTemplate2D(long oCamImage, vbVsToolRect tToolRect, int iDepth, int iFlags)
 		{
-			IntPtr intPtr = (IntPtr)Module1.malloc(208uL);
-			pt2DTemplate = (VsStCTemplate*)(void*)intPtr;
+			pt2DTemplate = (VsStCTemplate*)Module1.malloc(208uL);
 			_oCamImage = (void*)oCamImage;
 			this.tToolRect.dCenter = new double[2];
 			tPixelRect.dCenter = new double[2];

@@ -42,8 +42,7 @@ namespace ObmeRel
 
 		public unsafe Correlate2D(long oCamImage, vbVsToolRect tToolRect, CTemplate2D[] templates)
 		{
-			IntPtr intPtr = (IntPtr)Module1.malloc(216uL);
-			ptCorrelate = (VsStCorrelate*)(void*)intPtr;
+			ptCorrelate = (VsStCorrelate*)Module1.malloc(216uL);
 			_oCamImage = (void*)oCamImage;
 			pt2DTemplate = (templates != null && templates.Length > 0 && templates[0] != null) ? templates[0].pt2DTemplate : null;
 			this.tToolRect.dCenter = new double[2];

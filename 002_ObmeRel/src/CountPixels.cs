@@ -42,8 +42,7 @@ namespace ObmeRel
 
 		public unsafe CountPixels(long oCamImage, Mode eMode, int iBitPlane, vbVsToolRect tToolRect, int yCountWhitePixels)
 		{
-			IntPtr intPtr = (IntPtr)Module1.malloc(216uL);
-			ptPixCntr = (VsStPixelCounter*)(void*)intPtr;
+			ptPixCntr = (VsStPixelCounter*)Module1.malloc(216uL);
 			_oCamImage = (void*)oCamImage;
 			dCentroid = new double[2];
 			this.tToolRect.dCenter = new double[2];

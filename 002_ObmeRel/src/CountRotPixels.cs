@@ -50,8 +50,7 @@ namespace ObmeRel
 
 		public unsafe CountRotPixels(long oCamImage)
 		{
-			IntPtr intPtr = (IntPtr)Module1.malloc(2824uL);
-			ptPixCntRot = (VsStPixCntRot*)(void*)intPtr;
+			ptPixCntRot = (VsStPixCntRot*)Module1.malloc(2824uL);
 			_oCamImage = (void*)oCamImage;
 			dCentroid = new double[2];
 			tToolRect.dCenter = new double[2];

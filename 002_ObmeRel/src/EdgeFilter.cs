@@ -40,8 +40,7 @@ namespace ObmeRel
 
 		public unsafe EdgeFilter(long oInCamImage, int iInMSB, vbVsToolRect tToolRect, Method eMethod, int yThreshold, long oOutCamImage, int iOutBitPlane, int yProtectBits)
 		{
-			IntPtr intPtr = (IntPtr)Module1.malloc(296uL);
-			ptEdgeFilter = (VsStEdgeFilter*)(void*)intPtr;
+			ptEdgeFilter = (VsStEdgeFilter*)Module1.malloc(296uL);
 			_oInCamImage = (void*)oInCamImage;
 			_oOutCamImage = (void*)oOutCamImage;
 			this.tToolRect.dCenter = new double[2];

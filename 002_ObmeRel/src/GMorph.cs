@@ -28,8 +28,7 @@ namespace ObmeRel
 
 		public unsafe GMorph(long oInCamImage, int iInMSB, vbVsToolRect tToolRect, Operation eOperation, long oOutCamImage)
 		{
-			IntPtr intPtr = (IntPtr)Module1.malloc(240uL);
-			ptGMorph = (VsStGMorph*)(void*)intPtr;
+			ptGMorph = (VsStGMorph*)Module1.malloc(240uL);
 			_oInCamImage = (void*)oInCamImage;
 			_oOutCamImage = (void*)oOutCamImage;
 			this.tToolRect.dCenter = new double[2];

@@ -22,8 +22,7 @@ namespace ObmeRel
 
 		public unsafe Histogram(long oCamImage, int iInMSB, vbVsToolRect tToolRect)
 		{
-			IntPtr intPtr = (IntPtr)Module1.malloc(256uL);
-			ptHistogram = (VsStHistogram*)(void*)intPtr;
+			ptHistogram = (VsStHistogram*)Module1.malloc(256uL);
 			_oCamImage = (void*)oCamImage;
 			this.tToolRect.dCenter = new double[2];
 			plData = new int[256];
