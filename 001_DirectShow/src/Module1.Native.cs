@@ -8,19 +8,19 @@ internal partial class Module1
 {
     internal static bool bwu;
 
-    internal static bool evd;
+    internal static bool InitializedPerProcess;
 
-    internal static int eve;
+    internal static int AllDomainsCount;
 
-    internal static bool evg;
+    internal static bool InitializedNativeFromCctor;
 
-    internal static bool evj;
+    internal static bool InitializedNative;
 
-    internal static unsafe delegate*<void>* exd;
+    internal static unsafe delegate*<void>* __onexitbegin_m;
 
-    internal static ulong exe;
+    internal static ulong __exit_list_size;
 
-    internal static unsafe delegate*<void>* exh;
+    internal static unsafe delegate*<void>* __onexitend_m;
 
     internal static __scrt_native_startup_state __scrt_current_native_startup_state;
 
@@ -312,24 +312,24 @@ internal partial class Module1
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern bool hpd();
+    internal static extern bool HasPerProcess();
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern bool hpe();
+    internal static extern bool HasNative();
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern void hph();
+    internal static extern void InitializeDefaultDomain();
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void hpv(LanguageSupport* p0);
+    internal static extern unsafe void InitializeLanguageSupport(LanguageSupport* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern void hpy();
+    internal static extern void UninitializeDefaultDomain();
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]

@@ -3578,7 +3578,7 @@ internal partial class Module1
     internal static bool ShouldRunStartup()
     {
         int result;
-        if ((hpd() && !evd) || (hpe() && !evj && __scrt_current_native_startup_state == __scrt_native_startup_state.uninitialized))
+        if ((HasPerProcess() && !InitializedPerProcess) || (HasNative() && !InitializedNative && __scrt_current_native_startup_state == __scrt_native_startup_state.uninitialized))
         {
             result = 1;
         }
@@ -3634,7 +3634,7 @@ internal partial class Module1
     internal static unsafe void SetDefaultAppDomainFailure(LanguageSupport* s)
     {
         SetGcHandleTarget((aml*)s, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
-        hph();
+        InitializeDefaultDomain();
     }
 
     [DebuggerStepThrough]
@@ -3655,14 +3655,14 @@ internal partial class Module1
     internal static unsafe int RunNativeExit(void* cookie)
     {
         _exit_callback();
-        evd = false;
-        if (evg)
+        InitializedPerProcess = false;
+        if (InitializedNativeFromCctor)
         {
             _cexit();
             __scrt_current_native_startup_state = __scrt_native_startup_state.uninitialized;
-            evg = false;
+            InitializedNativeFromCctor = false;
         }
-        evj = false;
+        InitializedNative = false;
         return 0;
     }
 
@@ -3673,11 +3673,11 @@ internal partial class Module1
     {
         if (registeredHandlers != 0 && Interlocked.Exchange(ref unloadGuard, 1) == 0)
         {
-            bool lastReference = Interlocked.Decrement(ref eve) == 0;
+            bool lastReference = Interlocked.Decrement(ref AllDomainsCount) == 0;
             RunAppExitCallback();
             if (lastReference)
             {
-                hpy();
+                UninitializeDefaultDomain();
             }
         }
     }
@@ -3689,11 +3689,11 @@ internal partial class Module1
     {
         try
         {
-            bool lastReference = Interlocked.Decrement(ref eve) == 0;
+            bool lastReference = Interlocked.Decrement(ref AllDomainsCount) == 0;
             RunAppExitCallback();
             if (lastReference)
             {
-                hpy();
+                UninitializeDefaultDomain();
             }
         }
         catch (Exception ex)
@@ -3735,10 +3735,10 @@ internal partial class Module1
             }
             finally
             {
-                Interlocked.Increment(ref eve);
+                Interlocked.Increment(ref AllDomainsCount);
                 flag = true;
             }
-            hpv(s);
+            InitializeLanguageSupport(s);
         }
         catch (Exception ex)
         {
@@ -3921,9 +3921,9 @@ internal partial class Module1
         if (AcquireDomainReference())
         {
             IntPtr intPtr = Marshal.AllocHGlobal(256);
-            exd = (delegate*<void>*)EncodePointer(intPtr.ToPointer());
-            exh = exd;
-            exe = 32uL;
+            __onexitbegin_m = (delegate*<void>*)EncodePointer(intPtr.ToPointer());
+            __onexitend_m = __onexitbegin_m;
+            __exit_list_size = 32uL;
             num = 1;
         }
         return num;
