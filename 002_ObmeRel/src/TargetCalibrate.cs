@@ -38,7 +38,7 @@ namespace ObmeRel
             this._oCamImage = oCamImage;
             this.tToolRect.dCenter = new double[2];
             this.iThreshold = 128;
-            this.yDarkSquares = -1;
+            this.yDarkSquares = (int)VB_YVALUE.VB_TRUE;
             this.iMinBlobArea = 20;
             this.dSquareSize = 1.0;
             this.dSquareSpacing = 2.0;

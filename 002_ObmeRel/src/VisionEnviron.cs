@@ -731,7 +731,7 @@ namespace ObmeRel
             }
             if (image != 0L && Module1.vsImageChanges(this.oVisionEnv, image) != changes)
             {
-                this.Display(image, graphics, -1);
+                this.Display(image, graphics, (int)VB_YVALUE.VB_TRUE);
             }
         }
 
