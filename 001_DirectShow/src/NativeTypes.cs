@@ -62,7 +62,7 @@ internal struct __std_exception_data
 }
 
 [StructLayout(LayoutKind.Sequential, Size = 8), NativeCppClass]
-internal struct aml
+internal struct gcroot
 {
     private long alignmentMember;
 }

@@ -3633,7 +3633,7 @@ internal partial class Module1
     [SecuritySafeCritical]
     internal static unsafe void SetDefaultAppDomainFailure(LanguageSupport* s)
     {
-        SetGcHandleTarget((aml*)s, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
+        SetGcHandleTarget((gcroot*)s, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
         InitializeDefaultDomain();
     }
 
@@ -3641,7 +3641,7 @@ internal partial class Module1
     [SecurityCritical]
     internal static unsafe void RegisterUnloadEvents(LanguageSupport* s)
     {
-        SetGcHandleTarget((aml*)s, "The C++ module failed to load during registration for the unload events.\n");
+        SetGcHandleTarget((gcroot*)s, "The C++ module failed to load during registration for the unload events.\n");
         RegisterUnloadHandler(OnDomainUnload);
     }
 
@@ -3709,14 +3709,14 @@ internal partial class Module1
     [SecurityCritical]
     internal static unsafe LanguageSupport* CreateGcHandle(LanguageSupport* s)
     {
-        AllocateGcHandle((aml*)s);
+        AllocateGcHandle((gcroot*)s);
         return s;
     }
 
     [SecurityCritical]
     internal static unsafe void ReleaseGcHandle(LanguageSupport* s)
     {
-        FreeGcHandle((aml*)s);
+        FreeGcHandle((gcroot*)s);
     }
 
     [SecurityCritical]
@@ -3728,7 +3728,7 @@ internal partial class Module1
         RuntimeHelpers.PrepareConstrainedRegions();
         try
         {
-            SetGcHandleTarget((aml*)s, "The C++ module failed to load.\n");
+            SetGcHandleTarget((gcroot*)s, "The C++ module failed to load.\n");
             RuntimeHelpers.PrepareConstrainedRegions();
             try
             {
@@ -3746,7 +3746,7 @@ internal partial class Module1
             {
                 ReleaseOnLoadFailure(s, ex);
             }
-            ThrowModuleLoadExceptionWithInner(GetGcHandleTarget((aml*)s), ex);
+            ThrowModuleLoadExceptionWithInner(GetGcHandleTarget((gcroot*)s), ex);
         }
         catch
         {
@@ -3754,12 +3754,12 @@ internal partial class Module1
             {
                 ReleaseOnLoadFailure(s, null);
             }
-            ThrowModuleLoadExceptionWithInner(GetGcHandleTarget((aml*)s), null);
+            ThrowModuleLoadExceptionWithInner(GetGcHandleTarget((gcroot*)s), null);
         }
     }
 
     [SecuritySafeCritical]
-    internal static unsafe string GetGcHandleTarget(aml* s)
+    internal static unsafe string GetGcHandleTarget(gcroot* s)
     {
         IntPtr pointer = new IntPtr((void*)(*(long*)s));
         GCHandle handle = (GCHandle)pointer;
@@ -3768,7 +3768,7 @@ internal partial class Module1
 
     [SecurityCritical]
     [DebuggerStepThrough]
-    internal static unsafe aml* SetGcHandleTarget(aml* s, string t)
+    internal static unsafe gcroot* SetGcHandleTarget(gcroot* s, string t)
     {
         IntPtr pointer = new IntPtr((void*)(*(long*)s));
         GCHandle handle = (GCHandle)pointer;
@@ -3778,7 +3778,7 @@ internal partial class Module1
 
     [DebuggerStepThrough]
     [SecurityCritical]
-    internal static unsafe void FreeGcHandle(aml* s)
+    internal static unsafe void FreeGcHandle(gcroot* s)
     {
         IntPtr pointer = new IntPtr((void*)(*(long*)s));
         GCHandle handle = (GCHandle)pointer;
@@ -3788,7 +3788,7 @@ internal partial class Module1
 
     [SecuritySafeCritical]
     [DebuggerStepThrough]
-    internal static unsafe aml* AllocateGcHandle(aml* s)
+    internal static unsafe gcroot* AllocateGcHandle(gcroot* s)
     {
         IntPtr pointer = (IntPtr)GCHandle.Alloc(null);
         *(long*)s = (long)pointer.ToPointer();
