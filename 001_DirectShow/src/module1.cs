@@ -3812,7 +3812,7 @@ internal partial class Module1
     internal static unsafe void SetDomainValue(object value)
     {
         appDomainHandle = null;
-        hqk(value);
+        StoreDomainValue(value);
     }
 
     [SecurityCritical]
@@ -3821,7 +3821,7 @@ internal partial class Module1
     internal static bool HasDomainValue()
     {
         int result;
-        if (hql() == null)
+        if (LoadDomainValue() == null)
         {
             result = 0;
         }
@@ -3851,7 +3851,7 @@ internal partial class Module1
         domainRefCount--;
         if (domainRefCount == 0)
         {
-            hqm();
+            DestroyDomainValue();
         }
     }
 
@@ -3859,14 +3859,14 @@ internal partial class Module1
     [SecurityCritical]
     internal static void EnterDomainLock()
     {
-        Monitor.Enter(hql());
+        Monitor.Enter(LoadDomainValue());
     }
 
     [SecurityCritical]
     [DebuggerStepThrough]
     internal static void ExitDomainLock()
     {
-        Monitor.Exit(hql());
+        Monitor.Exit(LoadDomainValue());
     }
 
     [DebuggerStepThrough]
