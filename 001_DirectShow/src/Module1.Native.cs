@@ -6,7 +6,7 @@ using DirectShowAPI = Precise.DirectShowAPI;
 
 internal partial class Module1
 {
-    internal static bool bwu;
+    internal static bool IsComInitialized;
 
     internal static bool InitializedPerProcess;
 

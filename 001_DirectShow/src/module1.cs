@@ -1810,7 +1810,7 @@ internal partial class Module1
     internal static unsafe bool InitializeCom()
     {
         int value;
-        if (bwu || CoInitializeEx(null, 0u) >= 0)
+        if (IsComInitialized || CoInitializeEx(null, 0u) >= 0)
         {
             value = 1;
         }
@@ -1824,7 +1824,7 @@ internal partial class Module1
     internal static void UninitializeCom()
     {
         CoUninitialize();
-        bwu = false;
+        IsComInitialized = false;
     }
 
     internal static unsafe long CountSeconds(std.chrono.Seconds* s)
