@@ -184,102 +184,102 @@ internal partial class Module1
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gfl(DirectShowAPI.ha.__l2.aea* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.ha.__l2.aea* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gga(DirectShowAPI.hc.__l2.aef* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hc.__l2.aef* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool ggp(DirectShowAPI.hh.__l2.aek* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hh.__l2.aek* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool ghe(DirectShowAPI.hl.__l2.aep* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hl.__l2.aep* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool ght(DirectShowAPI.hm.__l2.aeu* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hm.__l2.aeu* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gii(DirectShowAPI.hg.__l2.aez* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hg.__l2.aez* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gix(DirectShowAPI.hb.__l2.afe* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hb.__l2.afe* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gjg(DirectShowAPI.ho.__l2.afh* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.ho.__l2.afh* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gkb(DirectShowAPI.dx.__l2.CallbackSupport* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.dx.__l2.CallbackSupport* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gke(DirectShowAPI.gz.__l2.afp* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.gz.__l2.afp* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gkn(DirectShowAPI.hf.__l2.afs* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hf.__l2.afs* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool glc(DirectShowAPI.hj.__l2.afx* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hj.__l2.afx* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool glr(DirectShowAPI.hn.__l2.agc* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hn.__l2.agc* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gmg(DirectShowAPI.hk.__l2.agh* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hk.__l2.agh* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gmv(DirectShowAPI.hp.__l2.agm* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hp.__l2.agm* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gnk(DirectShowAPI.hd.__l2.agr* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hd.__l2.agr* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gog(DirectShowAPI.dv.__l2.LevelSupport* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.dv.__l2.LevelSupport* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool goj(DirectShowAPI.hi.__l2.ahb* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.hi.__l2.ahb* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gpe(DirectShowAPI.he.__l2.ahi* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.he.__l2.ahi* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern unsafe bool gpz(DirectShowAPI.dw.__l2.TimerSupport* p0);
+    internal static extern unsafe bool CallCameraClosure(DirectShowAPI.dw.__l2.TimerSupport* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
     [SuppressUnmanagedCodeSecurity]

@@ -2688,121 +2688,121 @@ internal partial class Module1
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dp.__l2.TunerSupport* s)
     {
-        return gfl((DirectShowAPI.ha.__l2.aea*)s);
+        return CallCameraClosure((DirectShowAPI.ha.__l2.aea*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.cy.__l2.ControlSupport* s)
     {
-        return gga((DirectShowAPI.hc.__l2.aef*)s);
+        return CallCameraClosure((DirectShowAPI.hc.__l2.aef*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dd.__l2.PinSupport* s)
     {
-        return ggp((DirectShowAPI.hh.__l2.aek*)s);
+        return CallCameraClosure((DirectShowAPI.hh.__l2.aek*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dn.__l2.RendererSupport* s)
     {
-        return ghe((DirectShowAPI.hl.__l2.aep*)s);
+        return CallCameraClosure((DirectShowAPI.hl.__l2.aep*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dm.__l2.MixerSupport* s)
     {
-        return ght((DirectShowAPI.hm.__l2.aeu*)s);
+        return CallCameraClosure((DirectShowAPI.hm.__l2.aeu*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dq.__l2.OverlaySupport* s)
     {
-        return gii((DirectShowAPI.hg.__l2.aez*)s);
+        return CallCameraClosure((DirectShowAPI.hg.__l2.aez*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dj.__l2.SinkSupport* s)
     {
-        return gix((DirectShowAPI.hb.__l2.afe*)s);
+        return CallCameraClosure((DirectShowAPI.hb.__l2.afe*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.cz.__l2.CaptureSupport* s)
     {
-        return gjg((DirectShowAPI.ho.__l2.afh*)s);
+        return CallCameraClosure((DirectShowAPI.ho.__l2.afh*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.da.__l2.DeviceSupport* s)
     {
-        return gkb((DirectShowAPI.dx.__l2.CallbackSupport*)s);
+        return CallCameraClosure((DirectShowAPI.dx.__l2.CallbackSupport*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.de.__l2.StreamSupport* s)
     {
-        return gke((DirectShowAPI.gz.__l2.afp*)s);
+        return CallCameraClosure((DirectShowAPI.gz.__l2.afp*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.db.__l2.FilterSupport* s)
     {
-        return gkn((DirectShowAPI.hf.__l2.afs*)s);
+        return CallCameraClosure((DirectShowAPI.hf.__l2.afs*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dk.__l2.SourceSupport* s)
     {
-        return glc((DirectShowAPI.hj.__l2.afx*)s);
+        return CallCameraClosure((DirectShowAPI.hj.__l2.afx*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.di.__l2.EventSupport* s)
     {
-        return glr((DirectShowAPI.hn.__l2.agc*)s);
+        return CallCameraClosure((DirectShowAPI.hn.__l2.agc*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dr.__l2.SessionSupport* s)
     {
-        return gmg((DirectShowAPI.hk.__l2.agh*)s);
+        return CallCameraClosure((DirectShowAPI.hk.__l2.agh*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dl.__l2.CodecSupport* s)
     {
-        return gmv((DirectShowAPI.hp.__l2.agm*)s);
+        return CallCameraClosure((DirectShowAPI.hp.__l2.agm*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.ds.__l2.SettingsSupport* s)
     {
-        return gnk((DirectShowAPI.hd.__l2.agr*)s);
+        return CallCameraClosure((DirectShowAPI.hd.__l2.agr*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dc.__l2.GraphSupport* s)
     {
-        return gog((DirectShowAPI.dv.__l2.LevelSupport*)s);
+        return CallCameraClosure((DirectShowAPI.dv.__l2.LevelSupport*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.df.__l2.FormatSupport* s)
     {
-        return goj((DirectShowAPI.hi.__l2.ahb*)s);
+        return CallCameraClosure((DirectShowAPI.hi.__l2.ahb*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dh.__l2.ClockSupport* s)
     {
-        return gpe((DirectShowAPI.he.__l2.ahi*)s);
+        return CallCameraClosure((DirectShowAPI.he.__l2.ahi*)s);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCameraClosure(DirectShowAPI.dg.__l2.BufferSupport* s)
     {
-        return gpz((DirectShowAPI.dw.__l2.TimerSupport*)s);
+        return CallCameraClosure((DirectShowAPI.dw.__l2.TimerSupport*)s);
     }
 
     internal static double PowerIntDouble(int _Left, double _Right)
