@@ -1230,8 +1230,8 @@ internal partial class Module1
 
     internal static unsafe DirectShowAPI.DirectShowVideoFormat* ExchangeVideoFormat(DirectShowAPI.DirectShowVideoFormat** _Val, void** _New_val)
     {
-        long result = (long)(*(long*)_Val);
-        *(long*)_Val = (long)(*(long*)_New_val);
+        long result = *(long*)_Val;
+        *(long*)_Val = *(long*)_New_val;
         return (DirectShowAPI.DirectShowVideoFormat*)result;
     }
 
@@ -1426,7 +1426,7 @@ internal partial class Module1
 
     internal static unsafe std.ThreadState* ReleaseThreadState(std.ThreadStatePointer* s)
     {
-        long result = (long)(*(long*)s);
+        long result = *(long*)s;
         *(long*)s = 0;
         return (std.ThreadState*)result;
     }
@@ -1590,8 +1590,8 @@ internal partial class Module1
 
     internal static unsafe std.ThreadState* ExchangeThreadState(std.ThreadState** _Val, void** _New_val)
     {
-        long result = (long)(*(long*)_Val);
-        *(long*)_Val = (long)(*(long*)_New_val);
+        long result = *(long*)_Val;
+        *(long*)_Val = *(long*)_New_val;
         return (std.ThreadState*)result;
     }
 
@@ -1662,7 +1662,7 @@ internal partial class Module1
 
     internal static unsafe std.ThreadStatePair* InitThreadStatePair(std.ThreadStatePair* s, std._One_then_variadic_args_t __unnamed000, std.ThreadStateDeleter* _Val1, std.ThreadState** t)
     {
-        *(long*)s = (long)(*(long*)t);
+        *(long*)s = *(long*)t;
         return s;
     }
 
@@ -1721,7 +1721,7 @@ internal partial class Module1
 
     internal static unsafe std.ThreadStatePair* InitThreadStatePairDefault(std.ThreadStatePair* s, std._Zero_then_variadic_args_t __unnamed000, std.ThreadState** t)
     {
-        *(long*)s = (long)(*(long*)t);
+        *(long*)s = *(long*)t;
         return s;
     }
 
@@ -1761,7 +1761,7 @@ internal partial class Module1
 
     internal static unsafe DirectShowAPI.DirectShowCameraProperty* FirstCameraProperty(DirectShowAPI.DirectShowCameraProperties* s)
     {
-        long result = (long)(*(long*)s);
+        long result = *(long*)s;
         return (DirectShowAPI.DirectShowCameraProperty*)result;
     }
 
@@ -1985,13 +1985,13 @@ internal partial class Module1
 
     internal static unsafe _GUID* FirstGuid(std.GuidVector* s)
     {
-        long result = (long)(*(long*)s);
+        long result = *(long*)s;
         return (_GUID*)result;
     }
 
     internal static unsafe std.GuidIterator* GuidBegin(std.GuidVector* s, std.GuidIterator* t)
     {
-        *(long*)t = (long)(*(long*)s);
+        *(long*)t = *(long*)s;
         return t;
     }
 
@@ -2012,7 +2012,7 @@ internal partial class Module1
 
     internal static unsafe std.VideoFormatIterator* VideoFormatBegin(std.VideoFormatVector* s, std.VideoFormatIterator* t)
     {
-        *(long*)t = (long)(*(long*)s);
+        *(long*)t = *(long*)s;
         return t;
     }
 
@@ -2096,8 +2096,8 @@ internal partial class Module1
 
     internal static unsafe _GUID* ExchangeGuid(_GUID** _Val, void** _New_val)
     {
-        long result = (long)(*(long*)_Val);
-        *(long*)_Val = (long)(*(long*)_New_val);
+        long result = *(long*)_Val;
+        *(long*)_Val = *(long*)_New_val;
         return (_GUID*)result;
     }
 
@@ -2270,7 +2270,7 @@ internal partial class Module1
 
     internal static unsafe void ConstructVideoFormatPointer(DirectShowAPI.DirectShowVideoFormat** _Obj, DirectShowAPI.DirectShowVideoFormat** s)
     {
-        *(long*)_Obj = (long)(*(long*)s);
+        *(long*)_Obj = *(long*)s;
     }
 
     internal static unsafe DirectShowAPI.DirectShowVideoFormat** AllocateVideoFormatPointersFor(std.VideoFormatPointerAllocator* _Al, ulong* _Count)
@@ -2286,7 +2286,7 @@ internal partial class Module1
 
     internal static unsafe void ConstructVideoFormatPointerAt(std.VideoFormatPointerAllocator* __unnamed000, DirectShowAPI.DirectShowVideoFormat** _Ptr, DirectShowAPI.DirectShowVideoFormat** s)
     {
-        *(long*)_Ptr = (long)(*(long*)s);
+        *(long*)_Ptr = *(long*)s;
     }
 
     internal static unsafe DirectShowAPI.DirectShowVideoFormat** UnwrapVideoFormatPointerIterator(DirectShowAPI.DirectShowVideoFormat*** _It)
@@ -2392,7 +2392,7 @@ internal partial class Module1
 
     internal static unsafe void ConstructVideoFormatPointerCopy(std.VideoFormatPointerAllocator* __unnamed000, DirectShowAPI.DirectShowVideoFormat** _Ptr, DirectShowAPI.DirectShowVideoFormat** s)
     {
-        *(long*)_Ptr = (long)(*(long*)s);
+        *(long*)_Ptr = *(long*)s;
     }
 
     internal static unsafe _GUID** ForwardGuidPointer(_GUID** _Arg)
@@ -2623,7 +2623,7 @@ internal partial class Module1
 
     internal static unsafe std.IntIterator* IntBegin(std.IntVector* s, std.IntIterator* t)
     {
-        *(long*)t = (long)(*(long*)s);
+        *(long*)t = *(long*)s;
         return t;
     }
 
@@ -2822,8 +2822,8 @@ internal partial class Module1
 
     internal static unsafe DirectShowAPI.CameraDevice* ExchangeCameraDevice(DirectShowAPI.CameraDevice** _Val, void** _New_val)
     {
-        long result = (long)(*(long*)_Val);
-        *(long*)_Val = (long)(*(long*)_New_val);
+        long result = *(long*)_Val;
+        *(long*)_Val = *(long*)_New_val;
         return (DirectShowAPI.CameraDevice*)result;
     }
 
@@ -2853,8 +2853,8 @@ internal partial class Module1
 
     internal static unsafe double* ExchangeDouble(double** _Val, void** _New_val)
     {
-        long result = (long)(*(long*)_Val);
-        *(long*)_Val = (long)(*(long*)_New_val);
+        long result = *(long*)_Val;
+        *(long*)_Val = *(long*)_New_val;
         return (double*)result;
     }
 
@@ -2874,8 +2874,8 @@ internal partial class Module1
 
     internal static unsafe DirectShowAPI.DirectShowCameraDevice* ExchangeDirectShowDevice(DirectShowAPI.DirectShowCameraDevice** _Val, void** _New_val)
     {
-        long result = (long)(*(long*)_Val);
-        *(long*)_Val = (long)(*(long*)_New_val);
+        long result = *(long*)_Val;
+        *(long*)_Val = *(long*)_New_val;
         return (DirectShowAPI.DirectShowCameraDevice*)result;
     }
 
@@ -3222,12 +3222,12 @@ internal partial class Module1
 
     internal static unsafe void SeekIntIterator(std.IntIterator* _It, int** _UIt)
     {
-        *(long*)_It = (long)(*(long*)_UIt);
+        *(long*)_It = *(long*)_UIt;
     }
 
     internal static unsafe void SeekIntIteratorConst(std.IntIterator* _It, int** _UIt)
     {
-        *(long*)_It = (long)(*(long*)_UIt);
+        *(long*)_It = *(long*)_UIt;
     }
 
     internal static unsafe void ConstructCameraDevice(std.CameraDeviceBufferAllocator* __unnamed000, DirectShowAPI.CameraDevice* _Ptr, DirectShowAPI.CameraDevice* s)
