@@ -58,17 +58,17 @@ namespace ObmeRel
 
 		public unsafe int SaveTemplate(string pcFileName)
 		{
-			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
+			IntPtr fileName = Marshal.StringToHGlobalAnsi(pcFileName);
 			CopyInputs();
-			int result = Module1.vsSaveTemplate(pt2DTemplate, (sbyte*)intPtr);
-			Marshal.FreeHGlobal(intPtr);
+			int result = Module1.vsSaveTemplate(pt2DTemplate, (sbyte*)fileName);
+			Marshal.FreeHGlobal(fileName);
 			GC.KeepAlive(this);
 			return result;
 		}
 
 		public unsafe int LoadTemplate(string pcFileName, int yReUseTemplate)
 		{
-			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
+			IntPtr fileName = Marshal.StringToHGlobalAnsi(pcFileName);
 			int reuse;
 			if (yReUseTemplate == 0)
 			{
@@ -78,9 +78,9 @@ namespace ObmeRel
 			{
 				reuse = 1;
 			}
-			int result = Module1.vsLoadTemplate(0L, (sbyte*)intPtr, 0, 0, 0, reuse, pt2DTemplate);
+			int result = Module1.vsLoadTemplate(0L, (sbyte*)fileName, 0, 0, 0, reuse, pt2DTemplate);
 			InitInputs();
-			Marshal.FreeHGlobal(intPtr);
+			Marshal.FreeHGlobal(fileName);
 			GC.KeepAlive(this);
 			return result;
 		}

@@ -121,7 +121,7 @@ namespace ObmeRel
 
 		public unsafe FTemplate(long oCamImage, string pcFileName)
 		{
-			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
+			IntPtr fileName = Marshal.StringToHGlobalAnsi(pcFileName);
 			_oCamImage = (void*)oCamImage;
 			ptFTemplate_priv = (VsStFTemplate*)Module1.malloc(952uL);
 			dMinScale = new double[2];
@@ -130,7 +130,7 @@ namespace ObmeRel
 			dPixelToMM = new double[3, 3];
 			tToolRect.dCenter = new double[2];
 			tPixelRect.dCenter = new double[2];
-			int loadResult = Module1.vsLoadFTemplate(_oCamImage, ptFTemplate_priv, (sbyte*)intPtr);
+			int loadResult = Module1.vsLoadFTemplate(_oCamImage, ptFTemplate_priv, (sbyte*)fileName);
 			InitInputs_priv();
 			int yOk;
 			if (loadResult == 0)
@@ -142,24 +142,24 @@ namespace ObmeRel
 				yOk = 0;
 			}
 			CopyOutputs_priv(yOk);
-			Marshal.FreeHGlobal(intPtr);
+			Marshal.FreeHGlobal(fileName);
 			GC.KeepAlive(this);
 		}
 
 		public unsafe int SaveFTemplate(string pcFileName)
 		{
-			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
+			IntPtr fileName = Marshal.StringToHGlobalAnsi(pcFileName);
 			CopyInputs_priv();
-			int result = Module1.vsSaveFTemplate(ptFTemplate_priv, (sbyte*)intPtr);
-			Marshal.FreeHGlobal(intPtr);
+			int result = Module1.vsSaveFTemplate(ptFTemplate_priv, (sbyte*)fileName);
+			Marshal.FreeHGlobal(fileName);
 			GC.KeepAlive(this);
 			return result;
 		}
 
 		public unsafe int LoadFTemplate(string pcFileName)
 		{
-			IntPtr intPtr = Marshal.StringToHGlobalAnsi(pcFileName);
-			int result = Module1.vsLoadFTemplate(_oCamImage, ptFTemplate_priv, (sbyte*)intPtr);
+			IntPtr fileName = Marshal.StringToHGlobalAnsi(pcFileName);
+			int result = Module1.vsLoadFTemplate(_oCamImage, ptFTemplate_priv, (sbyte*)fileName);
 			InitInputs_priv();
 			int yOk;
 			if (result == 0)
@@ -171,7 +171,7 @@ namespace ObmeRel
 				yOk = 0;
 			}
 			CopyOutputs_priv(yOk);
-			Marshal.FreeHGlobal(intPtr);
+			Marshal.FreeHGlobal(fileName);
 			GC.KeepAlive(this);
 			return result;
 		}
