@@ -4,7 +4,7 @@
  * The real library (the maker's vision engine with its camera drivers) cannot be had.
  * This plain C stand-in builds libvsClassLib.so with the entry points the ObmeRel wrapper
  * calls.  Every struct here has the same fields, in the same order, as its twin in
- * 002_ObmeRel/src/Dummy.cs, and fits in the Size given there.
+ * src/ObmeRel/Dummy.cs, and fits in the Size given there.
  */
 #ifndef VSCLASSLIB_H
 #define VSCLASSLIB_H
