@@ -73,6 +73,9 @@ Public Class ToolJobTests
             run.Form.LotsOfCamImages.PerformClick()
             Assert.Contains("LotsOfCamImages succeeded", run.Printed)
             ' The 231 images of 1600 x 1200 colour pixels, over a gigabyte, are released before the next click.
+            ' The C library keeps some freed blocks reserved in its heaps; one more click lets that settle, so
+            ' the click measured after it grows by nothing when the images are released, by over a gigabyte if not.
+            run.Form.LotsOfCamImages.PerformClick()
             Dim before = Diagnostics.Process.GetCurrentProcess().VirtualMemorySize64
             run.Form.LotsOfCamImages.PerformClick()
             Assert.InRange(Diagnostics.Process.GetCurrentProcess().VirtualMemorySize64 - before, -1000000000L, 500000000L)
