@@ -45,17 +45,6 @@ static const VsFlagName kVisionEnviron[] = {
     {0x80000u, "ACQUIRE_CLIPPED"},
     {0x100000u, "ACQUIRE_LIVE_RUNNING"},
     {0, NULL}};
-static const VsFlagName kCamImage[] = {
-    {0x1u, "AUTOTHRESHOLD_INVALID_CAM_IMAGE"},
-    {0x2u, "AUTOTHRESHOLD_TOOL_OUTSIDE_IMAGE"},
-    {0x4u, "AUTOTHRESHOLD_INVALID_MAXINMSB"},
-    {0x8u, "AUTOTHRESHOLD_INVALID_NUMTHRESHOLDS"},
-    {0x10u, "AUTOTHRESHOLD_WAIT_ACQUIRE_FAILED"},
-    {0x20u, "AUTOTHRESHOLD_TOOL_TOO_SMALL"},
-    {0x40u, "AUTOTHRESHOLD_NO_LICENSE"},
-    {0x80u, "AUTOTHRESHOLD_ALLOC_FAILED"},
-    {0x10000u, "AUTOTHRESHOLD_TOOL_CLIPPED_BY_IMAGE"},
-    {0, NULL}};
 static const VsFlagName kArcFitter[] = {
     {0x1u, "FITARC_UNREASONABLE_COORD"},
     {0x2u, "FITARC_TOO_FEW_POINTS_FOR_FIT"},
@@ -486,7 +475,7 @@ VS_API char *vsErrorString(void *ptObject)
     uint32_t flags = (uint32_t)hdr[1];
     switch (hdr[0]) {
     case VS_ST_ENVIRON: return vsFlagsMessage("VisionEnviron", kVisionEnviron, flags);
-    case VS_ST_CAMIMAGE: return vsFlagsMessage("CamImage", kCamImage, flags);
+    case VS_ST_CAMIMAGE: return vsFlagsMessage("CamImage", kVisionEnviron, flags);
     case VS_ST_ARCFITTER: return vsFlagsMessage("ArcFitter", kArcFitter, flags);
     case VS_ST_ARITHMETIC: return vsFlagsMessage("Arithmetic", kArithmetic, flags);
     case VS_ST_AUTOGAIN: return vsFlagsMessage("AutoGainOffset", kAutoGainOffset, flags);
